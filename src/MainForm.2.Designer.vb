@@ -1,0 +1,54 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents ToolStripMenuItem_File As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_New As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Open As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem090 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem_End As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents ToolStripMenuItem_Show As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Grid As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_SaveAs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents ToolStripPanel1 As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents ToolStripPanel3 As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents ToolStripMenuItem_LoadFromImage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenFileDialog2 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents ToolStripMenuItem_SavetoHtml As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Option As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_SavePalette As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Environment As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_LoadFromClipBoard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Save As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStrip2 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton_New As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton_Open As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripMenuItem_Edit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_Undo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripButton_Save As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton_Undo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton_Redo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripMenuItem_Redo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripButton_SavetoHtml As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton_LoadFromImage As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton_LoadFromClipBoard As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton_Grid As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents MyFlowLayoutPanel1 As MiroTo.MyFlowLayoutPanel
+    Friend WithEvents ToolStripMenuItem_MultiIcon As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_AddNewIcon As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_DeleteIcon As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_MultiIconView As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem_AddNewIconCMS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_DeleteIconCMS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_AddNewIconImage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_AddNewIconClipBoard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_AddNewIconImageCMS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem_AddNewIconClipBoardCMS As System.Windows.Forms.ToolStripMenuItem
+End Class
