@@ -176,7 +176,7 @@ Friend Class EnvironmentForm
             WKColorNo256 = My.Settings.WKColorNo256
             My.Settings.WKColorNo16 = CInt(Me.txtP16.Text)
             WKColorNo16 = My.Settings.WKColorNo16
-            My.Settings.PNGIcon = Me.ckbPng.Checked
+            My.Settings.PNGIcon = Me.ckbPng.CheckState
             PNGIcon = Me.ckbPng.Checked
                 ' PNGSaveOption stores Checked for "256x256 only" and Unchecked for "all sizes".
                 ' The two properties are always set as opposites.

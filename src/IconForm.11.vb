@@ -207,7 +207,7 @@ Partial Friend Class IconForm
     ''' is replaced, not disposed.
     ''' </summary>
     Friend Sub IconToBitmap(ByRef prmIcon As MyIcon, ByRef bmpBitmap As Bitmap)
-        bmpBitmap = New Bitmap(prmIcon.BIWidth, prmIcon.BIHeight / 2, PixelFormat.Format32bppArgb)
+        bmpBitmap = New Bitmap(CInt(prmIcon.BIWidth), CInt(prmIcon.BIHeight / 2), PixelFormat.Format32bppArgb)
         Dim bmpdata As BitmapData = bmpBitmap.LockBits(New Rectangle(0, 0, bmpBitmap.Width, bmpBitmap.Height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
         Dim MaxLen As Integer = bmpdata.Height * bmpdata.Stride
         ' For 32bpp the stride is width * 4, so this is 4 bytes per pixel.

@@ -58,10 +58,10 @@ Partial Friend Class IconForm
                         For r As Single = e.ClipRectangle.Left + 0.5 - 1 To e.ClipRectangle.Left + GridAdjust Step Zoom
                             For c As Single = e.ClipRectangle.Top + 0.5 - 1 To e.ClipRectangle.Top + GridAdjust Step Zoom
                                 If e.ClipRectangle.X + Zoom <> bmpBuffer.Width * Zoom Then
-                                    e.Graphics.DrawLine(GridPen, r + Zoom, c - 0.5, r + Zoom, c + Zoom)
+                                    e.Graphics.DrawLine(GridPen, r + Zoom, CSng(c - 0.5), r + Zoom, c + Zoom)
                                 End If
                                 If e.ClipRectangle.Y + Zoom <> bmpBuffer.Height * Zoom Then
-                                    e.Graphics.DrawLine(GridPen, r - 0.5, c + Zoom, r + Zoom, c + Zoom)
+                                    e.Graphics.DrawLine(GridPen, CSng(r - 0.5), c + Zoom, r + Zoom, c + Zoom)
                                 End If
                             Next c
                         Next r
@@ -792,7 +792,7 @@ Partial Friend Class IconForm
                         ' BIHeight counts the colour rows and the mask rows together, as in an ICO
                         ' bitmap header, so the visible image is half as tall. For example,
                         ' BIHeight 64 gives a 32-row buffer.
-                        bmpBuffer = New Bitmap(.BIWidth, CInt(.BIHeight / 2), System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                        bmpBuffer = New Bitmap(CInt(.BIWidth), CInt(.BIHeight / 2), System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                     End With
                     Dim PaintGr As Graphics = Graphics.FromImage(bmpBuffer)
                     PaintGr.CompositingMode = Drawing2D.CompositingMode.SourceOver

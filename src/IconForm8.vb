@@ -65,6 +65,21 @@ Partial Friend Class IconForm
         CurrentIcon = Nothing
     End Sub
 
+    ''' <summary>
+    ''' Keeps the tool windows, sets the start zoom and, for a new icon (number 0 or more), the
+    ''' untitled caption that the close prompt tests.
+    ''' </summary>
+    Friend Sub init(ByVal frmColorPaletteForm As ColorPaletteForm, ByVal frmCurrentColor As CurrentColorForm, ByVal frmSuperSyringe As SuperSyringeForm, ByVal intNewIconNo As Integer)
+        frmColorPalette = frmColorPaletteForm
+        frmCurrentColorForm = frmCurrentColor
+        frmSuperSyringeForm = frmSuperSyringe
+        Zoom = 8
+        DisplayGrid = MainForm.ToolStripMenuItem_Grid.Checked
+        If intNewIconNo >= 0 Then
+            Me.Text = "無題 -（新規アイコン）-" & intNewIconNo
+        End If
+    End Sub
+
     Private Sub IconForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.MyPanel1.Init()
         Me.MyPanel2.Init()

@@ -148,7 +148,7 @@ Partial Public Class MainForm
         Me.ToolStripButton_Syringe.Checked = True
     End Sub
 
-    Private Sub MainForm_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub MainForm_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Try
             Dim fileList() As String
             ' One Try covers the whole loop, so an error on one file stops the files after it.
@@ -175,7 +175,7 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Private Sub MainForm_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub MainForm_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         'コントロール内にドラッグされたとき実行される
         'ドラッグされたデータ形式を調べ、ファイルのときはコピーとする
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
@@ -185,7 +185,7 @@ Partial Public Class MainForm
         End If
     End Sub
 
-    Private Sub OnFormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub OnFormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' The preview form may not exist, but the other forms are closed without a check and must
         ' already be created.
         If Not frmPreviewForm Is Nothing Then
@@ -199,7 +199,7 @@ Partial Public Class MainForm
         frmFont.Close()
     End Sub
 
-    Private Sub MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         ' Closing is refused until boEnd is True, so any code that really closes the window must
         ' set boEnd first.
@@ -210,9 +210,10 @@ Partial Public Class MainForm
     End Sub
 
 
-    Private Sub OnFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             'フォームの準備
+            frmCurrentColorForm = New CurrentColorForm(Me.Panel1)
             frmSuperSyringeForm.TopLevel = False
             frmSuperSyringeForm.Parent = Me.Panel1
             frmCurrentColorForm.TopLevel = False
@@ -300,6 +301,7 @@ Partial Public Class MainForm
             ' below.
             MessageBox.Show("起動処理で以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, False)
         End Try
+        boEnd = True
     End Sub
 
     Private Sub ToolStripMenuItem_New_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_New.Click

@@ -64,37 +64,37 @@ Partial Public Class MainForm
     '-------------------------------------------------------------------------------
 
     Private frmCurrentColorForm As CurrentColorForm
-    Private frmColorPaletteForm As ColorPaletteForm
-    Private frmSuperSyringeForm As SuperSyringeForm
+    Private frmColorPaletteForm As New ColorPaletteForm
+    Private frmSuperSyringeForm As New SuperSyringeForm
     Private frmPreviewForm As PreviewForm
-    Friend frmEnvironment As EnvironmentForm
+    Friend frmEnvironment As New EnvironmentForm
 
     '-------------------------------------------------------------------------------
     ' 標準パレット定義
     '-------------------------------------------------------------------------------
 
-    Friend colDefPalette2 As Collection
-    Friend colDefPalette16 As Collection
-    Friend colDefPalette256 As Collection
-    Friend colCulcPalette256 As Collection
+    Friend colDefPalette2 As New Collection
+    Friend colDefPalette16 As New Collection
+    Friend colDefPalette256 As New Collection
+    Friend colCulcPalette256 As New Collection
 
     '-------------------------------------------------------------------------------
     ' ペイントエリアグリッド線
     '-------------------------------------------------------------------------------
 
-    Friend bmpGrid As Bitmap()
+    Friend bmpGrid(9) As Bitmap
 
     '-------------------------------------------------------------------------------
     ' ペイントエリアハッチングパターン
     '-------------------------------------------------------------------------------
 
-    Friend bmpHatchBack As Bitmap()
+    Friend bmpHatchBack(9) As Bitmap
 
     '-------------------------------------------------------------------------------
     ' ペイントエリアカレントフォント格納
     '-------------------------------------------------------------------------------
 
-    Friend frmFont As FontDialog
+    Friend frmFont As New FontDialog
 
     '-------------------------------------------------------------------------------
     ' 新規アイコン番号採番用
@@ -107,7 +107,7 @@ Partial Public Class MainForm
     '- プレビューウィンドウ
     '-------------------------------------------------------------------------------
 
-    Friend rcPreview As System.Drawing.Rectangle '- プレビューエリア
+    Friend rcPreview As New System.Drawing.Rectangle(-1000, -1000, -1000, -1000) '- プレビューエリア
     Friend boPreviewVisible As Boolean '- プレビューウィンドウを表示
 
     Friend boEnd As Boolean
@@ -116,19 +116,19 @@ Partial Public Class MainForm
     ' ToolStripMenuItem のEnabledのプロパティ
     '-------------------------------------------------------------------------------
 
-    Private boToolStripMenuItemEnabled As Boolean
+    Private boToolStripMenuItemEnabled As Boolean = True
 
     '-------------------------------------------------------------------------------
     ' ContextMenuStrip1(ToolStripMenuItemと同期)
     '-------------------------------------------------------------------------------
 
-    Private boContextMenuStrip1Enabled As Boolean
+    Private boContextMenuStrip1Enabled As Boolean = True
 
     '-------------------------------------------------------------------------------
     ' ToolStripMenuItem_MultiIconのEnabledのプロパティ
     '-------------------------------------------------------------------------------
 
-    Private boToolStripMenuItem_MultiIconEnabled As Boolean
+    Private boToolStripMenuItem_MultiIconEnabled As Boolean = True
 
 #End Region
 
