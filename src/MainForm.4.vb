@@ -269,8 +269,8 @@ Partial Public Class MainForm
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem_File_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
-            Handles ToolStripMenuItem_File.MouseDown
+    Private Sub ToolStripMenuItem_File_MouseDown(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+            Handles ToolStripMenuItem_File.MouseDown, ToolStripMenuItem_File.MouseEnter
         ' While boToolStripMenuItemEnabled is False, every open and save item is disabled,
         ' whatever the clipboard or active window holds.
         If Not boToolStripMenuItemEnabled Then

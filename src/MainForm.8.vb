@@ -433,7 +433,7 @@ Partial Public Class MainForm
 	''' Item states are worked out each time the menu is pressed, because the clipboard contents and
 	''' the icon count can change at any time.
 	''' </summary>
-	Private Sub ToolStripMenuItem_MultiIcon_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ToolStripMenuItem_MultiIcon.MouseDown
+	Private Sub ToolStripMenuItem_MultiIcon_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_MultiIcon.MouseDown, ToolStripMenuItem_MultiIcon.MouseEnter
 		If Me.boToolStripMenuItem_MultiIconEnabled = False Then
 			ToolStripMenuItem_AddNewIcon.Enabled = False
 			Me.ToolStripMenuItem_AddNewIconFile.Enabled = False
@@ -477,6 +477,30 @@ Partial Public Class MainForm
 			Me.MyFlowLayoutPanel1.Visible = True
 		Else
 			Me.MyFlowLayoutPanel1.Visible = False
+		End If
+	End Sub
+
+	''' <summary>
+	''' Switches the actual-size preview on and off. Every icon window and the current-colour
+	''' window share the one preview window.
+	''' </summary>
+	Private Sub ToolStripMenuItem_Preview_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_Preview.Click
+		Me.ToolStripMenuItem_Preview.Checked = Not Me.ToolStripMenuItem_Preview.Checked
+		If Not Me.ToolStripMenuItem_Preview.Checked Then
+			If frmPreviewForm IsNot Nothing Then frmPreviewForm.Hide()
+		ElseIf Me.ActiveMdiChild IsNot Nothing Then
+			If frmPreviewForm Is Nothing OrElse frmPreviewForm.IsDisposed Then
+				frmPreviewForm = New PreviewForm
+			End If
+			For Each w_Form As IconForm In Me.MdiChildren
+				w_Form.frmPreviewForm = frmPreviewForm
+			Next
+			frmCurrentColorForm.frmPreviewForm = frmPreviewForm
+			frmPreviewForm.Init(Me.rcPreview)
+			With DirectCast(Me.ActiveMdiChild, IconForm)
+				frmPreviewForm.SetNewImage(CType(.Icons.Item(.strCurrentIcon), MyIcon).bmpBuffer)
+			End With
+			frmPreviewForm.Show()
 		End If
 	End Sub
 
