@@ -1,0 +1,131 @@
+Imports System.Reflection
+
+Public Class MainWindowTests
+
+    Private Shared Function Call_(ByVal name As String, ParamArray args() As Object) As Object
+        Return GetType(MainForm).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Ui.Main, args)
+    End Function
+
+    Private Shared Sub Raise(ByVal item As ToolStripItem, ByVal name As String)
+        GetType(ToolStripItem).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(item, New Object() {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>An .ico of 32-bit square images of the given sizes, each filled with one colour.</summary>
+    Friend Shared Function MakeIco(ByVal ParamArray sizes() As Integer) As String
+        Dim path As String = IO.Path.GetTempFileName() & ".ico"
+        Using bw As New BinaryWriter(File.Create(path))
+            bw.Write(0S) : bw.Write(1S) : bw.Write(CShort(sizes.Length))
+            Dim offset As Integer = 6 + 16 * sizes.Length
+            For Each s As Integer In sizes
+                Dim size As Integer = 40 + s * s * 4 + s * ((s + 31) \ 32) * 4
+                bw.Write(CByte(s)) : bw.Write(CByte(s)) : bw.Write(0S) : bw.Write(1S) : bw.Write(32S) : bw.Write(size) : bw.Write(offset)
+                offset += size
+            Next
+            For Each s As Integer In sizes
+                bw.Write(40) : bw.Write(s) : bw.Write(s * 2) : bw.Write(1S) : bw.Write(32S)
+                bw.Write(0) : bw.Write(s * s * 4) : bw.Write(0) : bw.Write(0) : bw.Write(0) : bw.Write(0)
+                For i As Integer = 1 To s * s
+                    bw.Write(&HFF2040C0)
+                Next
+                bw.Write(New Byte(s * ((s + 31) \ 32) * 4 - 1) {})
+            Next
+        End Using
+        Return path
+    End Function
+
+    Friend Shared Function OpenIco(ByVal path As String) As IconForm
+        Call_("IconOpen", path, Nothing)
+        Return DirectCast(Ui.Main.ActiveMdiChild, IconForm)
+    End Function
+
+    Friend Shared Sub CloseAll()
+        Ui.Main.boEnd = True
+        For Each f As IconForm In Ui.Main.MdiChildren
+            f.Text = ""
+            f.boChanged = False
+            f.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SettingsRoundTripIncludingPngIcon()
+        Ui.Run(Sub()
+                   Dim env As EnvironmentForm = Ui.Main.frmEnvironment
+                   Dim before As CheckState = Global.MiroTo.My.MySettings.Default.PNGIcon
+                   Try
+                       env.ckbPng.Checked = True
+                       env.txtP16.Text = "3"
+                       GetType(EnvironmentForm).GetMethod("cmdChange_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(env, New Object() {Nothing, EventArgs.Empty})
+                       env.PNGIcon = False
+                       env.WKColorNo16 = 0
+                       Call_("LoadFromIniFile")
+                       Assert.True(env.PNGIcon)
+                       Assert.Equal(3, env.WKColorNo16)
+                   Finally
+                       env.ckbPng.Checked = (before = CheckState.Checked)
+                       env.txtP16.Text = "2"
+                       GetType(EnvironmentForm).GetMethod("cmdChange_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(env, New Object() {Nothing, EventArgs.Empty})
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultPaletteFilesLoad()
+        Ui.Run(Sub()
+                   Dim env As EnvironmentForm = Ui.Main.frmEnvironment
+                   env.DefPalette2 = "DefaultPalette2.plt" : env.DefPalette16 = "DefaultPalette16.plt" : env.DefPalette256 = "DefaultPalette256.plt"
+                   Call_("LoadFromPalette", 2) : Call_("LoadFromPalette", 16) : Call_("LoadFromPalette", 256)
+                   Assert.Equal(2, Ui.Main.colDefPalette2.Count)
+                   Assert.Equal(Color.White.ToArgb, CType(Ui.Main.colDefPalette2("1"), Color).ToArgb)
+                   Assert.Equal(16, Ui.Main.colDefPalette16.Count)
+                   Assert.Equal(256, Ui.Main.colDefPalette256.Count)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FileAndMultiIconMenusFollowTheOpenWindow()
+        Ui.Run(Sub()
+                   Dim m As MainForm = Ui.Main
+                   CloseAll()
+                   Raise(m.ToolStripMenuItem_File, "OnMouseEnter")
+                   Assert.True(m.ToolStripMenuItem_New.Enabled)
+                   Assert.False(m.ToolStripMenuItem_Save.Enabled)
+                   Assert.False(m.ToolStripMenuItem_SavePalette.Enabled)
+                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Assert.False(m.ToolStripMenuItem_AddNewIcon.Enabled)
+
+                   OpenIco(MakeIco(16))
+                   Raise(m.ToolStripMenuItem_File, "OnMouseEnter")
+                   Assert.True(m.ToolStripMenuItem_Save.Enabled)
+                   Assert.True(m.ToolStripMenuItem_SaveAsImage.Enabled)
+                   Assert.False(m.ToolStripMenuItem_SavePalette.Enabled)
+                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Assert.True(m.ToolStripMenuItem_AddNewIcon.Enabled)
+                   Assert.False(m.ToolStripMenuItem_DeleteIcon.Enabled)
+                   CloseAll()
+
+                   OpenIco(MakeIco(32, 16))
+                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Assert.True(m.ToolStripMenuItem_DeleteIcon.Enabled)
+                   CloseAll()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PreviewSwitchesOnWithTheCurrentImageAndOff()
+        Ui.Run(Sub()
+                   Dim m As MainForm = Ui.Main
+                   CloseAll()
+                   Dim f As IconForm = OpenIco(MakeIco(32, 16))
+                   If m.ToolStripMenuItem_Preview.Checked Then m.ToolStripMenuItem_Preview.PerformClick()
+                   Assert.False(f.frmPreviewForm IsNot Nothing AndAlso f.frmPreviewForm.Visible)
+                   m.ToolStripMenuItem_Preview.PerformClick()
+                   Assert.True(m.ToolStripMenuItem_Preview.Checked)
+                   Assert.True(f.frmPreviewForm.Visible)
+                   Assert.Equal(32, f.frmPreviewForm.MyPictureboxP1.Image.Width)
+                   m.ToolStripMenuItem_Preview.PerformClick()
+                   Assert.False(f.frmPreviewForm.Visible)
+                   CloseAll()
+               End Sub)
+    End Sub
+End Class
