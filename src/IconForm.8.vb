@@ -99,7 +99,7 @@ Partial Friend Class IconForm
                 .PngCompressed = True
 
                 ReDim baImage(iri.size - 1)
-                Call System.Runtime.InteropServices.Marshal.Copy(New System.IntPtr(hinst.ToInt32 + intPinPoint), baImage, 0, iri.size)
+                Call System.Runtime.InteropServices.Marshal.Copy(New System.IntPtr(hinst.ToInt64 + intPinPoint), baImage, 0, iri.size)
                 m = New System.IO.MemoryStream(baImage)
                 m.Flush()
                 bmpPng = New Bitmap(m, True)

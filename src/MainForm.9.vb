@@ -318,7 +318,7 @@ Partial Public Class MainForm
             Dim copiedSize As Integer = 0
             ' Images are packed back to back in entry order. The loop below walks the same sizes,
             ' so size() and inf() must stay aligned by index.
-            ptr = New IntPtr(hGlobal.ToInt32)
+            ptr = New IntPtr(hGlobal.ToInt64)
             While (cnt <= head.num - 1)
                 ' Each entry's ID names an RT_ICON (type 3) resource in hFile. The "#" prefix is
                 ' the string form of an integer ID.
@@ -358,19 +358,19 @@ Partial Public Class MainForm
                 memcpy(ptr, hdata, size(cnt))
 
                 ' 位置を移動
-                ptr = New IntPtr(ptr.ToInt32 + size(cnt))
+                ptr = New IntPtr(ptr.ToInt64 + size(cnt))
                 cnt = cnt + 1
             End While
 
             'アイコン生成
-            ptr = New IntPtr(hGlobal.ToInt32)
+            ptr = New IntPtr(hGlobal.ToInt64)
             starticon = 0
             For cnt = 0 To head.num - 1
                 ' Each call receives the start of its own image, reached by adding the actual
                 ' sizes of the earlier images.
                 icon.CreateIconfromPtr(icon, ptr, starticon, inf(cnt))
 
-                ptr = New IntPtr(ptr.ToInt32 + size(cnt))
+                ptr = New IntPtr(ptr.ToInt64 + size(cnt))
             Next cnt
 
             Marshal.FreeHGlobal(hGlobal)
@@ -435,8 +435,9 @@ Partial Public Class MainForm
 
             ' 初期アイコン設定（1番目の大きさ）
             icon.strCurrentIcon = CType(icon.Icons.Item(1), MyIcon).IconFormatText
+            icon.IconFormatTextSelect(icon.strCurrentIcon, True)
             ' バックグラウンド編集中の画像の書き換え
-            icon.bmpBuffer.Dispose()
+            If icon.bmpBuffer Is Nothing = False Then icon.bmpBuffer.Dispose()
             ' From here the first entry of Icons becomes current. The alpha, palette and preview
             ' choices above used strCurrentIcon as it was before this point. The working buffer is
             ' a copy, so edits don't change the stored image.
@@ -498,6 +499,30 @@ Partial Public Class MainForm
 #End Region
 
 #Region "リソースから取得"
+    '-------アイコンの抽出(.EXE .DLL)
+    Private Sub ToolStripMenuItem_OpenExe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_OpenExe.Click
+        Dim hModule As Integer
+        Try
+            OpenFileDialog1.Filter = "実行ファイル・DLL（*.exe;*.dll）|*.exe;*.dll"
+            If OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                boEnd = False
+                Me.Cursor = Cursors.WaitCursor
+                ' データファイルとしてロード (LOAD_LIBRARY_AS_DATAFILE)
+                hModule = LoadLibraryEx(OpenFileDialog1.FileName, 0, 2)
+                ' The delegate is held in proc until EnumResourceNames returns. Each RT_GROUP_ICON (14)
+                ' opens its own window.
+                Dim proc As New EnumResNameProc(AddressOf EnumResNameProc1)
+                If hModule <> 0 Then EnumResourceNames(New IntPtr(hModule), New IntPtr(14), proc, IntPtr.Zero)
+            End If
+        Catch ex As Exception
+            MessageBox.Show("アイコンの抽出で以下のエラーが発生しました。" & Chr(13) & Chr(10) & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            If hModule <> 0 Then FreeLibrary(hModule)
+            boEnd = True
+            Me.Cursor = Cursors.Default
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Resource-enumeration callback for RT_GROUP_ICON (type 14). lpszName is either an integer ID
     ''' or a pointer to a name, so the "#" form is tried first and the string form second. Returning
