@@ -230,7 +230,7 @@ Friend Class ColorPaletteArray
 
         For pnlno = 0 To pltno
             ' Swatch 17 lands at X = 1*13+8 = 21 and Y = 1*13+8 = 21.
-            locationarray_(pnlno).X = pnlno Mod 16 * 13 + 8
+            locationarray_(pnlno).X = (pnlno Mod 16) * 13 + 8
             ' For non-negative indexes, Int of the division equals integer division by 16.
             locationarray_(pnlno).Y = Int(pnlno / 16) * 13 + 8
             ' Only Width and Height are read from SizeArray. Positions come from LocationArray.
@@ -247,7 +247,7 @@ Friend Class ColorPaletteArray
         Dim ev As PaintEventArgs
         ' This is the swatch position minus 2, matching the rectangle SelectPalette invalidates.
         ' Swatch 17 gives 19.
-        Dim px As Integer = selectpaletteno_ Mod 16 * 13 + 6
+        Dim px As Integer = (selectpaletteno_ Mod 16) * 13 + 6
         Dim py As Integer = selectpaletteno_ \ 16 * 13 + 6
 
         stdrect = New Rectangle(px, py, 13, 13)
@@ -314,7 +314,7 @@ Friend Class ColorPaletteArray
                 e.Graphics.Clear(Me.BackColor)
 
                 '--- 選択パレットの表示 ----------------------------------------------
-                stdrect = New Rectangle(SelectPaletteNo Mod 16 * 13 + 8, _
+                stdrect = New Rectangle((SelectPaletteNo Mod 16) * 13 + 8, _
                                         Int(SelectPaletteNo / 16) * 13 + 8, _
                                         11, 11)
                 Dim pn As New Pen(SelectLineColor, SelectLineWidth)
