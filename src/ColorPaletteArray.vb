@@ -270,8 +270,11 @@ Friend Class ColorPaletteArray
             e.Graphics.Clear(Me.BackColor)
         Else
             ' The partial branches assume the clip rectangle starts 2 pixels above and left of the
-            ' swatch, as SelectPalette sets it. Adding 2 gives the swatch origin.
-            If CancelSelection Then
+            ' swatch, as SelectPalette sets it. Adding 2 gives the swatch origin. A wider clip (an
+            ' expose joined to it, as under Mono) has had its background painted over, so it gets
+            ' the full redraw.
+            Dim boOneSwatch As Boolean = e.ClipRectangle.Width <= SizeArray(0).Width + 5 AndAlso e.ClipRectangle.Height <= SizeArray(0).Height + 5
+            If CancelSelection AndAlso boOneSwatch Then
                 stdrect = New Rectangle( _
                             e.ClipRectangle.X + 2, _
                             e.ClipRectangle.Y + 2, _
@@ -290,7 +293,7 @@ Friend Class ColorPaletteArray
                 End If
                 e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(reserved, BackColorArray(PrevPaletteNo).Red, BackColorArray(PrevPaletteNo).Green, BackColorArray(PrevPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
                 e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 0, 0, 0)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
-            ElseIf SelectChange Then
+            ElseIf SelectChange AndAlso boOneSwatch Then
                 stdrect = New Rectangle( _
                             e.ClipRectangle.X + 2, _
                             e.ClipRectangle.Y + 2, _
