@@ -178,5 +178,7 @@ Public Class ColorPaletteForm
         Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
         Dim rsrc As New Resources.ResourceManager(asm.GetName.Name & ".Resources", asm)
         MyPicturebox1.BackgroundImage = New Bitmap(CType(rsrc.GetObject("Color"), Image))
+        ' Font scaling can make the box larger than the chart; GetPixel fails outside it.
+        MyPicturebox1.ClientSize = MyPicturebox1.BackgroundImage.Size
     End Sub
 End Class

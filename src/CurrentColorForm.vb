@@ -1320,9 +1320,9 @@ Public Class CurrentColorForm
     ''' visible.
     ''' </summary>
     Private Sub pbCurrentColor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pbCurrentColor.Click
-        ' 11 and 97 place the 56-pixel frame 4 pixels above and to the left of a 48-pixel box: the
-        ' swatch at top 15 or the transparent box at top 101.
-        Me.pbSelected.Top = 11
+        ' The frame is centred on the box, 4 pixels around it at the designer's scale. The boxes'
+        ' tops are read because font scaling moves them at run time.
+        Me.pbSelected.Top = Me.pbCurrentColor.Top - (Me.pbSelected.Height - Me.pbCurrentColor.Height) \ 2
         Me.ChkTransparent.Checked = False
         If MainForm.ActiveMdiChild IsNot Nothing Then
             Dim i As New IconForm
@@ -1339,7 +1339,7 @@ Public Class CurrentColorForm
     ''' Selects the transparent slot; ChkTransparent, though hidden, carries that state.
     ''' </summary>
     Private Sub pbTransparent_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pbTransparent.Click
-        Me.pbSelected.Top = 97
+        Me.pbSelected.Top = Me.pbTransparent.Top - (Me.pbSelected.Height - Me.pbTransparent.Height) \ 2
         Me.ChkTransparent.Checked = True
         If MainForm.ActiveMdiChild IsNot Nothing Then
             Dim i As New IconForm
@@ -1460,11 +1460,11 @@ Public Class CurrentColorForm
     ''' add the repaint.
     ''' </summary>
     Public Sub selectTransparent()
-        Me.pbSelected.Top = 97
+        Me.pbSelected.Top = Me.pbTransparent.Top - (Me.pbSelected.Height - Me.pbTransparent.Height) \ 2
         Me.ChkTransparent.Checked = True
     End Sub
     Public Sub selectCurrentColor()
-        Me.pbSelected.Top = 11
+        Me.pbSelected.Top = Me.pbCurrentColor.Top - (Me.pbSelected.Height - Me.pbCurrentColor.Height) \ 2
         Me.ChkTransparent.Checked = False
     End Sub
 
