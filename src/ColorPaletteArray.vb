@@ -230,7 +230,7 @@ Friend Class ColorPaletteArray
 
         For pnlno = 0 To pltno
             ' Swatch 17 lands at X = 1*13+8 = 21 and Y = 1*13+8 = 21.
-            locationarray_(pnlno).X = pnlno Mod 16 * 13 + 8
+            locationarray_(pnlno).X = (pnlno Mod 16) * 13 + 8
             ' For non-negative indexes, Int of the division equals integer division by 16.
             locationarray_(pnlno).Y = Int(pnlno / 16) * 13 + 8
             ' Only Width and Height are read from SizeArray. Positions come from LocationArray.
@@ -247,7 +247,7 @@ Friend Class ColorPaletteArray
         Dim ev As PaintEventArgs
         ' This is the swatch position minus 2, matching the rectangle SelectPalette invalidates.
         ' Swatch 17 gives 19.
-        Dim px As Integer = selectpaletteno_ Mod 16 * 13 + 6
+        Dim px As Integer = (selectpaletteno_ Mod 16) * 13 + 6
         Dim py As Integer = selectpaletteno_ \ 16 * 13 + 6
 
         stdrect = New Rectangle(px, py, 13, 13)
@@ -270,8 +270,11 @@ Friend Class ColorPaletteArray
             e.Graphics.Clear(Me.BackColor)
         Else
             ' The partial branches assume the clip rectangle starts 2 pixels above and left of the
-            ' swatch, as SelectPalette sets it. Adding 2 gives the swatch origin.
-            If CancelSelection Then
+            ' swatch, as SelectPalette sets it. Adding 2 gives the swatch origin. A wider clip (an
+            ' expose joined to it, as under Mono) has had its background painted over, so it gets
+            ' the full redraw.
+            Dim boOneSwatch As Boolean = e.ClipRectangle.Width <= SizeArray(0).Width + 5 AndAlso e.ClipRectangle.Height <= SizeArray(0).Height + 5
+            If CancelSelection AndAlso boOneSwatch Then
                 stdrect = New Rectangle( _
                             e.ClipRectangle.X + 2, _
                             e.ClipRectangle.Y + 2, _
@@ -290,7 +293,7 @@ Friend Class ColorPaletteArray
                 End If
                 e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(reserved, BackColorArray(PrevPaletteNo).Red, BackColorArray(PrevPaletteNo).Green, BackColorArray(PrevPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
                 e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 0, 0, 0)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
-            ElseIf SelectChange Then
+            ElseIf SelectChange AndAlso boOneSwatch Then
                 stdrect = New Rectangle( _
                             e.ClipRectangle.X + 2, _
                             e.ClipRectangle.Y + 2, _
@@ -314,7 +317,7 @@ Friend Class ColorPaletteArray
                 e.Graphics.Clear(Me.BackColor)
 
                 '--- 選択パレットの表示 ----------------------------------------------
-                stdrect = New Rectangle(SelectPaletteNo Mod 16 * 13 + 8, _
+                stdrect = New Rectangle((SelectPaletteNo Mod 16) * 13 + 8, _
                                         Int(SelectPaletteNo / 16) * 13 + 8, _
                                         11, 11)
                 Dim pn As New Pen(SelectLineColor, SelectLineWidth)
