@@ -212,7 +212,6 @@ Public Class FontDialog
             font_.Dispose()
             font_ = New Font(cmbFontName.Text, CInt(cmbFontSize.Text), fntStyle_)
             lblSample.Font = tmpFont
-            tmpFont.Dispose()
         End If
     End Sub
     Private Sub cmbFontName_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbFontName.SelectedIndexChanged
