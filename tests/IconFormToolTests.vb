@@ -1,0 +1,168 @@
+Imports System.Reflection
+
+''' <summary>
+''' The drawing tools of the icon window, driven as the user does: a tool button of the main
+''' window, then mouse events on the canvas of a 16x16 16-colour icon made by File > New (all
+''' transparent at first), drawing with palette index 9.
+''' </summary>
+Public Class IconFormToolTests
+
+    Private Shared Function NewIcon() As IconForm
+        Answer(Of NewFile)(Sub(d)
+                               d.rd16.Checked = True
+                               d.rdSize16.Checked = True
+                               d.btnOK.PerformClick()
+                           End Sub)
+        Ui.Main.IconNew(Nothing)
+        Application.DoEvents()
+        Dim frm As IconForm = DirectCast(Ui.Main.ActiveMdiChild, IconForm)
+        frm.CurrentColorNo = 9
+        frm.CurrentColor = Color.Red
+        Return frm
+    End Function
+
+    ' Answers the next modal dialog of type T from a timer of the UI thread.
+    Private Shared Sub Answer(Of T As Form)(ByVal act As Action(Of T))
+        Dim tm As New Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                Dim d As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                If d Is Nothing OrElse Not d.Visible Then Exit Sub
+                                tm.Stop()
+                                tm.Dispose()
+                                act(d)
+                            End Sub
+        tm.Start()
+    End Sub
+
+    ' A tool window of the main window (its fields are private).
+    Private Shared Function Shown(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().First()
+    End Function
+
+    Private Shared Sub CloseIcon(ByVal frm As IconForm)
+        Shown(Of CurrentColorForm)().selectCurrentColor()
+        Ui.Main.boEnd = True
+        frm.Text = ""
+        frm.boChanged = False
+        frm.Close()
+    End Sub
+
+    ' Raises OnMouseDown/OnMouseMove/OnMouseUp/OnDoubleClick of a panel of the window at the
+    ' centre of icon pixel (x, y).
+    Private Shared Sub Mouse(ByVal frm As IconForm, ByVal panel As Control, ByVal name As String, ByVal x As Integer, ByVal y As Integer)
+        Dim pt As Point = frm.MyPanel1.PointToClient(panel.PointToScreen(Point.Empty))
+        Dim args As Object = New MouseEventArgs(MouseButtons.Left, 1, x * frm.Zoom + frm.Zoom \ 2 - frm.HScrollBar1.Value - pt.X, y * frm.Zoom + frm.Zoom \ 2 - frm.VScrollBar1.Value - pt.Y, 0)
+        If name = "OnDoubleClick" Then args = EventArgs.Empty
+        GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(panel, {args})
+    End Sub
+
+    Private Shared Sub Stroke(ByVal frm As IconForm, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        Mouse(frm, frm.MyPanel1, "OnMouseDown", x1, y1)
+        Mouse(frm, frm.MyPanel1, "OnMouseMove", x2, y2)
+        Mouse(frm, frm.MyPanel1, "OnMouseUp", x2, y2)
+    End Sub
+
+    ' The pixels of the current icon, a line a row: 't' transparent (index 0, mask 1), '#' index 9
+    ' opaque, '?' anything else. Data rows are stored bottom-up.
+    Private Shared Function Map(ByVal frm As IconForm) As String
+        Dim ico As MyIcon = DirectCast(frm.Icons(frm.strCurrentIcon), MyIcon)
+        Dim w As Integer = ico.BIWidth, h As Integer = ico.BIHeight \ 2
+        Dim s As String = ""
+        For y As Integer = 0 To h - 1
+            For x As Integer = 0 To w - 1
+                Dim p As String = ico.getIconColor((h - 1 - y) * w + x) & "/" & ico.getMaskData((h - 1 - y) * w + x)
+                s &= If(p = "9/0", "#", If(p = "0/1", "t", "?"))
+            Next
+            s &= vbLf
+        Next
+        Return s
+    End Function
+
+    ' A 16x16 map from the rows given (from row 0), the rest transparent.
+    Private Shared Function Rows(ByVal ParamArray r() As String) As String
+        Return String.Join("", Enumerable.Range(0, 16).Select(Function(y) If(y < r.Length, r(y), New String("t"c, 16)) & vbLf))
+    End Function
+
+    ' Draws on a new icon (after setup, if any) with the tool of the button, compares the map, then
+    ' Undo gives the map before back and Redo the drawing.
+    Private Shared Sub DrawUndoRedo(ByVal button As ToolStripButton, ByVal setup As Action(Of IconForm), ByVal draw As Action(Of IconForm), ByVal expected As String)
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       If setup IsNot Nothing Then setup(frm)
+                       Dim before As String = Map(frm)
+                       button.PerformClick()
+                       draw(frm)
+                       Assert.Equal(expected, Map(frm))
+                       Assert.Equal(1, Ui.Main.CmdPaintTool)
+                       Ui.Main.ToolStripButton_Undo.PerformClick()
+                       Assert.Equal(before, Map(frm))
+                       Ui.Main.ToolStripButton_Redo.PerformClick()
+                       Assert.Equal(expected, Map(frm))
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
+
+    ' A vertical line at x = 4, drawn with the dot tool.
+    Private Shared Sub Bar(ByVal frm As IconForm)
+        Ui.Main.ToolStripButton_Dot.PerformClick()
+        Stroke(frm, 4, 0, 4, 15)
+    End Sub
+
+    <Fact>
+    Public Sub DotDrawsAndJoinsAJumpWithALine()
+        DrawUndoRedo(Ui.Main.ToolStripButton_Dot, Nothing,
+                     Sub(frm)
+                         Stroke(frm, 3, 4, 9, 7)
+                         Assert.Equal(255, frm.bmpBuffer.GetPixel(9, 7).A)
+                         Assert.Equal(0, frm.bmpBuffer.GetPixel(9, 8).A)
+                     End Sub,
+                     Rows("tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "ttt##ttttttttttt", "ttttt##ttttttttt", "ttttttt##ttttttt", "ttttttttt#tttttt"))
+    End Sub
+
+    <Fact>
+    Public Sub DotInTransparentModeErases()
+        DrawUndoRedo(Ui.Main.ToolStripButton_Dot, AddressOf Bar,
+                     Sub(frm)
+                         Shown(Of CurrentColorForm)().selectTransparent()
+                         Stroke(frm, 4, 2, 4, 13)
+                     End Sub,
+                     Rows("tttt#ttttttttttt", "tttt#ttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttttttt", "tttt#ttttttttttt", "tttt#ttttttttttt"))
+    End Sub
+
+    <Fact>
+    Public Sub FillStopsAtTheLine()
+        DrawUndoRedo(Ui.Main.ToolStripButton_Fill, AddressOf Bar,
+                     Sub(frm) Stroke(frm, 1, 8, 1, 8),
+                     String.Concat(Enumerable.Repeat("#####ttttttttttt" & vbLf, 16)))
+    End Sub
+
+    <Fact>
+    Public Sub LineSquareAndCircleToolsDrawFromTheFirstToTheSecondPoint()
+        DrawUndoRedo(Ui.Main.ToolStripButton_Line, Nothing, Sub(frm) Stroke(frm, 9, 7, 3, 4),
+                     Rows("tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "ttt#tttttttttttt", "tttt##tttttttttt", "tttttt##tttttttt", "tttttttt##tttttt"))
+        DrawUndoRedo(Ui.Main.ToolStripButton_Square, Nothing, Sub(frm) Stroke(frm, 3, 4, 9, 7),
+                     Rows("tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "ttt#######tttttt", "ttt#ttttt#tttttt", "ttt#ttttt#tttttt", "ttt#######tttttt"))
+        ' A second point outside the icon is kept at its edge.
+        DrawUndoRedo(Ui.Main.ToolStripButton_SquareFill, Nothing, Sub(frm) Stroke(frm, 12, 13, 20, 20),
+                     Rows("tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt", "tttttttttttttttt",
+                          "tttttttttttttttt", "tttttttttttt####", "tttttttttttt####", "tttttttttttt####"))
+        ' The first point is the centre; the part left of the icon is cut off.
+        DrawUndoRedo(Ui.Main.ToolStripButton_Circle, Nothing, Sub(frm) Stroke(frm, 3, 4, 9, 7),
+                     Rows("tttttttttttttttt", "#######ttttttttt", "ttttttt##ttttttt", "ttttttttt#tttttt",
+                          "ttttttttt#tttttt", "ttttttttt#tttttt", "ttttttt##ttttttt", "#######ttttttttt"))
+        DrawUndoRedo(Ui.Main.ToolStripButton_CircleFill, Nothing, Sub(frm) Stroke(frm, 3, 4, 9, 7),
+                     Rows("tttttttttttttttt", "#######ttttttttt", "#########ttttttt", "##########tttttt",
+                          "##########tttttt", "##########tttttt", "#########ttttttt", "#######ttttttttt"))
+    End Sub
+End Class
