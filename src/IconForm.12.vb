@@ -64,20 +64,23 @@ Partial Friend Class IconForm
                 .frmFont.Init(CurrentColor)
                 If .frmFont.ShowDialog() <> DialogResult.OK Then Exit Sub
 
-                ' One bit per pixel, so each text pixel is either the colour or (0,0,0,0), as the
-                ' region and the clip of bmpFontMaster and the colour swap of bmpFont expect.
+                ' The text as a path filled without smoothing (not every GDI+ keeps the text
+                ' rendering hint), so each pixel is either the colour or (0,0,0,0), as the region and
+                ' clip of bmpFontMaster and the colour swap of bmpFont expect.
                 Dim gText As Graphics = Graphics.FromImage(bmpBuffer)
-                Dim szText As Size = Size.Ceiling(gText.MeasureString(.frmFont.propText, .frmFont.propFont))
+                gpathFont = New Drawing2D.GraphicsPath
+                gpathFont.AddString(.frmFont.propText, .frmFont.propFont.FontFamily, .frmFont.propFontStyle, .frmFont.propFont.SizeInPoints * gText.DpiY / 72, Point.Empty, StringFormat.GenericDefault)
                 gText.Dispose()
+                Dim rctText As Rectangle = Rectangle.Ceiling(gpathFont.GetBounds())
                 If bmpFont IsNot Nothing Then bmpFont.Dispose()
                 If bmpFontMaster IsNot Nothing Then bmpFontMaster.Dispose()
-                bmpFont = New Bitmap(szText.Width, szText.Height, PixelFormat.Format32bppArgb)
-                bmpFontMaster = New Bitmap(szText.Width, szText.Height, PixelFormat.Format32bppArgb)
+                bmpFont = New Bitmap(rctText.Right, rctText.Bottom, PixelFormat.Format32bppArgb)
+                bmpFontMaster = New Bitmap(rctText.Right, rctText.Bottom, PixelFormat.Format32bppArgb)
                 For Each bmpText As Bitmap In New Bitmap() {bmpFont, bmpFontMaster}
                     gText = Graphics.FromImage(bmpText)
-                    gText.TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixelGridFit
                     Dim brText As New SolidBrush(If(bmpText Is bmpFont, CurrentColor, Color.Black))
-                    gText.DrawString(.frmFont.propText, .frmFont.propFont, brText, 0, 0)
+                    gText.SmoothingMode = Drawing2D.SmoothingMode.None
+                    gText.FillPath(brText, gpathFont)
                     brText.Dispose()
                     gText.Dispose()
                 Next

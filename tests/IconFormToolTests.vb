@@ -165,4 +165,118 @@ Public Class IconFormToolTests
                      Rows("tttttttttttttttt", "#######ttttttttt", "#########ttttttt", "##########tttttt",
                           "##########tttttt", "##########tttttt", "#########ttttttt", "#######ttttttttt"))
     End Sub
+
+    <Fact>
+    Public Sub SyringePicksThePaletteColourOrTransparentWithoutAnUndoStep()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Bar(frm)
+                       Dim steps As Integer = DirectCast(frm.colRedoUndo(frm.strCurrentIcon), RedoUndo).UndoStatus()
+                       Dim ico As MyIcon = DirectCast(frm.Icons(frm.strCurrentIcon), MyIcon)
+                       Dim ccf As CurrentColorForm = Shown(Of CurrentColorForm)()
+                       frm.CurrentColorNo = 3
+                       Ui.Main.ToolStripButton_Syringe.PerformClick()
+                       Stroke(frm, 4, 5, 4, 5)
+                       Assert.Equal(9, frm.CurrentColorNo)
+                       Assert.Equal(Color.FromArgb(255, ico.getPaletteRed(9), ico.getPaletteGreen(9), ico.getPaletteBlue(9)).ToArgb(), ccf.CurrentColor.ToArgb())
+                       Assert.False(ccf.ChkTransparent.Checked)
+                       Stroke(frm, 0, 5, 0, 5)
+                       Assert.True(ccf.ChkTransparent.Checked)
+                       Assert.Equal(steps, DirectCast(frm.colRedoUndo(frm.strCurrentIcon), RedoUndo).UndoStatus())
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SuperSyringeStoresAnOpaqueColourInTheSelectedSlot()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Bar(frm)
+                       Dim ico As MyIcon = DirectCast(frm.Icons(frm.strCurrentIcon), MyIcon)
+                       Dim ss As SuperSyringeForm = Shown(Of SuperSyringeForm)()
+                       Ui.Main.ToolStripButton_SuperSyringe.PerformClick()
+                       ss.SetColor(Color.Black)
+                       Stroke(frm, 0, 5, 0, 5)
+                       Assert.Equal(Color.Black.ToArgb(), ss.Syringe(ss.SelectedSyringeNo).BackColor.ToArgb())
+                       Stroke(frm, 4, 5, 4, 5)
+                       Assert.Equal(Color.FromArgb(255, ico.getPaletteRed(9), ico.getPaletteGreen(9), ico.getPaletteBlue(9)).ToArgb(), ss.Syringe(ss.SelectedSyringeNo).BackColor.ToArgb())
+                       Assert.Equal(Rows("tttt#ttttttttttt"), Map(frm).Substring(0, 17) & Rows().Substring(17))
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextIsPlacedDraggedAndStampedByDoubleClick()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Ui.Main.ToolStripButton_Text.PerformClick()
+                       Answer(Of FontDialog)(Sub(d)
+                                                 d.txtFontText.Text = "I"
+                                                 d.OK_Button.PerformClick()
+                                             End Sub)
+                       Stroke(frm, 1, 0, 1, 0)
+                       Assert.True(frm.MyPanel2.Visible)
+                       Assert.False(frm.cmbFormat.Enabled)
+                       Assert.Equal(Rows(), Map(frm))
+                       ' One colour, no smoothing; dragged by (2, 3) it lands at (3, 3).
+                       Dim expected() As Char = Rows().ToCharArray()
+                       For x As Integer = 0 To frm.bmpFont.Width - 1
+                           For y As Integer = 0 To frm.bmpFont.Height - 1
+                               Dim c As Integer = frm.bmpFont.GetPixel(x, y).ToArgb()
+                               Assert.True(c = Color.Red.ToArgb() OrElse c = 0, Hex(c))
+                               If c <> 0 AndAlso x + 3 < 16 AndAlso y + 3 < 16 Then expected((y + 3) * 17 + x + 3) = "#"c
+                           Next
+                       Next
+                       Assert.Contains("#", New String(expected))
+                       Mouse(frm, frm.MyPanel2, "OnMouseDown", 2, 1)
+                       Mouse(frm, frm.MyPanel2, "OnMouseMove", 4, 4)
+                       Mouse(frm, frm.MyPanel2, "OnMouseUp", 4, 4)
+                       Mouse(frm, frm.MyPanel2, "OnDoubleClick", 4, 4)
+                       Assert.False(frm.MyPanel2.Visible)
+                       Assert.True(frm.cmbFormat.Enabled)
+                       Assert.Equal(New String(expected), Map(frm))
+                       Ui.Main.ToolStripButton_Undo.PerformClick()
+                       Assert.Equal(Rows(), Map(frm))
+                       Ui.Main.ToolStripButton_Redo.PerformClick()
+                       Assert.Equal(New String(expected), Map(frm))
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DotHitsTheRightPixelOfAnAddedFormatZoomedAndScrolled()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Answer(Of NewFile)(Sub(d)
+                                              d.rd16.Checked = True
+                                              d.rdSize32.Checked = True
+                                              d.btnOK.PerformClick()
+                                          End Sub)
+                       Ui.Main.IconNew(frm)
+                       frm.CurrentColorNo = 9
+                       frm.ToolStripButton_cmbZoom.SelectedIndex = 9
+                       frm.Size = New Size(250, 250)
+                       Application.DoEvents()
+                       frm.HScrollBar1.Value = 95
+                       frm.VScrollBar1.Value = 130
+                       Ui.Main.ToolStripButton_Dot.PerformClick()
+                       Stroke(frm, 20, 25, 20, 25)
+                       Dim expected() As Char = String.Concat(Enumerable.Repeat(New String("t"c, 32) & vbLf, 32)).ToCharArray()
+                       expected(25 * 33 + 20) = "#"c
+                       Assert.Equal(New String(expected), Map(frm))
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
 End Class
