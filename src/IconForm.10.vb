@@ -555,7 +555,7 @@ Partial Friend Class IconForm
                 intDestStartY = 0
                 intSrcStartY = CInt((0 - (MyPanel2.Top + VScrollBar1.Value)) / Zoom)
                 intDestEndY = CInt((MyPanel2.Height / Zoom) - 1 - intSrcStartY)
-                If intDestEndY > MyIcon.BIHeight / 2 Then
+                If intDestEndY > MyIcon.BIHeight / 2 - 1 Then
                     intDestEndY = CType((MyIcon.BIHeight / 2) - 1, Int32)
                     intSrcEndY = CType((MyIcon.BIHeight / 2) - 1 + intSrcStartY, Int32)
                 Else
@@ -565,7 +565,7 @@ Partial Friend Class IconForm
                 intDestStartY = CInt((MyPanel2.Top + VScrollBar1.Value) / Zoom)
                 intSrcStartY = 0
                 intDestEndY = CInt(intDestStartY + (MyPanel2.Height / Zoom) - 1)
-                If intDestEndY > MyIcon.BIHeight / 2 Then
+                If intDestEndY > MyIcon.BIHeight / 2 - 1 Then
                     intDestEndY = CType((MyIcon.BIHeight / 2) - 1, Int32)
                     intSrcEndY = intDestEndY - intDestStartY
                 Else

@@ -218,27 +218,29 @@ Public Class IconFormToolTests
                    Try
                        Ui.Main.ToolStripButton_Text.PerformClick()
                        Answer(Of FontDialog)(Sub(d)
-                                                 d.txtFontText.Text = "I"
+                                                 d.txtFontText.Text = "gy"
                                                  d.OK_Button.PerformClick()
                                              End Sub)
                        Stroke(frm, 1, 0, 1, 0)
                        Assert.True(frm.MyPanel2.Visible)
                        Assert.False(frm.cmbFormat.Enabled)
                        Assert.Equal(Rows(), Map(frm))
-                       ' One colour, no smoothing; dragged by (2, 3) it lands at (3, 3).
+                       ' One colour, no smoothing. Dragged to (3, dy) its last row lies just below the
+                       ' icon and is cut off there.
+                       Dim dy As Integer = 17 - frm.bmpFont.Height
                        Dim expected() As Char = Rows().ToCharArray()
                        For x As Integer = 0 To frm.bmpFont.Width - 1
                            For y As Integer = 0 To frm.bmpFont.Height - 1
                                Dim c As Integer = frm.bmpFont.GetPixel(x, y).ToArgb()
                                Assert.True(c = Color.Red.ToArgb() OrElse c = 0, Hex(c))
-                               If c <> 0 AndAlso x + 3 < 16 AndAlso y + 3 < 16 Then expected((y + 3) * 17 + x + 3) = "#"c
+                               If c <> 0 AndAlso x + 3 < 16 AndAlso y + dy < 16 Then expected((y + dy) * 17 + x + 3) = "#"c
                            Next
                        Next
                        Assert.Contains("#", New String(expected))
                        Mouse(frm, frm.MyPanel2, "OnMouseDown", 2, 1)
-                       Mouse(frm, frm.MyPanel2, "OnMouseMove", 4, 4)
-                       Mouse(frm, frm.MyPanel2, "OnMouseUp", 4, 4)
-                       Mouse(frm, frm.MyPanel2, "OnDoubleClick", 4, 4)
+                       Mouse(frm, frm.MyPanel2, "OnMouseMove", 4, 1 + dy)
+                       Mouse(frm, frm.MyPanel2, "OnMouseUp", 4, 1 + dy)
+                       Mouse(frm, frm.MyPanel2, "OnDoubleClick", 4, 1 + dy)
                        Assert.False(frm.MyPanel2.Visible)
                        Assert.True(frm.cmbFormat.Enabled)
                        Assert.Equal(New String(expected), Map(frm))
