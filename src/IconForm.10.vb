@@ -673,12 +673,16 @@ Quit:
     End Sub
 
     ''' <summary>
-    ''' Cancels placement by hiding the panel. bmpBuffer is not touched.
+    ''' Cancels placement by hiding the panel and turning back on what placing turned off.
+    ''' bmpBuffer is not touched.
     ''' </summary>
     Friend Sub TextUndo()
 
         Try
             MyPanel2.Visible = False
+            boUsingFont = False
+            cmbFormat.Enabled = True
+            MainForm.FileAccessEnabled(True)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("以下のエラーが発生しました。" + ControlChars.CrLf + ex.Message, "アプリケーションエラー", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         End Try

@@ -255,6 +255,30 @@ Public Class IconFormToolTests
     End Sub
 
     <Fact>
+    Public Sub UndoWhileTextIsShownCancelsIt()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Bar(frm)
+                       Ui.Main.ToolStripButton_Text.PerformClick()
+                       Answer(Of FontDialog)(Sub(d)
+                                                 d.txtFontText.Text = "I"
+                                                 d.OK_Button.PerformClick()
+                                             End Sub)
+                       Stroke(frm, 1, 0, 1, 0)
+                       Assert.False(Ui.Main.ToolStripButton_New.Enabled)
+                       Ui.Main.ToolStripButton_Undo.PerformClick()
+                       frm.ToolStripButton_cmbZoom.SelectedIndex = 5
+                       Assert.False(frm.MyPanel2.Visible)
+                       Assert.True(frm.cmbFormat.Enabled)
+                       Assert.True(Ui.Main.ToolStripButton_New.Enabled)
+                   Finally
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DotHitsTheRightPixelOfAnAddedFormatZoomedAndScrolled()
         Ui.Run(Sub()
                    Dim frm As IconForm = NewIcon()
