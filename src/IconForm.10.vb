@@ -555,7 +555,7 @@ Partial Friend Class IconForm
                 intDestStartY = 0
                 intSrcStartY = CInt((0 - (MyPanel2.Top + VScrollBar1.Value)) / Zoom)
                 intDestEndY = CInt((MyPanel2.Height / Zoom) - 1 - intSrcStartY)
-                If intDestEndY > MyIcon.BIHeight / 2 Then
+                If intDestEndY > MyIcon.BIHeight / 2 - 1 Then
                     intDestEndY = CType((MyIcon.BIHeight / 2) - 1, Int32)
                     intSrcEndY = CType((MyIcon.BIHeight / 2) - 1 + intSrcStartY, Int32)
                 Else
@@ -565,7 +565,7 @@ Partial Friend Class IconForm
                 intDestStartY = CInt((MyPanel2.Top + VScrollBar1.Value) / Zoom)
                 intSrcStartY = 0
                 intDestEndY = CInt(intDestStartY + (MyPanel2.Height / Zoom) - 1)
-                If intDestEndY > MyIcon.BIHeight / 2 Then
+                If intDestEndY > MyIcon.BIHeight / 2 - 1 Then
                     intDestEndY = CType((MyIcon.BIHeight / 2) - 1, Int32)
                     intSrcEndY = intDestEndY - intDestStartY
                 Else
@@ -673,12 +673,16 @@ Quit:
     End Sub
 
     ''' <summary>
-    ''' Cancels placement by hiding the panel. bmpBuffer is not touched.
+    ''' Cancels placement by hiding the panel and turning back on what placing turned off.
+    ''' bmpBuffer is not touched.
     ''' </summary>
     Friend Sub TextUndo()
 
         Try
             MyPanel2.Visible = False
+            boUsingFont = False
+            cmbFormat.Enabled = True
+            MainForm.FileAccessEnabled(True)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("以下のエラーが発生しました。" + ControlChars.CrLf + ex.Message, "アプリケーションエラー", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         End Try
