@@ -119,9 +119,9 @@ Partial Public Class MainForm
                         frmIconForm.IconFormatTextSelect(strKey, True)
                     Else
                         ' Without a saved key, the format stored at Icons(1) becomes the current
-                        ' one.
+                        ' one. A new window has no buffer yet.
                         frmIconForm.strCurrentIcon = CType(frmIconForm.Icons(1), MyIcon).IconFormatText
-                        frmIconForm.bmpBuffer.Dispose()
+                        If Not frmIconForm.bmpBuffer Is Nothing Then frmIconForm.bmpBuffer.Dispose()
                         frmIconForm.bmpBuffer = CType(CType(frmIconForm.Icons(frmIconForm.strCurrentIcon), MyIcon).bmpBuffer.Clone, Bitmap)
                         Call IconDataClear()
                         Call IconDataSetIcons(frmIconForm.Icons, frmIconForm.strCurrentIcon, True)
