@@ -801,7 +801,7 @@ Partial Public Class LoadImageForm
                             ' source is clipped to the image. The part of the frame hanging past
                             ' the image's top-left becomes a destination offset instead.
                             If bmpLoadImage.Size.Width >= mpFrame1.Width - mpFrame1.LineWidth * 2 Then
-                                iX = mpFrame1.Left + mpFrame1.LineWidth
+                                iX = HScrollBar1.Value + mpFrame1.Left + mpFrame1.LineWidth
                                 iW = mpFrame1.Width - mpFrame1.LineWidth * 2
                             Else
                                 If mpFrame1.Left + mpFrame1.LineWidth < 0 Then
@@ -812,7 +812,7 @@ Partial Public Class LoadImageForm
                                 iW = bmpLoadImage.Size.Width
                             End If
                             If bmpLoadImage.Size.Height >= mpFrame1.Height - mpFrame1.LineWidth * 2 Then
-                                iY = mpFrame1.Top + mpFrame1.LineWidth
+                                iY = VScrollBar1.Value + mpFrame1.Top + mpFrame1.LineWidth
                                 iH = mpFrame1.Height - mpFrame1.LineWidth * 2
                             Else
                                 If mpFrame1.Top + mpFrame1.LineWidth < 0 Then
@@ -864,7 +864,9 @@ Partial Public Class LoadImageForm
                             g.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality
 
-                            g.DrawImage(bmpLoadImage, pt, ImgRect, Drawing.GraphicsUnit.Pixel, attr)
+                            ' The parallelogram is a rectangle; libgdiplus stretches the whole picture
+                            ' into a parallelogram instead of ImgRect, so the rectangle overload is used.
+                            g.DrawImage(bmpLoadImage, New Rectangle(pt1.X, pt1.Y, pt2.X - pt1.X, pt3.Y - pt1.Y), ImgRect, Drawing.GraphicsUnit.Pixel)
 
                             fWidth = bColor.Width
                             fHeight = bColor.Height
