@@ -864,8 +864,8 @@ Partial Public Class LoadImageForm
                             g.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality
 
-                            ' The parallelogram is a rectangle; libgdiplus stretches the whole picture
-                            ' into a parallelogram instead of ImgRect, so the rectangle overload is used.
+                            ' Given as a Rectangle: with a parallelogram libgdiplus takes the whole
+                            ' picture's size instead of ImgRect's.
                             g.DrawImage(bmpLoadImage, New Rectangle(pt1.X, pt1.Y, pt2.X - pt1.X, pt3.Y - pt1.Y), ImgRect, Drawing.GraphicsUnit.Pixel)
 
                             fWidth = bColor.Width
