@@ -41,9 +41,9 @@ Public Class MyPanelFrame
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        'The pen is centred on the rectangle (libgdiplus ignores PenAlignment.Inset)
         Using p As New Pen(LineColor, LineWidth)
-            p.Alignment = Drawing2D.PenAlignment.Inset
-            e.Graphics.DrawRectangle(p, 0, 0, Width, Height)
+            e.Graphics.DrawRectangle(p, LineWidth / 2.0F, LineWidth / 2.0F, Width - LineWidth, Height - LineWidth)
         End Using
         MyBase.OnPaint(e)
     End Sub
