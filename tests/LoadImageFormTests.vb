@@ -8,37 +8,45 @@ Public Class LoadImageFormTests
 
     ''' <summary>
     ''' Runs LoadFromImage on pic (a path or a Bitmap). When the dialog shows, only the formats
-    ''' {size node, depth node} are ticked, setup sets the rest and OK is clicked. Returns the
-    ''' icon window.
+    ''' {size node, depth node} are ticked, setup sets the rest, and OK is clicked if the dialog is
+    ''' still open. Message boxes are answered and their captions added to msgs. Returns the icon
+    ''' window.
     ''' </summary>
-    Private Shared Function Convert(ByVal pic As Object, ByVal formats(,) As Integer, ByVal setup As Action(Of LoadImageForm), Optional ByVal into As IconForm = Nothing) As IconForm
+    Private Shared Function Convert(ByVal pic As Object, ByVal formats(,) As Integer, ByVal setup As Action(Of LoadImageForm), Optional ByVal into As IconForm = Nothing, Optional ByVal msgs As List(Of String) = Nothing) As IconForm
         Dim frm As IconForm = Nothing
         Ui.Run(Sub()
                    Dim err As Exception = Nothing
-                   Dim t As New Timer With {.Interval = 50}
-                   AddHandler t.Tick, Sub()
-                                          Dim d As LoadImageForm = Application.OpenForms.OfType(Of LoadImageForm).FirstOrDefault(Function(f) f.Visible)
-                                          If d Is Nothing Then Exit Sub
-                                          t.Stop()
-                                          Try
-                                              For Each n As TreeNode In d.TreeView1.Nodes
-                                                  For Each c As TreeNode In n.Nodes
-                                                      c.StateImageIndex = 0
-                                                  Next
-                                              Next
-                                              For i As Integer = 0 To formats.GetLength(0) - 1
-                                                  d.TreeView1.Nodes(formats(i, 0)).Nodes(formats(i, 1)).StateImageIndex = 1
-                                              Next
-                                              setup(d)
-                                              d.btnOK.PerformClick()
-                                          Catch ex As Exception
-                                              err = ex
-                                              d.Close()
-                                          End Try
-                                      End Sub
-                   t.Start()
+                   Dim done As Boolean = False
+                   ' Idle also comes in the modal loops of the dialog and of the message boxes
+                   Dim answer As EventHandler = Sub()
+                       For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Visible).ToList
+                           If f.GetType.Name.Contains("MessageBox") Then
+                               If msgs IsNot Nothing Then msgs.Add(f.Text)
+                               f.Close()
+                           ElseIf TypeOf f Is LoadImageForm AndAlso Not done Then
+                               done = True
+                               Dim d As LoadImageForm = CType(f, LoadImageForm)
+                               Try
+                                   For Each n As TreeNode In d.TreeView1.Nodes
+                                       For Each c As TreeNode In n.Nodes
+                                           c.StateImageIndex = 0
+                                       Next
+                                   Next
+                                   For i As Integer = 0 To formats.GetLength(0) - 1
+                                       d.TreeView1.Nodes(formats(i, 0)).Nodes(formats(i, 1)).StateImageIndex = 1
+                                   Next
+                                   If setup IsNot Nothing Then setup(d)
+                                   If d.Visible Then d.btnOK.PerformClick()
+                               Catch ex As Exception
+                                   err = ex
+                                   d.Close()
+                               End Try
+                           End If
+                       Next
+                   End Sub
+                   AddHandler Application.Idle, answer
                    Ui.Main.LoadFromImage(pic, into)
-                   t.Dispose()
+                   RemoveHandler Application.Idle, answer
                    If err IsNot Nothing Then Throw err
                    frm = If(into, CType(Ui.Main.ActiveMdiChild, IconForm))
                End Sub)
@@ -145,6 +153,31 @@ Public Class LoadImageFormTests
                     If inside Then Assert.Equal(pic.GetPixel(sx, sy).ToArgb, ic.IconColorsFull_(At(x, y, 16)).ToArgb)
                 Next
             Next
+        Finally
+            CloseIcon(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FormatsAlreadyInTheWindowAreReportedAndSkippedAndCancelMakesNothing()
+        Dim pic As New Bitmap(24, 24, PixelFormat.Format32bppArgb)
+        Using g As Graphics = Graphics.FromImage(pic)
+            g.Clear(Color.Red)
+        End Using
+        Dim msgs As New List(Of String)
+        Dim frm As IconForm = Convert(pic, {{0, 2}}, Nothing)
+        Try
+            Dim windows As Integer = Ui.Main.MdiChildren.Length
+            Convert(pic, {{0, 2}, {1, 1}}, Nothing, frm, msgs)
+            Assert.Equal({"16×16" & strIconFormatText(2), "24×24" & strIconFormatText(1)}, frm.Icons.Cast(Of MyIcon).Select(Function(i) CStr(i.IconFormatText)).OrderBy(Function(k) k))
+            Assert.Equal("アイコンの追加", Assert.Single(msgs))
+            ' Nothing left to add: the duplicate and "none could be added" are reported
+            Convert(pic, {{1, 1}}, Nothing, frm, msgs)
+            Assert.Equal(3, msgs.Count)
+            Convert(pic, {{2, 4}}, Sub(d) d.btnCancel.PerformClick(), frm)
+            Convert(pic, {{2, 4}}, Sub(d) d.btnCancel.PerformClick())
+            Assert.Equal(2, frm.Icons.Count)
+            Assert.Equal(windows, Ui.Main.MdiChildren.Length)
         Finally
             CloseIcon(frm)
         End Try
