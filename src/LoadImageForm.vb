@@ -550,15 +550,16 @@ Partial Public Class LoadImageForm
         End If
     End Sub
     ''' <summary>
-    ''' AutoSize first gives the box the image's own size for the comparison. Oversized images are
-    ''' zoomed to fill the panel from its top-left; smaller ones are centred at 1:1. Example:
+    ''' The image's own size is compared, as under Mono AutoSize resizes the box only later.
+    ''' Oversized images are zoomed to fill the panel from its top-left; smaller ones are centred at
+    ''' 1:1. Example:
     ''' 200×100 in 523×463 lands at (162, 182).
     ''' </summary>
     Private Sub SetImageSizeAll()
         Dim locTmp As Point
 
         pbLoadImageAll.SizeMode = PictureBoxSizeMode.AutoSize
-        If pbLoadImageAll.Width > Panel2.Width OrElse pbLoadImageAll.Height > Panel2.Height Then
+        If pbLoadImageAll.Image.Width > Panel2.Width OrElse pbLoadImageAll.Image.Height > Panel2.Height Then
             pbLoadImageAll.SizeMode = PictureBoxSizeMode.Zoom
             'サイズの大きい方に合わせて左上から
 
@@ -567,7 +568,7 @@ Partial Public Class LoadImageForm
         Else
             pbLoadImageAll.SizeMode = PictureBoxSizeMode.Normal
 
-            locTmp = New Point((Panel2.Width - pbLoadImageAll.Width) / 2, (Panel2.Height - pbLoadImageAll.Height) / 2)
+            locTmp = New Point((Panel2.Width - pbLoadImageAll.Image.Width) / 2, (Panel2.Height - pbLoadImageAll.Image.Height) / 2)
             pbLoadImageAll.Location = locTmp
             pbLoadImageAll.Width = pbLoadImageAll.Image.Width
             pbLoadImageAll.Height = pbLoadImageAll.Image.Height
