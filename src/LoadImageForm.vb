@@ -550,15 +550,16 @@ Partial Public Class LoadImageForm
         End If
     End Sub
     ''' <summary>
-    ''' AutoSize first gives the box the image's own size for the comparison. Oversized images are
-    ''' zoomed to fill the panel from its top-left; smaller ones are centred at 1:1. Example:
+    ''' The image's own size is compared, as under Mono AutoSize resizes the box only later.
+    ''' Oversized images are zoomed to fill the panel from its top-left; smaller ones are centred at
+    ''' 1:1. Example:
     ''' 200×100 in 523×463 lands at (162, 182).
     ''' </summary>
     Private Sub SetImageSizeAll()
         Dim locTmp As Point
 
         pbLoadImageAll.SizeMode = PictureBoxSizeMode.AutoSize
-        If pbLoadImageAll.Width > Panel2.Width OrElse pbLoadImageAll.Height > Panel2.Height Then
+        If pbLoadImageAll.Image.Width > Panel2.Width OrElse pbLoadImageAll.Image.Height > Panel2.Height Then
             pbLoadImageAll.SizeMode = PictureBoxSizeMode.Zoom
             'サイズの大きい方に合わせて左上から
 
@@ -567,7 +568,7 @@ Partial Public Class LoadImageForm
         Else
             pbLoadImageAll.SizeMode = PictureBoxSizeMode.Normal
 
-            locTmp = New Point((Panel2.Width - pbLoadImageAll.Width) / 2, (Panel2.Height - pbLoadImageAll.Height) / 2)
+            locTmp = New Point((Panel2.Width - pbLoadImageAll.Image.Width) / 2, (Panel2.Height - pbLoadImageAll.Image.Height) / 2)
             pbLoadImageAll.Location = locTmp
             pbLoadImageAll.Width = pbLoadImageAll.Image.Width
             pbLoadImageAll.Height = pbLoadImageAll.Image.Height
@@ -801,7 +802,7 @@ Partial Public Class LoadImageForm
                             ' source is clipped to the image. The part of the frame hanging past
                             ' the image's top-left becomes a destination offset instead.
                             If bmpLoadImage.Size.Width >= mpFrame1.Width - mpFrame1.LineWidth * 2 Then
-                                iX = mpFrame1.Left + mpFrame1.LineWidth
+                                iX = HScrollBar1.Value + mpFrame1.Left + mpFrame1.LineWidth
                                 iW = mpFrame1.Width - mpFrame1.LineWidth * 2
                             Else
                                 If mpFrame1.Left + mpFrame1.LineWidth < 0 Then
@@ -812,7 +813,7 @@ Partial Public Class LoadImageForm
                                 iW = bmpLoadImage.Size.Width
                             End If
                             If bmpLoadImage.Size.Height >= mpFrame1.Height - mpFrame1.LineWidth * 2 Then
-                                iY = mpFrame1.Top + mpFrame1.LineWidth
+                                iY = VScrollBar1.Value + mpFrame1.Top + mpFrame1.LineWidth
                                 iH = mpFrame1.Height - mpFrame1.LineWidth * 2
                             Else
                                 If mpFrame1.Top + mpFrame1.LineWidth < 0 Then
@@ -864,7 +865,9 @@ Partial Public Class LoadImageForm
                             g.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality
 
-                            g.DrawImage(bmpLoadImage, pt, ImgRect, Drawing.GraphicsUnit.Pixel, attr)
+                            ' Given as a Rectangle: with a parallelogram libgdiplus takes the whole
+                            ' picture's size instead of ImgRect's.
+                            g.DrawImage(bmpLoadImage, New Rectangle(pt1.X, pt1.Y, pt2.X - pt1.X, pt3.Y - pt1.Y), ImgRect, Drawing.GraphicsUnit.Pixel)
 
                             fWidth = bColor.Width
                             fHeight = bColor.Height
