@@ -165,7 +165,7 @@ Partial Public Class MainForm
                                         Case 1
                                             'ビットマップにおけるサイズ
                                             bImgAryX = .BIWidth \ 8
-                                            If bImgAryX Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
+                                            If .BIWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
                                             If bImgAryX Mod 4 <> 0 Then bImgAryX = bImgAryX + (4 - (bImgAryX Mod 4))
                                             ' 48 is the 40-byte header plus two 4-byte palette
                                             ' entries. 104 and 1064 below hold 16 and 256 entries.
@@ -173,7 +173,7 @@ Partial Public Class MainForm
                                         Case 4
                                             'ビットマップにおけるサイズ
                                             bImgAryX = .BIWidth \ 2
-                                            If bImgAryX Mod 2 <> 0 Then bImgAryX = bImgAryX + 1
+                                            If .BIWidth Mod 2 <> 0 Then bImgAryX = bImgAryX + 1
                                             If bImgAryX Mod 4 <> 0 Then bImgAryX = bImgAryX + (4 - (bImgAryX Mod 4))
                                             .IHIcoDIBSize = 104 + ((.BIHeight / 2) * bImgAryX) + bImgAryY
                                         Case 8

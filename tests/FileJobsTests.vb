@@ -1,0 +1,206 @@
+Imports System.Reflection
+
+''' <summary>File and Multi-icon jobs of the main window: New, Open, Save, palettes, merge, delete, close.</summary>
+Public Class FileJobsTests
+
+    ' Stored pixel i (bottom row first) of a test image: palette index, colour and mask bit.
+    Private Shared ReadOnly Idx As Func(Of Integer, Integer, Byte) = Function(i, bits) CByte((i * 7 + i \ 3) Mod (1 << Math.Min(bits, 8)))
+    Private Shared ReadOnly Argb As Func(Of Integer, Integer, Color) = Function(i, bits) Color.FromArgb(If(bits = 32, i * 29 Mod 256, 255), i * 3 Mod 256, i * 5 Mod 256, i * 11 Mod 256)
+    Private Shared ReadOnly Msk As Func(Of Integer, Byte) = Function(i) CByte(If(i Mod 3 = 0, 1, 0))
+    Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "MiroToFileJobs")
+
+    ''' <summary>Runs act on the next modal dialog (the New dialog or a message box) from inside the call that shows it.</summary>
+    Private Shared Sub OnDialog(ByVal act As Action(Of Form))
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.Modal Then
+                                       t.Dispose()
+                                       act(f)
+                                       Return
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    ''' <summary>Answers the next message box with r and returns its text through the result list.</summary>
+    Private Shared Function Answer(ByVal r As DialogResult) As List(Of String)
+        Dim seen As New List(Of String)
+        OnDialog(Sub(f)
+                     seen.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                     f.DialogResult = r
+                 End Sub)
+        Return seen
+    End Function
+
+    ''' <summary>File > New (or Multi-icon > Add new icon into target) through the New dialog.</summary>
+    Private Shared Function NewIcon(ByVal depth As String, ByVal size As String, Optional ByVal target As IconForm = Nothing, Optional ByVal w As Integer = 0, Optional ByVal h As Integer = 0) As IconForm
+        OnDialog(Sub(f)
+                     CType(f.Controls.Find(depth, True)(0), RadioButton).Checked = True
+                     CType(f.Controls.Find(size, True)(0), RadioButton).Checked = True
+                     If w > 0 Then f.Controls.Find("TextBox1", True)(0).Text = w : f.Controls.Find("TextBox2", True)(0).Text = h
+                     CType(f, NewFile).btnOK.PerformClick()
+                 End Sub)
+        Ui.Main.IconNew(target)
+        Return Ui.Main.ActiveMdiChild
+    End Function
+
+    Private Shared Function Open(ByVal file As String, Optional ByVal into As IconForm = Nothing) As IconForm
+        GetType(MainForm).GetMethod("IconOpen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ui.Main, New Object() {file, into})
+        Return Ui.Main.ActiveMdiChild
+    End Function
+
+    Private Shared Sub CloseAll()
+        Ui.Main.boEnd = True
+        For Each f As IconForm In Ui.Main.MdiChildren
+            f.Text = "" : f.boChanged = False : f.Close()
+        Next
+    End Sub
+
+    ''' <summary>A DIB of the test pattern: BITMAPINFOHEADER, palette, colour rows and mask rows, rows padded to 4 bytes.</summary>
+    Private Shared Function Dib(ByVal w As Integer, ByVal h As Integer, ByVal bits As Integer) As Byte()
+        Dim ms As New MemoryStream, bw As New BinaryWriter(ms)
+        For Each v In {40, w, h * 2} : bw.Write(v) : Next
+        bw.Write(CShort(1)) : bw.Write(CShort(bits))
+        For Each v In {0, ((w * bits + 31) \ 32 + (w + 31) \ 32) * 4 * h, 0, 0, 0, 0} : bw.Write(v) : Next
+        If bits <= 8 Then
+            For k = 0 To (1 << bits) - 1 : bw.Write({CByte(k * 3 Mod 256), CByte(k * 5 Mod 256), CByte(k * 7 Mod 256), CByte(255)}) : Next
+        End If
+        Dim rows = Sub(b As Integer, value As Func(Of Integer, Integer))
+                       For y = 0 To h - 1
+                           Dim row(((w * b + 31) \ 32) * 4 - 1) As Byte
+                           For x = 0 To w - 1
+                               Dim i = y * w + x
+                               If b <= 8 Then
+                                   row(x * b \ 8) = row(x * b \ 8) Or CByte(value(i) << (8 - b - x * b Mod 8))
+                               Else
+                                   Dim c = Argb(i, b)
+                                   Array.Copy({c.B, c.G, c.R, c.A}, 0, row, x * b \ 8, b \ 8)
+                               End If
+                           Next
+                           bw.Write(row)
+                       Next
+                   End Sub
+        rows(bits, Function(i) Idx(i, bits))
+        rows(1, Function(i) Msk(i))
+        Return ms.ToArray()
+    End Function
+
+    ''' <summary>The colour a DIB test image shows at stored pixel i (alpha 0 where masked).</summary>
+    Private Shared Function DibColor(ByVal i As Integer, ByVal bits As Integer) As Color
+        Dim k = Idx(i, bits)
+        Dim c = If(bits > 8, Argb(i, bits), Color.FromArgb(k * 7 Mod 256, k * 5 Mod 256, k * 3 Mod 256))
+        Return If(Msk(i) = 1, Color.Transparent, c)
+    End Function
+
+    ''' <summary>A PNG whose stored pixel i has colour px(i).</summary>
+    Private Shared Function Png(ByVal w As Integer, ByVal h As Integer, ByVal px As Func(Of Integer, Color)) As Byte()
+        Using bmp As New Bitmap(w, h), ms As New MemoryStream
+            For i = 0 To w * h - 1 : bmp.SetPixel(i Mod w, h - 1 - i \ w, px(i)) : Next
+            bmp.Save(ms, Imaging.ImageFormat.Png)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    ''' <summary>An .ico file of images given as {width, height, bit count, data}.</summary>
+    Private Shared Function Ico(ByVal file As String, ParamArray imgs As Object()()) As String
+        Directory.CreateDirectory(Dir)
+        Dim ms As New MemoryStream, bw As New BinaryWriter(ms)
+        bw.Write(CShort(0)) : bw.Write(CShort(1)) : bw.Write(CShort(imgs.Length))
+        Dim off = 6 + 16 * imgs.Length
+        For Each m In imgs
+            bw.Write({CByte(m(0) Mod 256), CByte(m(1) Mod 256), CByte(0), CByte(0)})
+            bw.Write(CShort(1)) : bw.Write(CShort(m(2))) : bw.Write(m(3).Length) : bw.Write(off)
+            off += m(3).Length
+        Next
+        For Each m In imgs : bw.Write(CType(m(3), Byte())) : Next
+        file = Path.Combine(Dir, file)
+        IO.File.WriteAllBytes(file, ms.ToArray())
+        Return file
+    End Function
+
+    ''' <summary>Entries of an .ico file as {width, height, bit count, data}, checking the 6-byte header and that the data follows the 16-byte entries without gaps.</summary>
+    Private Shared Function Entries(ByVal file As String) As List(Of Object())
+        Dim b = IO.File.ReadAllBytes(file)
+        Assert.Equal({0, 1}, {BitConverter.ToInt16(b, 0), BitConverter.ToInt16(b, 2)})
+        Dim n = BitConverter.ToInt16(b, 4), off = 6 + 16 * n, list As New List(Of Object())
+        For e = 0 To n - 1
+            Dim p = 6 + 16 * e, size = BitConverter.ToInt32(b, p + 8)
+            Assert.Equal(off, BitConverter.ToInt32(b, p + 12))
+            list.Add({If(b(p) = 0, 256, b(p)), If(b(p + 1) = 0, 256, b(p + 1)), BitConverter.ToInt16(b, p + 6), b.Skip(off).Take(size).ToArray()})
+            off += size
+        Next
+        Assert.Equal(b.Length, off)
+        Return list
+    End Function
+
+    ''' <summary>Compares the bitmap with px of stored pixel i; any colour with alpha 0 counts as transparent.</summary>
+    Private Shared Sub AssertPixels(ByVal bmp As Bitmap, ByVal px As Func(Of Integer, Color))
+        For i = 0 To bmp.Width * bmp.Height - 1
+            Dim c = bmp.GetPixel(i Mod bmp.Width, bmp.Height - 1 - i \ bmp.Width)
+            Assert.Equal(If(px(i).A = 0, 0, px(i).ToArgb()), If(c.A = 0, 0, c.ToArgb()))
+        Next
+    End Sub
+
+    Private Shared Sub AssertSameImages(ByVal a As IconForm, ByVal b As IconForm)
+        Assert.Equal(a.Icons.Cast(Of MyIcon).Select(Function(m) m.IconFormatText).OrderBy(Function(s) s), b.Icons.Cast(Of MyIcon).Select(Function(m) m.IconFormatText).OrderBy(Function(s) s))
+        For Each m As MyIcon In a.Icons
+            Dim o As MyIcon = b.Icons(m.IconFormatText), n = m.BIWidth * m.BIHeight \ 2
+            Dim cut = Function(x As Array) If(x Is Nothing, Nothing, x.Cast(Of Object).Take(n).ToArray())
+            Assert.Equal(cut(m.IconColors_), cut(o.IconColors_))
+            Assert.Equal(cut(m.IconColorsFull_), cut(o.IconColorsFull_))
+            Assert.Equal(cut(m.MaskData_), cut(o.MaskData_))
+            Assert.Equal(m.pltColors_, o.pltColors_)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OpenReadsEveryDepthAndSaveWritesItBack()
+        Ui.Run(Sub()
+                   Dim env = Ui.Main.frmEnvironment
+                   Dim dibs = {({24, 24, 1}), ({20, 20, 4}), ({18, 18, 8}), ({17, 17, 24}), ({32, 32, 32})}
+                   Dim pngs = {({32, 32, 1}), ({9, 9, 4}), ({256, 256, 32})}
+                   Dim key = Function(d As Integer()) d(0) & "×" & d(1) & strIconFormatText(Array.IndexOf({1, 4, 8, 24, 32}, d(2)))
+                   Dim px = Function(d As Integer) Function(i As Integer) If(d = 32, If(Msk(i) = 1, Color.FromArgb(0, 0, 0, 0), Argb(i, 32)), If(Idx(i, 1) = 0, Color.Navy, Color.Gold))
+                   Dim imgs = dibs.Select(Function(d) New Object() {d(0), d(1), d(2), Dib(d(0), d(1), d(2))}).Concat(
+                              pngs.Select(Function(d) New Object() {d(0), d(1), d(2), Png(d(0), d(1), px(d(2)))})).ToArray()
+                   Dim f = Open(Ico("every.ico", imgs))
+                   Try
+                       Assert.Equal(8, f.Icons.Count)
+                       Assert.Equal(8, f.cmbFormat.Items.Count)
+                       For Each d In dibs
+                           AssertPixels(CType(f.Icons(key(d)), MyIcon).bmpBuffer, Function(i) DibColor(i, d(2)))
+                       Next
+                       For Each d In pngs
+                           AssertPixels(CType(f.Icons(key(d)), MyIcon).bmpBuffer, px(d(2)))
+                       Next
+
+                       ' PNG only for 256×256: the DIBs come back byte for byte, the smaller PNGs as DIBs.
+                       env.PNGIcon = True : env.PNGSize256 = True : env.PNGSizeAll = False
+                       Dim saved = Path.Combine(Dir, "saved.ico")
+                       Ui.Main.IconSave(saved)
+                       Dim e = Entries(saved)
+                       Assert.Equal(8, e.Count)
+                       For Each img In imgs
+                           Dim blob As Byte() = e.Single(Function(x) x(0) = img(0) AndAlso x(1) = img(1) AndAlso x(2) = img(2))(3)
+                           If img(0) = 256 Then
+                               Assert.Equal(CType(img(3), Byte()).Take(8), blob.Take(8))
+                           Else
+                               Assert.Equal(If(img(3)(0) = 40, img(3), blob), blob)
+                           End If
+                       Next
+                       AssertSameImages(f, Open(saved))
+
+                       ' PNG for all sizes.
+                       env.PNGSize256 = False : env.PNGSizeAll = True
+                       Ui.Main.IconSave(saved)
+                       Assert.All(Entries(saved), Sub(x) Assert.Equal(&H89, x(3)(0)))
+                       Assert.Equal(8, Open(saved).Icons.Count)
+                   Finally
+                       env.PNGIcon = False
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+End Class
