@@ -232,7 +232,7 @@ Partial Public Class MainForm
                                             ' row, already a multiple of 4.
                                             intSurplus = .BIWidth \ 2
                                             '2で割り切れない場合の整数
-                                            If intSurplus Mod 2 <> 0 Then
+                                            If .BIWidth Mod 2 <> 0 Then
                                                 intSurplus += 1
                                             End If
                                             '4の倍数にする
@@ -247,11 +247,11 @@ Partial Public Class MainForm
                                         Case 2 '1Bit
                                             .IHReserved3 = 1
                                             intSurplus = 0
-                                            ' Eight pixels per byte with at least one byte per
-                                            ' row, then padded to 4: width 48 gives 6, then 8.
+                                            ' Eight pixels per byte, a partial byte counting as
+                                            ' one, then padded to 4: width 48 gives 6, then 8.
                                             intSurplus = .BIWidth \ 8
-                                            '0だったら、1にする
-                                            If intSurplus = 0 Then
+                                            '端数があれば、1バイト足す
+                                            If .BIWidth Mod 8 <> 0 Then
                                                 intSurplus += 1
                                             End If
                                             '4の倍数にする

@@ -408,7 +408,7 @@ Partial Public Class MainForm
                                     bImgAryX = .BIWidth \ 8
 
                                     'image byte
-                                    If .IHWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
+                                    If .BIWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
 
                                     bImgAryMod = .BIWidth Mod 8
 

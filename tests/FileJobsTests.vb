@@ -9,47 +9,49 @@ Public Class FileJobsTests
     Private Shared ReadOnly Msk As Func(Of Integer, Byte) = Function(i) CByte(If(i Mod 3 = 0, 1, 0))
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "MiroToFileJobs")
 
-    ''' <summary>Runs act on the next modal dialog (the New dialog or a message box) from inside the call that shows it.</summary>
-    Private Shared Sub OnDialog(ByVal act As Action(Of Form))
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.Modal Then
-                                       t.Dispose()
-                                       act(f)
-                                       Return
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-    End Sub
-
-    ''' <summary>Answers the next message box with r and returns its text through the result list.</summary>
-    Private Shared Function Answer(ByVal r As DialogResult) As List(Of String)
+    ''' <summary>
+    ''' Runs [call] while a timer answers its modal dialogs: the New dialog with choice (depth, size;
+    ''' custom is 33×256) and OK, message boxes with r. Returns the messages shown.
+    ''' </summary>
+    Private Shared Function Dialogs(ByVal [call] As Action, Optional ByVal r As DialogResult = DialogResult.OK, Optional ByVal choice As String() = Nothing) As String
         Dim seen As New List(Of String)
-        OnDialog(Sub(f)
-                     seen.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                     f.DialogResult = r
-                 End Sub)
-        Return seen
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Modal AndAlso x.DialogResult = DialogResult.None)
+                                   If TypeOf f Is NewFile Then
+                                       For Each c In choice : CType(f.Controls.Find(c, True)(0), RadioButton).Checked = True : Next
+                                       f.Controls.Find("TextBox1", True)(0).Text = "33" : f.Controls.Find("TextBox2", True)(0).Text = "256"
+                                       CType(f, NewFile).btnOK.PerformClick()
+                                   ElseIf f IsNot Nothing Then
+                                       seen.Add(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                                       f.DialogResult = r
+                                   End If
+                               End Sub
+            t.Start()
+            [call]()
+        End Using
+        Return String.Join(vbLf, seen)
     End Function
 
-    ''' <summary>File > New (or Multi-icon > Add new icon into target) through the New dialog.</summary>
-    Private Shared Function NewIcon(ByVal depth As String, ByVal size As String, Optional ByVal target As IconForm = Nothing, Optional ByVal w As Integer = 0, Optional ByVal h As Integer = 0) As IconForm
-        OnDialog(Sub(f)
-                     CType(f.Controls.Find(depth, True)(0), RadioButton).Checked = True
-                     CType(f.Controls.Find(size, True)(0), RadioButton).Checked = True
-                     If w > 0 Then f.Controls.Find("TextBox1", True)(0).Text = w : f.Controls.Find("TextBox2", True)(0).Text = h
-                     CType(f, NewFile).btnOK.PerformClick()
-                 End Sub)
-        Ui.Main.IconNew(target)
+    ''' <summary>File > New, or Multi-icon > Add new icon into target, through the New dialog.</summary>
+    Private Shared Function NewIcon(ByVal depth As String, ByVal size As String, Optional ByVal target As IconForm = Nothing, Optional ByVal expect As String = "") As IconForm
+        Assert.Equal(expect, Dialogs(Sub() Ui.Main.IconNew(target), , {depth, size}))
         Return Ui.Main.ActiveMdiChild
     End Function
 
-    Private Shared Function Open(ByVal file As String, Optional ByVal into As IconForm = Nothing) As IconForm
-        GetType(MainForm).GetMethod("IconOpen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ui.Main, New Object() {file, into})
+    ''' <summary>File > Open, or Multi-icon > Add from icon file into into; expect starts the message shown.</summary>
+    Private Shared Function Open(ByVal file As String, Optional ByVal into As IconForm = Nothing, Optional ByVal expect As String = "") As IconForm
+        Dim n = Ui.Main.MdiChildren.Length
+        Dim msg = Dialogs(Sub() GetType(MainForm).GetMethod("IconOpen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ui.Main, New Object() {file, into}))
+        Assert.StartsWith(expect, msg)
+        If expect = "" Then Assert.Equal("", msg)
+        Assert.Equal(n + If(into Is Nothing AndAlso expect = "", 1, 0), Ui.Main.MdiChildren.Length)
         Return Ui.Main.ActiveMdiChild
     End Function
+
+    Private Shared Sub Save(ByVal file As String)
+        Assert.Equal("", Dialogs(Sub() Ui.Main.IconSave(file)))
+    End Sub
 
     Private Shared Sub CloseAll()
         Ui.Main.boEnd = True
@@ -147,7 +149,8 @@ Public Class FileJobsTests
         Assert.Equal(a.Icons.Cast(Of MyIcon).Select(Function(m) m.IconFormatText).OrderBy(Function(s) s), b.Icons.Cast(Of MyIcon).Select(Function(m) m.IconFormatText).OrderBy(Function(s) s))
         For Each m As MyIcon In a.Icons
             Dim o As MyIcon = b.Icons(m.IconFormatText), n = m.BIWidth * m.BIHeight \ 2
-            Dim cut = Function(x As Array) If(x Is Nothing, Nothing, x.Cast(Of Object).Take(n).ToArray())
+            ' 24-bit colours keep no alpha.
+            Dim cut = Function(x As Array) If(x Is Nothing, Nothing, x.Cast(Of Object).Take(n).Select(Function(v) If(m.BIBitCnts = 24 AndAlso TypeOf v Is Color, Color.FromArgb(255, CType(v, Color)), v)).ToArray())
             Assert.Equal(cut(m.IconColors_), cut(o.IconColors_))
             Assert.Equal(cut(m.IconColorsFull_), cut(o.IconColorsFull_))
             Assert.Equal(cut(m.MaskData_), cut(o.MaskData_))
@@ -179,7 +182,7 @@ Public Class FileJobsTests
                        ' PNG only for 256×256: the DIBs come back byte for byte, the smaller PNGs as DIBs.
                        env.PNGIcon = True : env.PNGSize256 = True : env.PNGSizeAll = False
                        Dim saved = Path.Combine(Dir, "saved.ico")
-                       Ui.Main.IconSave(saved)
+                       Save(saved)
                        Dim e = Entries(saved)
                        Assert.Equal(8, e.Count)
                        For Each img In imgs
@@ -194,11 +197,36 @@ Public Class FileJobsTests
 
                        ' PNG for all sizes.
                        env.PNGSize256 = False : env.PNGSizeAll = True
-                       Ui.Main.IconSave(saved)
+                       Save(saved)
                        Assert.All(Entries(saved), Sub(x) Assert.Equal(&H89, x(3)(0)))
                        Assert.Equal(8, Open(saved).Icons.Count)
                    Finally
                        env.PNGIcon = False
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+    <Fact>
+    Public Sub NewMakesAnUntitledIconOfEverySizeAndDepthThatSavesAndOpens()
+        Ui.Run(Sub()
+                   Dim depths = {"rd2", "rd16", "rd256", "rdFull", "rdFullAlpha"}
+                   Dim saved = Path.Combine(Dir, "new.ico")
+                   Directory.CreateDirectory(Dir)
+                   Try
+                       For Each d In depths
+                           For Each s In {"rdSize16", "rdSize24", "rdSize32", "rdSize48", "rdSize96", "rdSize128", "rdSize256", "rdCustom"}
+                               Dim f = NewIcon(d, s)
+                               Dim m As MyIcon = f.Icons(1)
+                               Assert.Matches("^無題 -（新規アイコン）-\d+$", f.Text)
+                               Assert.Equal(If(s = "rdCustom", "33×256", s.Substring(6) & "×" & s.Substring(6)) & strIconFormatText(Array.IndexOf(depths, d)), m.IconFormatText)
+                               Assert.Equal(If(m.BIBitCnts > 8, -1, (1 << m.BIBitCnts) - 1), m.getPaletteSize())
+                               Save(saved)
+                               Entries(saved)
+                               AssertSameImages(f, Open(saved))
+                               CloseAll()
+                           Next
+                       Next
+                   Finally
                        CloseAll()
                    End Try
                End Sub)
