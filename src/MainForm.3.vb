@@ -903,15 +903,15 @@ Partial Public Class MainForm
             If frmPreviewForm IsNot Nothing Then
                 frmPreviewForm.Hide()
             End If
+            boEnd = True
             '新規作成
             If icnform Is Nothing Then
-                NewFile.Cursor = Cursors.Default
-                NewFile.Close()
+                frmNewIcon.Cursor = Cursors.Default
+                frmNewIcon.Close()
             Else
                 '再読込み 
-                If frmNewIcon Is Nothing = False Then NewFile.Cursor = Cursors.Default
+                If frmNewIcon Is Nothing = False Then frmNewIcon.Cursor = Cursors.Default
             End If
-            boEnd = True
             Me.Cursor = Cursors.Default
             MessageBox.Show("ファイルの読込み中に以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -9,8 +9,8 @@ Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Returns True only after the dialog is confirmed. With no active child, a Tag path, a
-    ''' cancelled dialog or an error, the result stays False.
+    ''' Returns True after saving to the Tag path or to the name confirmed in the dialog. With no
+    ''' active child, a cancelled dialog or an error, the result stays False.
     ''' </summary>
     Friend Function CallIconSave() As Boolean
         Try
@@ -18,6 +18,7 @@ Partial Public Class MainForm
                 ' A non-empty Tag is used as the path to save to without asking.
                 If Me.ActiveMdiChild.Tag <> "" Then
                     IconSave(CStr(Me.ActiveMdiChild.Tag))
+                    CallIconSave = True
                 Else
                     SaveFileDialog1.Filter = "アイコンファイル(*.ico)|*.ico"
                     If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then

@@ -83,6 +83,7 @@ Partial Public Class MainForm
 
                 'ヘッダ部分の書き込み、Reserved 必ず0、タイプ 1 = ICON 、2 = CURSOR、枚数
                 With CurrForm
+                    .FHResourceCount = IconList.Count
                     bw.Write(.FHReserved)
                     bw.Write(.FHResourceType)
                     bw.Write(.FHResourceCount)
@@ -90,8 +91,7 @@ Partial Public Class MainForm
                 End With
                 Try
                     ' The first image starts after the 6-byte header and one 16-byte entry per
-                    ' image, so 3 images give 54. FHResourceCount must equal IconList.Count, or
-                    ' every offset is shifted.
+                    ' image, so 3 images give 54.
                     ImageDataOffset = 6 + (16 * CurrForm.FHResourceCount)
                     myc = New Collection
 

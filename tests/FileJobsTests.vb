@@ -231,4 +231,46 @@ Public Class FileJobsTests
                    End Try
                End Sub)
     End Sub
+    <Fact>
+    Public Sub OpenErrorsLeaveNoWindowAndSaveCountsOnlyTheImagesKept()
+        Ui.Run(Sub()
+                   Try
+                       Open(Path.Combine(Dir, "missing.ico"), expect:="ファイルの読込み中に以下のエラーが発生しました。")
+                       Assert.Equal(0, Ui.Main.MdiChildren.Length)
+
+                       ' A PNG entry that does not decode is left out.
+                       Dim broken = Png(32, 32, Function(i) Color.Red).Take(40).ToArray()
+                       Dim f = Open(Ico("broken.ico", {16, 16, 4, Dib(16, 16, 4)}, {32, 32, 32, broken}, {32, 32, 8, Dib(32, 32, 8)}))
+                       Assert.Equal(2, f.Icons.Count)
+                       Dim saved = Path.Combine(Dir, "kept.ico")
+                       Save(saved)
+                       Assert.Equal(2, Entries(saved).Count)
+                       AssertSameImages(f, Open(saved))
+                   Finally
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAChangedWindowAsksToSave()
+        Ui.Run(Sub()
+                   Dim file = Path.Combine(Dir, "close.ico")
+                   Try
+                       NewIcon("rd16", "rdSize16")
+                       Save(file)
+                       For Each r In {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
+                           Dim f = Open(file)
+                           f.boChanged = True
+                           IO.File.Delete(file)
+                           Assert.StartsWith("このファイルを保存しますか？", Dialogs(Sub() f.Close(), r))
+                           Assert.Equal(r = DialogResult.Cancel, Ui.Main.MdiChildren.Contains(f))
+                           Assert.Equal(r = DialogResult.Yes, IO.File.Exists(file))
+                           If Not IO.File.Exists(file) Then Save(file)
+                       Next
+                   Finally
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
 End Class
