@@ -679,8 +679,11 @@ Partial Public Class MainForm
             '    -----  [アイコンの削除]ダイアログボックスの表示------------ 
             dBoxResult = MessageBox.Show("このアイコンを削除しますか？" & vbCrLf & """" & icoform.strCurrentIcon & """", "アイコンの削除", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If dBoxResult = DialogResult.Yes Then '選択されたアイコンの削除
-                ' Deletes the format currently shown, by its key.
+                ' Deletes the format currently shown, by its key. Removing the selected combo item
+                ' raises SelectedIndexChanged; Loaded False keeps it from switching images midway.
+                icoform.Loaded = False
                 icoform.IconDelete(icoform.strCurrentIcon)
+                icoform.Loaded = True
                 ' Keeps the header count equal to the entries left in Icons.
                 icoform.FHResourceCount -= 1
                 ' Old data is cleared before the remaining formats are shown below.

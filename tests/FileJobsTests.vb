@@ -238,8 +238,9 @@ Public Class FileJobsTests
                        Open(Path.Combine(Dir, "missing.ico"), expect:="ファイルの読込み中に以下のエラーが発生しました。")
                        Assert.Equal(0, Ui.Main.MdiChildren.Length)
 
-                       ' A PNG entry that does not decode is left out.
-                       Dim broken = Png(32, 32, Function(i) Color.Red).Take(40).ToArray()
+                       ' A PNG entry that does not decode (its header fails the CRC) is left out.
+                       Dim broken = Png(32, 32, Function(i) Color.Red)
+                       broken(18) = 9
                        Dim f = Open(Ico("broken.ico", {16, 16, 4, Dib(16, 16, 4)}, {32, 32, 32, broken}, {32, 32, 8, Dib(32, 32, 8)}))
                        Assert.Equal(2, f.Icons.Count)
                        Dim saved = Path.Combine(Dir, "kept.ico")
@@ -268,6 +269,70 @@ Public Class FileJobsTests
                            Assert.Equal(r = DialogResult.Yes, IO.File.Exists(file))
                            If Not IO.File.Exists(file) Then Save(file)
                        Next
+                   Finally
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+    <Fact>
+    Public Sub SavedPaletteLoadsAsTheDefaultForNewIcons()
+        Ui.Run(Sub()
+                   Dim env = Ui.Main.frmEnvironment, old = env.DefPalette256, plt = Path.Combine(Dir, "p.plt")
+                   Dim before = Ui.Main.colDefPalette256.Cast(Of Color).ToList()
+                   Try
+                       Dim m As MyIcon = NewIcon("rd256", "rdSize16").Icons(1)
+                       m.setPaletteRed(0, 1) : m.setPaletteGreen(17, 2) : m.setPaletteBlue(255, 3)
+                       m.savePalette(plt)
+                       env.DefPalette256 = plt
+                       Assert.Equal("", Dialogs(Sub() GetType(MainForm).GetMethod("LoadFromPalette", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ui.Main, {256})))
+                       Assert.Equal(m.pltColors_, CType(NewIcon("rd256", "rdSize32").Icons(1), MyIcon).pltColors_)
+                   Finally
+                       env.DefPalette256 = old
+                       Ui.Main.colDefPalette256.Clear()
+                       before.ForEach(Sub(c) Ui.Main.colDefPalette256.Add(c, CStr(Ui.Main.colDefPalette256.Count)))
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AddingSkipsSizesAndDepthsAlreadyPresent()
+        Ui.Run(Sub()
+                   Dim file = Path.Combine(Dir, "two.ico")
+                   Try
+                       Dim f = NewIcon("rd256", "rdSize32")
+                       NewIcon("rd16", "rdSize16", f)
+                       NewIcon("rd16", "rdSize16", f, "同じ形式のアイコンがすでに存在します。")
+                       Assert.Equal(2, f.Icons.Count)
+                       Save(file)
+
+                       Dim g = NewIcon("rd256", "rdSize32")
+                       NewIcon("rdFull", "rdSize48", g)
+                       Open(file, g, "同じ形式のものが既に存在するため、以下のアイコンは追加されませんでした。" & vbCrLf & "32×32 - 256色")
+                       Assert.Equal({"16×16 - 16色", "32×32 - 256色", "48×48 - FullColor"}, g.cmbFormat.Items.Cast(Of String).OrderBy(Function(k) k))
+                       Assert.Equal("48×48 - FullColor", g.strCurrentIcon)
+                       Save(file)
+                       Assert.Equal(3, Entries(file).Count)
+                   Finally
+                       CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ListTileSwitchesTheImageAndDeleteRemovesItAfterAsking()
+        Ui.Run(Sub()
+                   Try
+                       Dim f = NewIcon("rd256", "rdSize32")
+                       NewIcon("rd16", "rdSize16", f)
+                       Ui.Main.MyFlowLayoutPanel1.MyListItemClick("32×32 - 256色")
+                       Assert.Equal("32×32 - 256色", f.strCurrentIcon)
+                       For Each r In {DialogResult.No, DialogResult.Yes}
+                           Assert.Equal("このアイコンを削除しますか？" & vbCrLf & """32×32 - 256色""", Dialogs(Sub() Ui.Main.IconDelete(f), r))
+                       Next
+                       Assert.Equal({"16×16 - 16色"}, f.cmbFormat.Items.Cast(Of String))
+                       Assert.Equal("16×16 - 16色", f.strCurrentIcon)
+                       Assert.Equal(1, Ui.Main.MyFlowLayoutPanel1.FlowLayoutPanel1.Controls.Count)
                    Finally
                        CloseAll()
                    End Try
