@@ -50,6 +50,7 @@ Public Class FileJobsTests
     End Function
 
     Private Shared Sub Save(ByVal file As String)
+        Directory.CreateDirectory(Dir)
         Assert.Equal("", Dialogs(Sub() Ui.Main.IconSave(file)))
     End Sub
 
@@ -211,7 +212,6 @@ Public Class FileJobsTests
         Ui.Run(Sub()
                    Dim depths = {"rd2", "rd16", "rd256", "rdFull", "rdFullAlpha"}
                    Dim saved = Path.Combine(Dir, "new.ico")
-                   Directory.CreateDirectory(Dir)
                    Try
                        For Each d In depths
                            For Each s In {"rdSize16", "rdSize24", "rdSize32", "rdSize48", "rdSize96", "rdSize128", "rdSize256", "rdCustom"}
