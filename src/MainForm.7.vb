@@ -83,6 +83,7 @@ Partial Public Class MainForm
 
                 'ヘッダ部分の書き込み、Reserved 必ず0、タイプ 1 = ICON 、2 = CURSOR、枚数
                 With CurrForm
+                    .FHResourceCount = IconList.Count
                     bw.Write(.FHReserved)
                     bw.Write(.FHResourceType)
                     bw.Write(.FHResourceCount)
@@ -90,8 +91,7 @@ Partial Public Class MainForm
                 End With
                 Try
                     ' The first image starts after the 6-byte header and one 16-byte entry per
-                    ' image, so 3 images give 54. FHResourceCount must equal IconList.Count, or
-                    ' every offset is shifted.
+                    ' image, so 3 images give 54.
                     ImageDataOffset = 6 + (16 * CurrForm.FHResourceCount)
                     myc = New Collection
 
@@ -165,7 +165,7 @@ Partial Public Class MainForm
                                         Case 1
                                             'ビットマップにおけるサイズ
                                             bImgAryX = .BIWidth \ 8
-                                            If bImgAryX Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
+                                            If .BIWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
                                             If bImgAryX Mod 4 <> 0 Then bImgAryX = bImgAryX + (4 - (bImgAryX Mod 4))
                                             ' 48 is the 40-byte header plus two 4-byte palette
                                             ' entries. 104 and 1064 below hold 16 and 256 entries.
@@ -173,7 +173,7 @@ Partial Public Class MainForm
                                         Case 4
                                             'ビットマップにおけるサイズ
                                             bImgAryX = .BIWidth \ 2
-                                            If bImgAryX Mod 2 <> 0 Then bImgAryX = bImgAryX + 1
+                                            If .BIWidth Mod 2 <> 0 Then bImgAryX = bImgAryX + 1
                                             If bImgAryX Mod 4 <> 0 Then bImgAryX = bImgAryX + (4 - (bImgAryX Mod 4))
                                             .IHIcoDIBSize = 104 + ((.BIHeight / 2) * bImgAryX) + bImgAryY
                                         Case 8
@@ -408,7 +408,7 @@ Partial Public Class MainForm
                                     bImgAryX = .BIWidth \ 8
 
                                     'image byte
-                                    If .IHWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
+                                    If .BIWidth Mod 8 <> 0 Then bImgAryX = bImgAryX + 1
 
                                     bImgAryMod = .BIWidth Mod 8
 
