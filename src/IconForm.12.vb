@@ -210,6 +210,15 @@ Partial Friend Class IconForm
     End Sub
 
     ''' <summary>
+    ''' Under Mono a form's Refresh does not reach the canvas inside Panel1, so the canvas is
+    ''' repainted too (grid switch, Undo, Redo).
+    ''' </summary>
+    Public Overrides Sub Refresh()
+        MyBase.Refresh()
+        MyPanel1.Refresh()
+    End Sub
+
+    ''' <summary>
     ''' rctLineClip spans the two points; its Width and Height are the differences, Paint and
     ''' MouseUp add 1.
     ''' </summary>

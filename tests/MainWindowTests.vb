@@ -112,6 +112,21 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub GridSwitchRepaintsTheCanvas()
+        Ui.Run(Sub()
+                   CloseAll()
+                   Dim f As IconForm = OpenIco(MakeIco(32))
+                   Dim paints As Integer = 0
+                   AddHandler f.MyPanel1.Paint, Sub() paints += 1
+                   Dim grid As Boolean = f.DisplayGrid
+                   Ui.Main.ToolStripMenuItem_Grid.PerformClick()
+                   Assert.NotEqual(grid, f.DisplayGrid)
+                   Assert.True(paints > 0)
+                   CloseAll()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub PreviewSwitchesOnWithTheCurrentImageAndOff()
         Ui.Run(Sub()
                    Dim m As MainForm = Ui.Main
