@@ -15,7 +15,7 @@ Public Class ExtractIconTests
     Public Sub EachIconGroupOpensAWindowWithItsImages()
         Ui.Run(Sub()
                    Dim m As MainForm = Ui.Main
-                   MainWindowTests.CloseAll()
+                   Ui.CloseAll()
                    Dim h As Integer = CInt(Declared("LoadLibraryEx", GetType(ExtractIconTests).Assembly.Location, 0, 2))
                    Assert.NotEqual(0, h)
                    Try
@@ -30,7 +30,7 @@ Public Class ExtractIconTests
                        Dim other As MyIcon = DirectCast(extracted.Icons(ico.IconFormatText), MyIcon)
                        Assert.Equal(Pixels(ico.bmpBuffer), Pixels(other.bmpBuffer))
                    Next
-                   MainWindowTests.CloseAll()
+                   Ui.CloseAll()
                End Sub)
     End Sub
 

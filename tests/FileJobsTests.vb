@@ -54,13 +54,6 @@ Public Class FileJobsTests
         Assert.Equal("", Dialogs(Sub() Ui.Main.IconSave(file)))
     End Sub
 
-    Private Shared Sub CloseAll()
-        Ui.Main.boEnd = True
-        For Each f As IconForm In Ui.Main.MdiChildren
-            f.Text = "" : f.boChanged = False : f.Close()
-        Next
-    End Sub
-
     ''' <summary>A DIB of the test pattern: BITMAPINFOHEADER, palette, colour rows and mask rows, rows padded to 4 bytes.</summary>
     Private Shared Function Dib(ByVal w As Integer, ByVal h As Integer, ByVal bits As Integer) As Byte()
         Dim ms As New MemoryStream, bw As New BinaryWriter(ms)
@@ -203,7 +196,7 @@ Public Class FileJobsTests
                        Assert.Equal(8, Open(saved).Icons.Count)
                    Finally
                        env.PNGIcon = False
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -223,11 +216,11 @@ Public Class FileJobsTests
                                Save(saved)
                                Entries(saved)
                                AssertSameImages(f, Open(saved))
-                               CloseAll()
+                               Ui.CloseAll()
                            Next
                        Next
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -248,7 +241,7 @@ Public Class FileJobsTests
                        Assert.Equal(2, Entries(saved).Count)
                        AssertSameImages(f, Open(saved))
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -270,7 +263,7 @@ Public Class FileJobsTests
                            If Not IO.File.Exists(file) Then Save(file)
                        Next
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -290,7 +283,7 @@ Public Class FileJobsTests
                        env.DefPalette256 = old
                        Ui.Main.colDefPalette256.Clear()
                        before.ForEach(Sub(c) Ui.Main.colDefPalette256.Add(c, CStr(Ui.Main.colDefPalette256.Count)))
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -314,7 +307,7 @@ Public Class FileJobsTests
                        Save(file)
                        Assert.Equal(3, Entries(file).Count)
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -334,7 +327,7 @@ Public Class FileJobsTests
                        Assert.Equal("16×16 - 16色", f.strCurrentIcon)
                        Assert.Equal(1, Ui.Main.MyFlowLayoutPanel1.FlowLayoutPanel1.Controls.Count)
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub

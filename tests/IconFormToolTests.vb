@@ -8,7 +8,7 @@ Imports System.Reflection
 Public Class IconFormToolTests
 
     Private Shared Function NewIcon() As IconForm
-        Answer(Of NewFile)(Sub(d)
+        Ui.Answer(Of NewFile)(Sub(d)
                                d.rd16.Checked = True
                                d.rdSize16.Checked = True
                                d.btnOK.PerformClick()
@@ -21,19 +21,6 @@ Public Class IconFormToolTests
         Return frm
     End Function
 
-    ' Answers the next modal dialog of type T from a timer of the UI thread.
-    Private Shared Sub Answer(Of T As Form)(ByVal act As Action(Of T))
-        Dim tm As New Timer With {.Interval = 50}
-        AddHandler tm.Tick, Sub()
-                                Dim d As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                If d Is Nothing OrElse Not d.Visible Then Exit Sub
-                                tm.Stop()
-                                tm.Dispose()
-                                act(d)
-                            End Sub
-        tm.Start()
-    End Sub
-
     ' A tool window of the main window (its fields are private).
     Private Shared Function Shown(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().First()
@@ -41,10 +28,7 @@ Public Class IconFormToolTests
 
     Private Shared Sub CloseIcon(ByVal frm As IconForm)
         Shown(Of CurrentColorForm)().selectCurrentColor()
-        Ui.Main.boEnd = True
-        frm.Text = ""
-        frm.boChanged = False
-        frm.Close()
+        Ui.CloseIcon(frm)
     End Sub
 
     ' Raises OnMouseDown/OnMouseMove/OnMouseUp/OnDoubleClick of a panel of the window at the
@@ -217,7 +201,7 @@ Public Class IconFormToolTests
                    Dim frm As IconForm = NewIcon()
                    Try
                        Ui.Main.ToolStripButton_Text.PerformClick()
-                       Answer(Of FontDialog)(Sub(d)
+                       Ui.Answer(Of FontDialog)(Sub(d)
                                                  d.txtFontText.Text = "gy"
                                                  d.OK_Button.PerformClick()
                                              End Sub)
@@ -261,7 +245,7 @@ Public Class IconFormToolTests
                    Try
                        Bar(frm)
                        Ui.Main.ToolStripButton_Text.PerformClick()
-                       Answer(Of FontDialog)(Sub(d)
+                       Ui.Answer(Of FontDialog)(Sub(d)
                                                  d.txtFontText.Text = "I"
                                                  d.OK_Button.PerformClick()
                                              End Sub)
@@ -283,7 +267,7 @@ Public Class IconFormToolTests
         Ui.Run(Sub()
                    Dim frm As IconForm = NewIcon()
                    Try
-                       Answer(Of NewFile)(Sub(d)
+                       Ui.Answer(Of NewFile)(Sub(d)
                                               d.rd16.Checked = True
                                               d.rdSize32.Checked = True
                                               d.btnOK.PerformClick()

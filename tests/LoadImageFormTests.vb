@@ -54,12 +54,7 @@ Public Class LoadImageFormTests
     End Function
 
     Private Shared Sub CloseIcon(ByVal frm As IconForm)
-        Ui.Run(Sub()
-                   frm.Text = ""
-                   frm.boChanged = False
-                   Ui.Main.boEnd = True
-                   frm.Close()
-               End Sub)
+        Ui.Run(Sub() Ui.CloseIcon(frm))
     End Sub
 
     ''' <summary>Index of pixel (x, y) in the icon arrays, which run bottom-up.</summary>

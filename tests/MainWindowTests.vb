@@ -6,10 +6,6 @@ Public Class MainWindowTests
         Return GetType(MainForm).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Ui.Main, args)
     End Function
 
-    Private Shared Sub Raise(ByVal item As ToolStripItem, ByVal name As String)
-        GetType(ToolStripItem).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(item, New Object() {EventArgs.Empty})
-    End Sub
-
     ''' <summary>An .ico of 32-bit square images of the given sizes, each filled with one colour.</summary>
     Friend Shared Function MakeIco(ByVal ParamArray sizes() As Integer) As String
         Dim path As String = IO.Path.GetTempFileName() & ".ico"
@@ -37,15 +33,6 @@ Public Class MainWindowTests
         Call_("IconOpen", path, Nothing)
         Return DirectCast(Ui.Main.ActiveMdiChild, IconForm)
     End Function
-
-    Friend Shared Sub CloseAll()
-        Ui.Main.boEnd = True
-        For Each f As IconForm In Ui.Main.MdiChildren
-            f.Text = ""
-            f.boChanged = False
-            f.Close()
-        Next
-    End Sub
 
     <Fact>
     Public Sub SettingsRoundTripIncludingPngIcon()
@@ -86,35 +73,35 @@ Public Class MainWindowTests
     Public Sub FileAndMultiIconMenusFollowTheOpenWindow()
         Ui.Run(Sub()
                    Dim m As MainForm = Ui.Main
-                   CloseAll()
-                   Raise(m.ToolStripMenuItem_File, "OnMouseEnter")
+                   Ui.CloseAll()
+                   Ui.Raise(m.ToolStripMenuItem_File, "OnMouseEnter", EventArgs.Empty)
                    Assert.True(m.ToolStripMenuItem_New.Enabled)
                    Assert.False(m.ToolStripMenuItem_Save.Enabled)
                    Assert.False(m.ToolStripMenuItem_SavePalette.Enabled)
-                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Ui.Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter", EventArgs.Empty)
                    Assert.False(m.ToolStripMenuItem_AddNewIcon.Enabled)
 
                    OpenIco(MakeIco(16))
-                   Raise(m.ToolStripMenuItem_File, "OnMouseEnter")
+                   Ui.Raise(m.ToolStripMenuItem_File, "OnMouseEnter", EventArgs.Empty)
                    Assert.True(m.ToolStripMenuItem_Save.Enabled)
                    Assert.True(m.ToolStripMenuItem_SaveAsImage.Enabled)
                    Assert.False(m.ToolStripMenuItem_SavePalette.Enabled)
-                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Ui.Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter", EventArgs.Empty)
                    Assert.True(m.ToolStripMenuItem_AddNewIcon.Enabled)
                    Assert.False(m.ToolStripMenuItem_DeleteIcon.Enabled)
-                   CloseAll()
+                   Ui.CloseAll()
 
                    OpenIco(MakeIco(32, 16))
-                   Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter")
+                   Ui.Raise(m.ToolStripMenuItem_MultiIcon, "OnMouseEnter", EventArgs.Empty)
                    Assert.True(m.ToolStripMenuItem_DeleteIcon.Enabled)
-                   CloseAll()
+                   Ui.CloseAll()
                End Sub)
     End Sub
 
     <Fact>
     Public Sub GridSwitchRepaintsTheCanvas()
         Ui.Run(Sub()
-                   CloseAll()
+                   Ui.CloseAll()
                    Dim f As IconForm = OpenIco(MakeIco(32))
                    Dim paints As Integer = 0
                    AddHandler f.MyPanel1.Paint, Sub() paints += 1
@@ -122,7 +109,7 @@ Public Class MainWindowTests
                    Ui.Main.ToolStripMenuItem_Grid.PerformClick()
                    Assert.NotEqual(grid, f.DisplayGrid)
                    Assert.True(paints > 0)
-                   CloseAll()
+                   Ui.CloseAll()
                End Sub)
     End Sub
 
@@ -130,7 +117,7 @@ Public Class MainWindowTests
     Public Sub PreviewSwitchesOnWithTheCurrentImageAndOff()
         Ui.Run(Sub()
                    Dim m As MainForm = Ui.Main
-                   CloseAll()
+                   Ui.CloseAll()
                    Dim f As IconForm = OpenIco(MakeIco(32, 16))
                    If m.ToolStripMenuItem_Preview.Checked Then m.ToolStripMenuItem_Preview.PerformClick()
                    Assert.False(f.frmPreviewForm IsNot Nothing AndAlso f.frmPreviewForm.Visible)
@@ -140,7 +127,7 @@ Public Class MainWindowTests
                    Assert.Equal(32, f.frmPreviewForm.MyPictureboxP1.Image.Width)
                    m.ToolStripMenuItem_Preview.PerformClick()
                    Assert.False(f.frmPreviewForm.Visible)
-                   CloseAll()
+                   Ui.CloseAll()
                End Sub)
     End Sub
 End Class

@@ -5,33 +5,14 @@ Public Class ToolWindowTests
 
     ''' <summary>File > New's path with the New dialog answered: 32x32, colour depth from rd.</summary>
     Private Shared Function NewIcon(rd As Func(Of NewFile, RadioButton), Optional f As IconForm = Nothing) As IconForm
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               Dim n = Application.OpenForms.OfType(Of NewFile)().FirstOrDefault()
-                               If n Is Nothing Then Exit Sub
-                               t.Stop()
-                               rd(n).Checked = True
-                               n.rdSize32.Checked = True
-                               n.btnOK.PerformClick()
-                           End Sub
-        t.Start()
+        Ui.Answer(Of NewFile)(Sub(n)
+                                  rd(n).Checked = True
+                                  n.rdSize32.Checked = True
+                                  n.btnOK.PerformClick()
+                              End Sub)
         Ui.Main.IconNew(f)
         Return CType(Ui.Main.ActiveMdiChild, IconForm)
     End Function
-
-    Private Shared Sub CloseAll()
-        For Each f In Ui.Main.MdiChildren.OfType(Of IconForm)().ToList()
-            f.Text = ""
-            f.boChanged = False
-            Ui.Main.boEnd = True
-            f.Close()
-        Next
-    End Sub
-
-    ''' <summary>Raises a control's event as the control itself does (OnClick, OnMouseDown, OnScroll).</summary>
-    Private Shared Sub Raise(c As Control, name As String, e As EventArgs)
-        c.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
-    End Sub
 
     Private Shared Function Tool(Of T As Control)() As T
         Return Ui.Main.Panel1.Controls.OfType(Of T)().First()
@@ -52,7 +33,7 @@ Public Class ToolWindowTests
                        Dim cc = Tool(Of CurrentColorForm)(), cp = Tool(Of ColorPaletteForm)()
                        Dim f = NewIcon(Function(n) n.rd256)
                        ' Entry 83 is column 3, row 5 of the sixteen-wide grid on a 13-pixel pitch.
-                       Raise(cp.MyPalette1, "OnMouseDown", Down(8 + 13 * 3 + 5, 8 + 13 * 5 + 5))
+                       Ui.Raise(cp.MyPalette1, "OnMouseDown", Down(8 + 13 * 3 + 5, 8 + 13 * 5 + 5))
                        Dim p = Icon(f).getPalette()(83)
                        Assert.Equal(83, f.CurrentColorNo)
                        Assert.Equal(Color.FromArgb(255, p.Red, p.Green, p.Blue), cc.pbCurrentColor.BackColor)
@@ -63,7 +44,7 @@ Public Class ToolWindowTests
                        Assert.True(cc.TextBoxRGB_A.Visible)
                        ' The chart's far corner is still inside the chart, whatever the font scaling.
                        Dim sz = cp.MyPicturebox1.ClientSize
-                       Raise(cp.MyPicturebox1, "OnMouseDown", Down(sz.Width - 1, sz.Height - 1))
+                       Ui.Raise(cp.MyPicturebox1, "OnMouseDown", Down(sz.Width - 1, sz.Height - 1))
                        Dim c = CType(cp.MyPicturebox1.BackgroundImage, Bitmap).GetPixel(sz.Width - 1, sz.Height - 1)
                        Assert.Equal(c, g.CurrentColor)
                        Assert.Equal(c, Icon(g).CurrentColor)
@@ -74,7 +55,7 @@ Public Class ToolWindowTests
                        Assert.False(cc.TextBoxRGB_A.Visible)
                        Assert.Equal(83, cp.MyPalette1.SelectPaletteNo)
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -85,7 +66,7 @@ Public Class ToolWindowTests
                    Try
                        Dim cc = Tool(Of CurrentColorForm)(), cp = Tool(Of ColorPaletteForm)()
                        Dim f = NewIcon(Function(n) n.rd16)
-                       Raise(cp.MyPalette1, "OnMouseDown", Down(8 + 13 * 9 + 5, 13))
+                       Ui.Raise(cp.MyPalette1, "OnMouseDown", Down(8 + 13 * 9 + 5, 13))
                        Icon(f).setIconColor(0, 9) : Icon(f).setMaskData(0, 0)
                        f.Activate()
                        cc.TextBoxRGB_G.Text = "100"
@@ -94,7 +75,7 @@ Public Class ToolWindowTests
                        Assert.Equal(100, CInt(cp.MyPalette1.getPaletteColorArray(9).Green))
                        Assert.Equal(Color.FromArgb(255, p.Red, 100, p.Blue), f.bmpBuffer.GetPixel(0, 31))
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -105,17 +86,17 @@ Public Class ToolWindowTests
                    Try
                        Dim cc = Tool(Of CurrentColorForm)()
                        Dim f = NewIcon(Function(n) n.rdFull)
-                       cc.TrackBarRGB_R.Value = 255 : Raise(cc.TrackBarRGB_R, "OnScroll", EventArgs.Empty)
+                       cc.TrackBarRGB_R.Value = 255 : Ui.Raise(cc.TrackBarRGB_R, "OnScroll", EventArgs.Empty)
                        cc.TextBoxRGB_G.Text = "128"
                        Assert.Equal({"30", "255", "255"}, {cc.TextBoxHSV_H.Text, cc.TextBoxHSV_S.Text, cc.TextBoxHSV_V.Text})
                        Assert.Equal(30, cc.TrackBarHSV_H.Value)
                        cc.TextBoxHSV_H.Text = "240"
                        Assert.Equal({"0", "0", "255"}, {cc.TextBoxRGB_R.Text, cc.TextBoxRGB_G.Text, cc.TextBoxRGB_B.Text})
-                       cc.TrackBarHSV_V.Value = 128 : Raise(cc.TrackBarHSV_V, "OnScroll", EventArgs.Empty)
+                       cc.TrackBarHSV_V.Value = 128 : Ui.Raise(cc.TrackBarHSV_V, "OnScroll", EventArgs.Empty)
                        Assert.Equal(128, cc.TrackBarRGB_B.Value)
                        Assert.Equal(Color.FromArgb(255, 0, 0, 128), f.CurrentColor)
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -126,14 +107,14 @@ Public Class ToolWindowTests
                    Try
                        Dim cc = Tool(Of CurrentColorForm)()
                        NewIcon(Function(n) n.rd2)
-                       Raise(cc.pbTransparent, "OnClick", EventArgs.Empty)
+                       Ui.Raise(cc.pbTransparent, "OnClick", EventArgs.Empty)
                        Assert.True(cc.ChkTransparent.Checked)
                        Assert.True(cc.pbSelected.Bounds.Contains(cc.pbTransparent.Bounds))
-                       Raise(cc.pbCurrentColor, "OnClick", EventArgs.Empty)
+                       Ui.Raise(cc.pbCurrentColor, "OnClick", EventArgs.Empty)
                        Assert.False(cc.ChkTransparent.Checked)
                        Assert.True(cc.pbSelected.Bounds.Contains(cc.pbCurrentColor.Bounds))
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub
@@ -146,17 +127,17 @@ Public Class ToolWindowTests
                        Dim f = NewIcon(Function(n) n.rdFullAlpha)
                        Icon(f).setIconColor(0, Color.FromArgb(90, 10, 20, 30)) : Icon(f).setMaskData(0, 0)
                        Ui.Main.ToolStripButton_SuperSyringe.PerformClick()
-                       Raise(ss.MyPicturebox3, "OnClick", EventArgs.Empty)
+                       Ui.Raise(ss.MyPicturebox3, "OnClick", EventArgs.Empty)
                        Assert.Equal(ss.MyPicturebox3.Left - 4, ss.SelectedPic.Left)
                        GetType(IconForm).GetMethod("SuperSyringe", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {0})
                        Assert.Equal(Color.FromArgb(90, 10, 20, 30), ss.MyPicturebox3.BackColor)
 
                        Ui.Main.ToolStripButton_Dot.PerformClick()
-                       Raise(ss.MyPicturebox3, "OnClick", EventArgs.Empty)
+                       Ui.Raise(ss.MyPicturebox3, "OnClick", EventArgs.Empty)
                        Assert.Equal(Color.FromArgb(90, 10, 20, 30), f.CurrentColor)
                        Assert.Equal("90", Tool(Of CurrentColorForm)().TextBoxRGB_A.Text)
                    Finally
-                       CloseAll()
+                       Ui.CloseAll()
                    End Try
                End Sub)
     End Sub

@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
@@ -39,5 +40,37 @@ Public Module Ui
                         End Try
                     End Sub)
         If err IsNot Nothing Then Throw New Exception(err.Message, err)
+    End Sub
+
+    ''' <summary>Closes an icon window without its save prompt, as the code does before its own second Close.</summary>
+    Friend Sub CloseIcon(ByVal f As IconForm)
+        Main.boEnd = True
+        f.Text = ""
+        f.boChanged = False
+        f.Close()
+    End Sub
+
+    Friend Sub CloseAll()
+        For Each f As IconForm In Main.MdiChildren
+            CloseIcon(f)
+        Next
+    End Sub
+
+    ''' <summary>Answers the next modal dialog of type T from a timer of the UI thread.</summary>
+    Friend Sub Answer(Of T As Form)(ByVal act As Action(Of T))
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                Dim d As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                If d Is Nothing OrElse Not d.Visible Then Exit Sub
+                                tm.Stop()
+                                tm.Dispose()
+                                act(d)
+                            End Sub
+        tm.Start()
+    End Sub
+
+    ''' <summary>Raises an event as the control or item itself does (OnClick, OnMouseDown, OnScroll ...).</summary>
+    Friend Sub Raise(ByVal target As Object, ByVal name As String, ByVal e As EventArgs)
+        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
     End Sub
 End Module
