@@ -6,7 +6,8 @@
  * Mono's dllmap (src/App.config) points those DLL names at this library (libwinres.so).
  *
  * The Declares pass module handles, resource handles and resource pointers as 32-bit Integer, so
- * the file is copied into memory below 2 GB (mmap MAP_32BIT) and every handle is an address there.
+ * the file is copied into memory below 2 GB (lowmap: mmap at a low hint address with
+ * MAP_FIXED_NOREPLACE, on x86-64 and Arm alike) and every handle is an address there.
  */
 #define _GNU_SOURCE
 #include <stdint.h>
@@ -32,6 +33,17 @@ typedef int (*enumresnameproc)(void *, void *, void *, void *);
 
 static void *ptr(int h) { return (void *)(uintptr_t)(uint32_t)h; }
 static int hnd(const void *p) { return (int)(uint32_t)(uintptr_t)p; }
+
+/* anonymous memory below 2 GB: tries hint addresses from 1 MB up, 1 MB apart, until one is free */
+static void *lowmap(size_t len)
+{
+	for (uintptr_t at = 0x100000; at < 0x80000000u && len <= 0x80000000u - at; at += 0x100000) {
+		void *p = mmap((void *)at, len, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
+		if (p == (void *)at) return p;
+		if (p != MAP_FAILED) munmap(p, len); /* a kernel without MAP_FIXED_NOREPLACE took it as a plain hint */
+	}
+	return MAP_FAILED;
+}
 
 static uint32_t rd16(const uint8_t *b, uint32_t o) { return b[o] | b[o + 1] << 8; }
 static uint32_t rd32(const uint8_t *b, uint32_t o) { return rd16(b, o) | rd16(b, o + 2) << 16; }
@@ -122,7 +134,7 @@ int LoadLibraryExA(const char *path, int hFile, int flags)
 	long size = ftell(f);
 	if (size < 64 || size > 0x40000000L) { fclose(f); return 0; }
 	size_t maplen = HDR + (size_t)size;
-	module_t *m = mmap(NULL, maplen, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+	module_t *m = lowmap(maplen);
 	if (m == MAP_FAILED) { fclose(f); return 0; }
 	rewind(f);
 	size_t got = fread((uint8_t *)m + HDR, 1, (size_t)size, f);
@@ -180,7 +192,7 @@ int EnumResourceNamesA(void *hModule, void *lpszType, enumresnameproc lpEnumFunc
 			size_t len;
 			if (!in(m, off, 2)) continue;
 			len = name_room(m, off);
-			char *s = mmap(NULL, len, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+			char *s = lowmap(len);
 			if (s == MAP_FAILED) return 0;
 			name_utf8(m, off, s);
 			go = lpEnumFunc(hModule, lpszType, s, lParam);

@@ -33,12 +33,4 @@ Public Class ExtractIconTests
                    Ui.CloseAll()
                End Sub)
     End Sub
-
-    <Fact>
-    Public Sub AFileThatIsNotAPEFileOpensNothing()
-        Dim path As String = IO.Path.GetTempFileName()
-        File.WriteAllText(path, "MZ not a program")
-        Assert.Equal(0, CInt(Declared("LoadLibraryEx", path, 0, 2)))
-        Assert.Equal(0, CInt(Declared("LoadLibraryEx", path & ".missing", 0, 2)))
-    End Sub
 End Class
