@@ -87,5 +87,7 @@ Partial Friend Class IconForm
         ' Set 2. panel as child of 1. panel
         Me.MyPanel2.Parent = Me.MyPanel1
         Me.Loaded = True
+        ' A loader that called init before the window was loaded gets its canvas laid out here.
+        ToolStripButton_cmbZoom_SelectedIndexChanged(Me, e)
     End Sub
 End Class

@@ -225,6 +225,21 @@ Public Class FileJobsTests
                End Sub)
     End Sub
     <Fact>
+    Public Sub AnOpenedIconsCanvasIsLaidOutAtItsZoomAsANewOnesIs()
+        Ui.Run(Sub()
+                   Dim file = Path.Combine(Dir, "zoom.ico")
+                   Try
+                       Dim n = NewIcon("rd16", "rdSize24")
+                       Save(file)
+                       Dim f = Open(file)
+                       Assert.Equal(New Size(24 * 8 + 2, 24 * 8 + 2), f.MyPanel1.Size)
+                       Assert.Equal(n.MyPanel1.Bounds, f.MyPanel1.Bounds)
+                   Finally
+                       Ui.CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+    <Fact>
     Public Sub OpenErrorsLeaveNoWindowAndSaveCountsOnlyTheImagesKept()
         Ui.Run(Sub()
                    Try
