@@ -190,6 +190,8 @@ Partial Friend Class IconForm
         For Each bmp As Bitmap In New Bitmap() {bmpBuffer, bmpLine, bmpSquare, bmpFont, bmpFontMaster}
             If bmp IsNot Nothing Then bmp.Dispose()
         Next
+        ' With no other icon window left, the main window is cleared.
+        If MainForm.MdiChildren.All(Function(f) f Is Me) Then MainForm.ClearAll()
 
     End Sub
 

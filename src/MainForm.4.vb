@@ -2,7 +2,7 @@ Imports System.IO
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub ClearAll()
+    Friend Sub ClearAll()
         Call IconDataClear()
         ToolStripButton_Save.Enabled = False
         ToolStripButton_SavetoHtml.Enabled = False
@@ -13,9 +13,11 @@ Partial Public Class MainForm
         ToolStripMenuItem_SavetoHtml.Enabled = False
         ToolStripMenuItem_Undo.Enabled = False
         ToolStripMenuItem_Redo.Enabled = False
-        ' The preview image is cleared before the window is hidden.
-        frmPreviewForm.SetNewImage(Nothing)
-        frmPreviewForm.Hide()
+        ' The preview image is cleared before the window is hidden. The preview form may not exist.
+        If Not frmPreviewForm Is Nothing Then
+            frmPreviewForm.SetNewImage(Nothing)
+            frmPreviewForm.Hide()
+        End If
         frmSuperSyringeForm.Hide()
         frmColorPaletteForm.deleteColorPaletteArray()
         frmColorPaletteForm.Hide()
@@ -149,12 +151,14 @@ Partial Public Class MainForm
             End If
             frmLoadImageForm.Close()
             '保存メニュー使用可能
-            ToolStripMenuItem_Save.Enabled = True
-            ToolStripMenuItem_SaveAs.Enabled = True
-            ToolStripMenuItem_SavePalette.Enabled = True
-            ToolStripMenuItem_SavetoHtml.Enabled = True
-            ToolStripButton_Save.Enabled = True
-            ToolStripButton_SavetoHtml.Enabled = True
+            If DlgResult = DialogResult.OK Then
+                ToolStripMenuItem_Save.Enabled = True
+                ToolStripMenuItem_SaveAs.Enabled = True
+                ToolStripMenuItem_SavePalette.Enabled = True
+                ToolStripMenuItem_SavetoHtml.Enabled = True
+                ToolStripButton_Save.Enabled = True
+                ToolStripButton_SavetoHtml.Enabled = True
+            End If
             boEnd = True
         Catch ex As Exception
             boEnd = True

@@ -283,6 +283,20 @@ Public Class FileJobsTests
                End Sub)
     End Sub
     <Fact>
+    Public Sub ClosingTheLastIconWindowClearsTheMainWindow()
+        Ui.Run(Sub()
+                   Try
+                       Ui.CloseAll()
+                       Dim f = NewIcon("rd16", "rdSize16")
+                       Assert.StartsWith("このファイルを保存しますか？", Dialogs(Sub() f.Close(), DialogResult.No))
+                       Assert.Equal(0, Ui.Main.MyFlowLayoutPanel1.FlowLayoutPanel1.Controls.Count)
+                       Assert.False(Ui.Main.ToolStripMenuItem_SaveAs.Enabled)
+                   Finally
+                       Ui.CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+    <Fact>
     Public Sub SavedPaletteLoadsAsTheDefaultForNewIcons()
         Ui.Run(Sub()
                    Dim env = Ui.Main.frmEnvironment, old = env.DefPalette256, plt = Path.Combine(Dir, "p.plt")
