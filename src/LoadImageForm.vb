@@ -186,8 +186,6 @@ Partial Public Class LoadImageForm
     Private Sub LoadImageForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         pbLoadImage.Image.Dispose()
         pbLoadImageAll.Image.Dispose()
-        pbLoadImage.ImageLocation = ""
-        pbLoadImageAll.ImageLocation = ""
     End Sub
 
     ''' <summary>
@@ -205,13 +203,11 @@ Partial Public Class LoadImageForm
             setLoadImage(strFileName)
         End If
 
-        pbLoadImage.ImageLocation = strFileName
-        ' pbLoadImage and pbLoadImageAll each get their own bitmap made from a GDI bitmap handle,
-        ' separate from bmpLoadImage; FormClosed disposes both.
-        pbLoadImage.Image = System.Drawing.Bitmap.FromHbitmap(bmpLoadImage.GetHbitmap())
+        ' pbLoadImage and pbLoadImageAll each get their own copy of bmpLoadImage; FormClosed
+        ' disposes both.
+        pbLoadImage.Image = New Bitmap(bmpLoadImage)
 
-        pbLoadImageAll.ImageLocation = strFileName
-        pbLoadImageAll.Image = System.Drawing.Bitmap.FromHbitmap(bmpLoadImage.GetHbitmap())
+        pbLoadImageAll.Image = New Bitmap(bmpLoadImage)
 
         If pbLoadImage.Width >= pbLoadImage.Image.Width Then
             intFWidth = pbLoadImage.Image.Width
