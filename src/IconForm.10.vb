@@ -201,6 +201,7 @@ Partial Friend Class IconForm
             End If
             ' 0 marks undo as the last history step. Redo sets 1.
             intRedoUndoFlg = 0
+            boChanged = True
             Me.Refresh()
         End If
         MyIcon = Nothing
@@ -281,6 +282,7 @@ Partial Friend Class IconForm
 
             End If
             intRedoUndoFlg = 1
+            boChanged = True
             Me.Refresh()
         End If
         MyIcon = Nothing

@@ -78,10 +78,11 @@ Partial Friend Class IconForm
                         ' a time; a tie (square box) walks along Y.
                         If tmpRect.Width > tmpRect.Height Then
 
-                            YPos = ptFirstPoint.Y
+                            YPos = ptFirstPoint.Y + Line_add_x * yStep
 
                             ' Both branches are Bresenham-style accumulators over the major
-                            ' axis, with the span shortened by Line_add_x at each end. This
+                            ' axis, walked from Line_add_x inside each end, as the preview
+                            ' draws it, with the span shortened to match. This
                             ' one starts a at minus the run and works in doubled units, so the
                             ' minor step falls halfway. For example, width 5, height 3 and
                             ' thickness 1 start a at -4, add 6 per pixel and step when a
@@ -91,7 +92,7 @@ Partial Friend Class IconForm
 
                                 a = -Math.Abs(tmpRect.Width) + 1 + Line_add_x * 2
 
-                                For xPos = ptFirstPoint.X To ptSecondPoint.X Step xStep
+                                For xPos = ptFirstPoint.X + Line_add_x * xStep To ptSecondPoint.X - Line_add_x * xStep Step xStep
 
                                     a += Math.Abs(tmpRect.Height) * 2 - Line_add_x * 4
 
@@ -105,7 +106,7 @@ Partial Friend Class IconForm
                             Else
                                 'ショートライン(カドがとんがる)
 
-                                For xPos = ptFirstPoint.X To ptSecondPoint.X Step xStep
+                                For xPos = ptFirstPoint.X + Line_add_x * xStep To ptSecondPoint.X - Line_add_x * xStep Step xStep
 
                                     ' a is not reset in this variant; it starts at 0 from the
                                     ' assignment at the top of this case.
@@ -125,14 +126,14 @@ Partial Friend Class IconForm
                             ' This mirrors the branch above with the axes swapped: Y advances
                             ' every pixel, and X steps by xStep when the accumulator
                             ' overflows.
-                            xPos = ptFirstPoint.X
+                            xPos = ptFirstPoint.X + Line_add_x * xStep
 
                             If tmpRect.Height - Line_add_x * 2 < tmpRect.Width * 2 - Line_add_x * 4 Then
                                 'ベリーショートライン(すっきり)
 
                                 a = -Math.Abs(tmpRect.Height) + 1 + Line_add_x * 2
 
-                                For YPos = ptFirstPoint.Y To ptSecondPoint.Y Step yStep
+                                For YPos = ptFirstPoint.Y + Line_add_x * yStep To ptSecondPoint.Y - Line_add_x * yStep Step yStep
 
                                     a += Math.Abs(tmpRect.Width) * 2 - Line_add_x * 4
 
@@ -146,7 +147,7 @@ Partial Friend Class IconForm
                             Else
                                 'ショートライン(カドがとんがる)
 
-                                For YPos = ptFirstPoint.Y To ptSecondPoint.Y Step yStep
+                                For YPos = ptFirstPoint.Y + Line_add_x * yStep To ptSecondPoint.Y - Line_add_x * yStep Step yStep
 
                                     ' As in the X-major variant, a starts at 0 here.
                                     a += Math.Abs(tmpRect.Width) - Line_add_x * 2
@@ -855,6 +856,8 @@ Partial Friend Class IconForm
                 boMouseDown = False
                 boMouseUP = True
                 MainForm.CmdPaintTool = 1
+                ' The canvas is repainted from bmpBuffer, replacing the shape's preview.
+                MyPanel1.Invalidate()
             End If
 
         Catch ex As Exception

@@ -66,6 +66,8 @@ Partial Class SuperSyringeForm
                 If MainForm.ActiveMdiChild IsNot Nothing AndAlso Me.frmCurrentColorForm IsNot Nothing Then
                     ' Assumes the active child is an IconForm; CType throws for any other type.
                     With CType(MainForm.ActiveMdiChild, IconForm)
+                        ' フォーカスを現在の色画面に移動 (the transparent slot is left)
+                        Me.frmCurrentColorForm.selectCurrentColor()
                         If .SupportsAlpha = True Then
                             Me.frmCurrentColorForm.Color_Change(CType(sender, MyPicturebox).BackColor, True, True)
                         Else

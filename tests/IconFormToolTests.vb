@@ -68,7 +68,7 @@ Public Class IconFormToolTests
     End Function
 
     ' Draws on a new icon (after setup, if any) with the tool of the button, compares the map, then
-    ' Undo gives the map before back and Redo the drawing.
+    ' Undo gives the map before back and Redo the drawing, each marking the icon changed.
     Private Shared Sub DrawUndoRedo(ByVal button As ToolStripButton, ByVal setup As Action(Of IconForm), ByVal draw As Action(Of IconForm), ByVal expected As String)
         Ui.Run(Sub()
                    Dim frm As IconForm = NewIcon()
@@ -79,10 +79,14 @@ Public Class IconFormToolTests
                        draw(frm)
                        Assert.Equal(expected, Map(frm))
                        Assert.Equal(1, Ui.Main.CmdPaintTool)
+                       frm.boChanged = False
                        Ui.Main.ToolStripButton_Undo.PerformClick()
                        Assert.Equal(before, Map(frm))
+                       Assert.True(frm.boChanged)
+                       frm.boChanged = False
                        Ui.Main.ToolStripButton_Redo.PerformClick()
                        Assert.Equal(expected, Map(frm))
+                       Assert.True(frm.boChanged)
                    Finally
                        CloseIcon(frm)
                    End Try
@@ -148,6 +152,27 @@ Public Class IconFormToolTests
         DrawUndoRedo(Ui.Main.ToolStripButton_CircleFill, Nothing, Sub(frm) Stroke(frm, 3, 4, 9, 7),
                      Rows("tttttttttttttttt", "#######ttttttttt", "#########ttttttt", "##########tttttt",
                           "##########tttttt", "##########tttttt", "#########ttttttt", "#######ttttttttt"))
+    End Sub
+
+    <Fact>
+    Public Sub AWidth3LineIsStoredAsItsPreviewInsideTheDraggedBox()
+        Ui.Run(Sub()
+                   Dim frm As IconForm = NewIcon()
+                   Try
+                       Ui.Main.MyListItem21.SelectItem(2)
+                       Ui.Main.ToolStripButton_Line.PerformClick()
+                       Mouse(frm, frm.MyPanel1, "OnMouseDown", 1, 2)
+                       Mouse(frm, frm.MyPanel1, "OnMouseMove", 12, 5)
+                       Dim line As Bitmap = GetType(IconForm).GetField("bmpLine", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+                       Dim preview As String = String.Concat(From y In Enumerable.Range(0, 16) From x In Enumerable.Range(0, 17) Select If(x = 16, vbLf, If(line.GetPixel(x, y).A = 0, "t", "#")))
+                       Mouse(frm, frm.MyPanel1, "OnMouseUp", 12, 5)
+                       Assert.Equal(preview, Map(frm))
+                       Assert.Equal(Rows("tttttttttttttttt", "tttttttttttttttt", "tt#####ttttttttt", "t###########tttt", "tt###########ttt", "ttttttt#####tttt"), Map(frm))
+                   Finally
+                       Ui.Main.MyListItem21.SelectItem(0)
+                       CloseIcon(frm)
+                   End Try
+               End Sub)
     End Sub
 
     <Fact>
