@@ -334,16 +334,6 @@ Partial Friend Class IconForm
                         e.Cancel = True
                 End Select
             End If
-            If e.Cancel = False Then
-                ' Clearing Text and boChanged before calling Close again makes the nested
-                ' FormClosing skip the prompt. It also makes this branch fail, which stops the
-                ' recursion.
-                If Me.Text <> "" Then
-                    Me.Text = ""
-                    boChanged = False
-                    Me.Close()
-                End If
-            End If
         Catch ex As Exception
             MessageBox.Show("ファイルを閉じるで以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -287,7 +287,9 @@ Public Class FileJobsTests
         Ui.Run(Sub()
                    Try
                        Ui.CloseAll()
-                       Dim f = NewIcon("rd16", "rdSize16")
+                       Dim f = NewIcon("rd16", "rdSize16"), g = NewIcon("rd256", "rdSize32")
+                       Assert.StartsWith("このファイルを保存しますか？", Dialogs(Sub() g.Close(), DialogResult.No))
+                       Assert.Equal({CType(f.Icons(1), MyIcon).IconFormatText}, Ui.Main.MyFlowLayoutPanel1.FlowLayoutPanel1.Controls.Cast(Of Control).Select(Function(c) c.Name))
                        Assert.StartsWith("このファイルを保存しますか？", Dialogs(Sub() f.Close(), DialogResult.No))
                        Assert.Equal(0, Ui.Main.MyFlowLayoutPanel1.FlowLayoutPanel1.Controls.Count)
                        Assert.False(Ui.Main.ToolStripMenuItem_SaveAs.Enabled)
