@@ -1911,7 +1911,9 @@ Partial Public Class LoadImageForm
     Private Sub pbLoadImage_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pbLoadImage.Paint
         ' Draws the loaded image 1:1 (destination and source rectangles are the same size),
         ' starting at the scroll values. A point in pbLoadImage plus the scroll values is
-        ' therefore an image pixel, which btnOK's crop relies on.
+        ' therefore an image pixel, which btnOK's crop relies on. The box has first painted its
+        ' own Image unscrolled; clearing it keeps that from showing through transparent pixels.
+        e.Graphics.Clear(Panel2.BackColor)
         e.Graphics.DrawImage(pbLoadImageAll.Image, _
                             New Rectangle(0, 0, pbLoadImage.Right, pbLoadImage.Bottom), _
                        HScrollBar1.Value, _

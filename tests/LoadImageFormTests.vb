@@ -154,6 +154,30 @@ Public Class LoadImageFormTests
     End Sub
 
     <Fact>
+    Public Sub TheScrolledRangeViewShowsNothingOfTheUnscrolledPicture()
+        Dim pic As New Bitmap(900, 800, PixelFormat.Format32bppArgb)
+        Using g As Graphics = Graphics.FromImage(pic)
+            g.FillRectangle(Brushes.Red, 0, 0, 60, 60)
+            g.FillRectangle(New SolidBrush(Color.FromArgb(128, Color.Lime)), 60, 0, 60, 60)
+        End Using
+        Dim shot As New Bitmap(300, 300)
+        Dim frm As IconForm = Convert(pic, {{0, 4}}, Sub(d)
+                                                          d.HScrollBar1.Value = 60
+                                                          d.pbLoadImage.DrawToBitmap(shot, New Rectangle(0, 0, 300, 300))
+                                                      End Sub)
+        CloseIcon(frm)
+        ' Scrolled by the red square's width: the half-transparent square is drawn once over the
+        ' back colour, and the transparent part next to it shows nothing of the unscrolled picture
+        Dim ref As New Bitmap(1, 1)
+        Using g As Graphics = Graphics.FromImage(ref)
+            g.Clear(SystemColors.ControlDark)
+            g.FillRectangle(New SolidBrush(Color.FromArgb(128, Color.Lime)), 0, 0, 1, 1)
+        End Using
+        Assert.Equal(ref.GetPixel(0, 0), shot.GetPixel(30, 30))
+        Assert.Equal(SystemColors.ControlDark.ToArgb, shot.GetPixel(90, 30).ToArgb)
+    End Sub
+
+    <Fact>
     Public Sub FormatsAlreadyInTheWindowAreReportedAndSkippedAndCancelMakesNothing()
         Dim pic As New Bitmap(24, 24, PixelFormat.Format32bppArgb)
         Using g As Graphics = Graphics.FromImage(pic)
