@@ -335,9 +335,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxRGB_R.Text = "" Then
+        If TextBoxRGB_R.Text = "" OrElse Not IsNumeric(TextBoxRGB_R.Text) OrElse CDbl(TextBoxRGB_R.Text) < 0 Then
             TextBoxRGB_R.Text = "0"
-        ElseIf CInt(TextBoxRGB_R.Text) > 255 Then
+        ElseIf CDbl(TextBoxRGB_R.Text) > 255 Then
             TextBoxRGB_R.Text = CStr(255)
         End If
 
@@ -431,9 +431,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxRGB_G.Text = "" Then
+        If TextBoxRGB_G.Text = "" OrElse Not IsNumeric(TextBoxRGB_G.Text) OrElse CDbl(TextBoxRGB_G.Text) < 0 Then
             TextBoxRGB_G.Text = "0"
-        ElseIf CInt(TextBoxRGB_G.Text) > 255 Then
+        ElseIf CDbl(TextBoxRGB_G.Text) > 255 Then
             TextBoxRGB_G.Text = CStr(255)
         End If
 
@@ -517,9 +517,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxRGB_B.Text = "" Then
+        If TextBoxRGB_B.Text = "" OrElse Not IsNumeric(TextBoxRGB_B.Text) OrElse CDbl(TextBoxRGB_B.Text) < 0 Then
             TextBoxRGB_B.Text = "0"
-        ElseIf CInt(TextBoxRGB_B.Text) > 255 Then
+        ElseIf CDbl(TextBoxRGB_B.Text) > 255 Then
             TextBoxRGB_B.Text = CStr(255)
         End If
 
@@ -872,9 +872,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxHSV_H.Text = "" Then
+        If TextBoxHSV_H.Text = "" OrElse Not IsNumeric(TextBoxHSV_H.Text) OrElse CDbl(TextBoxHSV_H.Text) < 0 Then
             TextBoxHSV_H.Text = "0"
-        ElseIf CInt(TextBoxHSV_H.Text) > 359 Then
+        ElseIf CDbl(TextBoxHSV_H.Text) > 359 Then
             TextBoxHSV_H.Text = CStr(359)
         End If
         ' The text is normalised, for example "042" to "42", with the flag off so the rewrite does
@@ -918,9 +918,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxHSV_S.Text = "" Then
+        If TextBoxHSV_S.Text = "" OrElse Not IsNumeric(TextBoxHSV_S.Text) OrElse CDbl(TextBoxHSV_S.Text) < 0 Then
             TextBoxHSV_S.Text = "0"
-        ElseIf CInt(TextBoxHSV_S.Text) > 255 Then
+        ElseIf CDbl(TextBoxHSV_S.Text) > 255 Then
             TextBoxHSV_S.Text = CStr(255)
         End If
         ChangeColorFlg = False
@@ -972,9 +972,9 @@ Public Class CurrentColorForm
             Exit Sub
         End If
 
-        If TextBoxHSV_V.Text = "" Then
+        If TextBoxHSV_V.Text = "" OrElse Not IsNumeric(TextBoxHSV_V.Text) OrElse CDbl(TextBoxHSV_V.Text) < 0 Then
             TextBoxHSV_V.Text = "0"
-        ElseIf CInt(TextBoxHSV_V.Text) > 255 Then
+        ElseIf CDbl(TextBoxHSV_V.Text) > 255 Then
             TextBoxHSV_V.Text = CStr(255)
         End If
 
@@ -1354,11 +1354,15 @@ Public Class CurrentColorForm
     End Sub
 
     Private Sub TextBoxRGB_A_Leave(sender As Object, e As EventArgs) Handles TextBoxRGB_A.Leave
+        If TextBoxRGB_A.Text = "" Then
+            TextBoxRGB_A.Text = CStr(TrackBarRGB_A.Value)
+        End If
     End Sub
     ''' <summary>
     ''' Unlike the R, G and B handlers, this one has no check against the track bar value and none
     ''' for empty RGB boxes. Any write to this box while the flag is True, including one from
-    ''' TrackBarRGB_A_Scroll, runs the full update.
+    ''' TrackBarRGB_A_Scroll, runs the full update. An empty alpha box applies nothing; the Leave
+    ''' handler refills it from the track bar.
     ''' </summary>
     Private Sub TextBoxRGB_A_TextChanged(sender As Object, e As EventArgs) Handles TextBoxRGB_A.TextChanged
         If ChangeColorFlg = False Then
@@ -1366,8 +1370,10 @@ Public Class CurrentColorForm
         End If
 
         If TextBoxRGB_A.Text = "" Then
+            Exit Sub
+        ElseIf Not IsNumeric(TextBoxRGB_A.Text) OrElse CDbl(TextBoxRGB_A.Text) < 0 Then
             TextBoxRGB_A.Text = "0"
-        ElseIf CInt(TextBoxRGB_A.Text) > 255 Then
+        ElseIf CDbl(TextBoxRGB_A.Text) > 255 Then
             TextBoxRGB_A.Text = CStr(255)
         End If
         TrackBarRGB_A.Value = CInt(TextBoxRGB_A.Text)

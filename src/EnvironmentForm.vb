@@ -383,10 +383,10 @@ Friend Class EnvironmentForm
             txtP256.Text = "1"
         Else
             ' Setting Text here raises TextChanged again. The second pass finds the value already
-            ' in range and stops. MaxLength 3 keeps the text at most 999, so CInt cannot overflow.
-            If (CInt(txtP256.Text) <= 1) Then
+            ' in range and stops. A pasted text that is not a number becomes 1 as well.
+            If (Not IsNumeric(txtP256.Text) OrElse CDbl(txtP256.Text) <= 1) Then
                 txtP256.Text = "1"
-            ElseIf (CInt(txtP256.Text) >= 254) Then
+            ElseIf (CDbl(txtP256.Text) >= 254) Then
                 ' For example, "999" becomes "254". The bounds match the "(1～254)" label.
                 txtP256.Text = CStr(254)
             End If
@@ -477,9 +477,9 @@ Friend Class EnvironmentForm
         Else
             ' The bounds match the "(1～14)" label. For example, "20" becomes "14" and "0" becomes
             ' "1".
-            If (CInt(txtP16.Text) <= 1) Then
+            If (Not IsNumeric(txtP16.Text) OrElse CDbl(txtP16.Text) <= 1) Then
                 txtP16.Text = "1"
-            ElseIf (CInt(txtP16.Text) >= 14) Then
+            ElseIf (CDbl(txtP16.Text) >= 14) Then
                 txtP16.Text = CStr(14)
             End If
         End If

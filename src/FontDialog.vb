@@ -182,6 +182,7 @@ Public Class FontDialog
         Else
             chkUnderLine.Enabled = False
         End If
+        ff_.Dispose()
     End Sub
     ' フォントスタイルを変えた時にプレビューを更新
     Private Sub ElementChange()
@@ -190,21 +191,21 @@ Public Class FontDialog
             ' フォントスタイルを受け取る変数をクリア
             fntStyle_ = 0
             ' 太字なら
-            If chkBold.Checked = True Then
+            If chkBold.Checked = True AndAlso chkBold.Enabled = True Then
                 ' Plain assignment is enough here because fntStyle_ was just cleared. The later
                 ' styles are added with Or; Bold and Italic give 1 Or 2 = 3.
                 fntStyle_ = FontStyle.Bold
             End If
             ' イタリックなら
-            If chkItalic.Checked = True Then
+            If chkItalic.Checked = True AndAlso chkItalic.Enabled = True Then
                 fntStyle_ = fntStyle_ Or FontStyle.Italic
             End If
             ' 打ち消し線なら
-            If chkStrikeout.Checked = True Then
+            If chkStrikeout.Checked = True AndAlso chkStrikeout.Enabled = True Then
                 fntStyle_ = fntStyle_ Or FontStyle.Strikeout
             End If
             ' 下線なら
-            If chkUnderLine.Checked = True Then
+            If chkUnderLine.Checked = True AndAlso chkUnderLine.Enabled = True Then
                 fntStyle_ = fntStyle_ Or FontStyle.Underline
             End If
             ' The size list holds only whole numbers, so CInt always succeeds.

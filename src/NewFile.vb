@@ -163,9 +163,9 @@ Friend Class NewFile
         ' because the new value is in range.
         If TextBox1.Text = "" Then
             TextBox1.Text = "1"
-        ElseIf CInt(TextBox1.Text) < 1 Then
+        ElseIf Not IsNumeric(TextBox1.Text) OrElse CDbl(TextBox1.Text) < 1 Then
             TextBox1.Text = 1
-        ElseIf CInt(TextBox1.Text) > 256 Then
+        ElseIf CDbl(TextBox1.Text) > 256 Then
             TextBox1.Text = 256
         End If
     End Sub
@@ -217,9 +217,9 @@ Friend Class NewFile
     Private Sub TextBox2_TextChanged(sender As Object, e As EventArgs) Handles TextBox2.TextChanged
         If TextBox2.Text = "" Then
             TextBox2.Text = "1"
-        ElseIf CInt(TextBox2.Text) < 1 Then
+        ElseIf Not IsNumeric(TextBox2.Text) OrElse CDbl(TextBox2.Text) < 1 Then
             TextBox2.Text = 1
-        ElseIf CInt(TextBox2.Text) > 256 Then
+        ElseIf CDbl(TextBox2.Text) > 256 Then
             TextBox2.Text = 256
         End If
     End Sub

@@ -362,4 +362,24 @@ Public Class FileJobsTests
                    End Try
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub CustomSizeBoxesClampAPastedTextThatIsNoNumberOrTooLong()
+        Ui.Run(Sub()
+                   Dim err As Exception = Nothing, sizes As String() = Nothing
+                   Ui.Answer(Of NewFile)(Sub(d)
+                                             Try
+                                                 d.rdCustom.Checked = True
+                                                 d.TextBox1.Text = "12ab" : d.TextBox2.Text = "9e9"
+                                                 sizes = {d.TextBox1.Text, d.TextBox2.Text}
+                                             Catch ex As Exception
+                                                 err = ex
+                                             End Try
+                                             d.btnCancel.PerformClick()
+                                         End Sub)
+                   Ui.Main.IconNew()
+                   Assert.Null(err)
+                   Assert.Equal({"1", "256"}, sizes)
+               End Sub)
+    End Sub
 End Class

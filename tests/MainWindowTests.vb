@@ -130,4 +130,23 @@ Public Class MainWindowTests
                    Ui.CloseAll()
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ColourCountBoxesClampAPastedTextThatIsNoNumberOrTooLarge()
+        Ui.Run(Sub()
+                   Dim env As EnvironmentForm = Ui.Main.frmEnvironment
+                   Dim p256 As String = env.txtP256.Text, p16 As String = env.txtP16.Text
+                   Try
+                       env.txtP256.Text = "1-5"
+                       env.txtP16.Text = "ab"
+                       Assert.Equal({"1", "1"}, {env.txtP256.Text, env.txtP16.Text})
+                       env.txtP256.Text = "9e9"
+                       env.txtP16.Text = "9e9"
+                       Assert.Equal({"254", "14"}, {env.txtP256.Text, env.txtP16.Text})
+                   Finally
+                       env.txtP256.Text = p256
+                       env.txtP16.Text = p16
+                   End Try
+               End Sub)
+    End Sub
 End Class

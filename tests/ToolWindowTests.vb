@@ -141,4 +141,38 @@ Public Class ToolWindowTests
                    End Try
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub PastedOutOfRangeValuesAreClampedAndAnEmptiedAlphaBoxWaits()
+        Ui.Run(Sub()
+                   Try
+                       Dim cc = Tool(Of CurrentColorForm)()
+                       Dim f = NewIcon(Function(n) n.rdFullAlpha)
+                       cc.TextBoxRGB_R.Text = "100"
+                       cc.TextBoxRGB_R.Text = "-5"
+                       Assert.Equal({"0", "0"}, {cc.TextBoxRGB_R.Text, CStr(cc.TrackBarRGB_R.Value)})
+                       cc.TextBoxHSV_H.Text = "-30"
+                       cc.TextBoxHSV_V.Text = "99999999999"
+                       Assert.Equal({"0", "255"}, {cc.TextBoxHSV_H.Text, cc.TextBoxHSV_V.Text})
+                       Assert.Equal(Color.FromArgb(255, 255, 255, 255), f.CurrentColor)
+                       cc.TextBoxRGB_A.Text = "-5"
+                       Assert.Equal({"0", "0"}, {cc.TextBoxRGB_A.Text, CStr(cc.TrackBarRGB_A.Value)})
+
+                       ' Deleting the digits to type anew applies nothing until a digit comes; leaving
+                       ' the box empty puts the value back.
+                       cc.TextBoxRGB_A.Text = "200"
+                       cc.TextBoxRGB_A.Text = ""
+                       Assert.Equal("", cc.TextBoxRGB_A.Text)
+                       Assert.Equal(200, f.CurrentColor.A)
+                       cc.TextBoxRGB_A.Text = "1"
+                       cc.TextBoxRGB_A.Text = "12"
+                       Assert.Equal(Color.FromArgb(12, 255, 255, 255), f.CurrentColor)
+                       cc.TextBoxRGB_A.Text = ""
+                       Ui.Raise(cc.TextBoxRGB_A, "OnLeave", EventArgs.Empty)
+                       Assert.Equal("12", cc.TextBoxRGB_A.Text)
+                   Finally
+                       Ui.CloseAll()
+                   End Try
+               End Sub)
+    End Sub
 End Class
