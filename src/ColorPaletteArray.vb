@@ -256,6 +256,7 @@ Friend Class ColorPaletteArray
         ' OnPaint is called directly, so the branch is chosen by CancelSelection and SelectChange
         ' as they stand. With both False, the whole grid is redrawn.
         Me.OnPaint(ev)
+        ev.Graphics.Dispose()
 
     End Sub
 
@@ -325,6 +326,7 @@ Friend Class ColorPaletteArray
                 ' swatch on each side. SelectPalette's invalidated rectangle covers exactly this
                 ' area.
                 e.Graphics.DrawRectangle(pn, stdrect)
+                pn.Dispose()
 
                 For i = 0 To PaletteCount
                     If SupportsAlpha Then
@@ -332,12 +334,13 @@ Friend Class ColorPaletteArray
                     Else
                         reserved = 255
                     End If
-                    e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(reserved, getPalette()(i).Red, getPalette()(i).Green, getPalette()(i).Blue)), LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
-                    e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 0, 0, 0)), LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
+                    Using br As New SolidBrush(Color.FromArgb(reserved, getPalette()(i).Red, getPalette()(i).Green, getPalette()(i).Blue)), pnb As New Pen(Color.FromArgb(255, 0, 0, 0))
+                        e.Graphics.FillRectangle(br, LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
+                        e.Graphics.DrawRectangle(pnb, LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
+                    End Using
                 Next i
             End If
         End If
-        e.Dispose()
     End Sub
 
     Private Sub ColorPaletteArray_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown

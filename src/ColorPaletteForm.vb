@@ -128,6 +128,7 @@ Public Class ColorPaletteForm
         ' GetPixel reads a copy of the background image at the mouse position.
         Dim bmp As New Bitmap(MyPicturebox1.BackgroundImage)
         Dim ret As Color = bmp.GetPixel(e.X, e.Y)
+        bmp.Dispose()
         frmCurrentColorForm.Color_Change(ret, True, True)
     End Sub
     Friend Function getPaletteColor(ByVal paletteno As Byte) As Color

@@ -409,9 +409,9 @@ Friend Class MyIcon
     ''' </summary>
     Public Sub setIconColorArray(ByRef clrArray() As Object)
         If TypeOf clrArray(0) Is Color Then
-            IconColorsFull_ = clrArray.Clone
+            IconColorsFull_ = Array.ConvertAll(clrArray, Function(o) CType(o, Color))
         Else
-            IconColors_ = clrArray.Clone
+            IconColors_ = Array.ConvertAll(clrArray, Function(o) CByte(o))
         End If
     End Sub
 

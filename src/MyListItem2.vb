@@ -14,7 +14,7 @@ Public Class MyListItem2
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         flowdirection_ = FlowLayoutPanel1.FlowDirection
-        flppadding_ = FlowLayoutPanel1.Margin
+        flppadding_ = FlowLayoutPanel1.Padding
     End Sub
     <System.ComponentModel.Category("表示")> _
     Public Property FlowDirection() As FlowDirection
@@ -64,8 +64,9 @@ Public Class MyListItem2
                         Return I
                     End If
                 Next
+                Return -1
             Else
-                ' Only single mode reports a position; any other mode gives -1.
+                ' Only single mode reports a position; any other mode, or no selection, gives -1.
                 Return -1
             End If
         End Get
@@ -92,7 +93,8 @@ Public Class MyListItem2
             ' never clears the only selection.
             SelectItem(indx, True)
         Else
-            SelectItem(indx, selected)
+            ' selected is the picture's state before the click, so the click toggles it.
+            SelectItem(indx, Not selected)
         End If
     End Sub
 End Class
@@ -135,6 +137,7 @@ Friend Class MyListPicture
         ' OnPaint Eventを起こします
         Dim g As Graphics = Me.CreateGraphics()
         OnPaint(New PaintEventArgs(g, New Rectangle(0, 0, Me.Width, Me.Height)))
+        g.Dispose()
 
     End Sub
     Public Property Selected() As Boolean
@@ -161,9 +164,10 @@ Friend Class MyListPicture
             e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
             ' Alpha 128 of 255 lays a half-opaque cyan over the image, so the picture stays
             ' visible under the highlight.
-            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(128, 0, 255, 255)), New Rectangle(0, 0, Me.Width, Me.Height))
+            Using br As New SolidBrush(Color.FromArgb(128, 0, 255, 255))
+                e.Graphics.FillRectangle(br, New Rectangle(0, 0, Me.Width, Me.Height))
+            End Using
         End If
-        e.Dispose()
     End Sub
 
 End Class

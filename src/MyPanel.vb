@@ -37,12 +37,14 @@ Public Class MyPanel
         Dim pe As New PaintEventArgs(CreateGraphics, wkrect)
 
         OnPaint(pe)
+        pe.Graphics.Dispose()
     End Sub
     Friend Sub CallPaint()
 
         Dim pe As New PaintEventArgs(CreateGraphics, New Rectangle(0, 0, Width, Height))
 
         OnPaint(pe)
+        pe.Graphics.Dispose()
     End Sub
 #End Region
 End Class

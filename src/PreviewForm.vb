@@ -10,6 +10,7 @@ Public Class PreviewForm
         Panel1.AutoScroll = False
         If MyPictureboxP1.Image IsNot Nothing Then
             MyPictureboxP1.Image.Dispose()
+            MyPictureboxP1.Image = Nothing
         End If
         If wkrect.Left <> -1000 AndAlso wkrect.Width <> -1000 Then
             ' Without Manual, Windows chooses the start position and ignores the location set
@@ -23,7 +24,10 @@ Public Class PreviewForm
     Friend Sub SetNewImage(ByRef bmp As Bitmap)
         With Me
             If bmp Is Nothing Then
-                MyPictureboxP1.Image.Dispose()
+                If MyPictureboxP1.Image IsNot Nothing Then
+                    MyPictureboxP1.Image.Dispose()
+                    MyPictureboxP1.Image = Nothing
+                End If
             Else
                 If MyPictureboxP1.Image IsNot Nothing Then
                     MyPictureboxP1.Image.Dispose()
@@ -64,7 +68,6 @@ Public Class PreviewForm
                     e.Graphics.DrawImage(MyPictureboxP1.Image, 0, 0)
                 End If
             End If
-            e.Dispose()
         Catch ex As Exception
             MessageBox.Show("描画中にエラーが発生しました。" & vbCrLf & ex.Message, _
                             "アプリケーションエラー", _

@@ -382,4 +382,30 @@ Public Class FileJobsTests
                    Assert.Equal({"1", "256"}, sizes)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub PictureListReportsNoSelectionAndClicksToggleWhenAnyMaySelect()
+        Ui.Run(Sub()
+                   Using l As New MyListItem2
+                       For i = 1 To 3 : l.AddPicture(New Bitmap(8, 8)) : Next
+                       Assert.Equal(-1, l.SelectedIndex)
+                       Dim pics = l.FlowLayoutPanel1.Controls.OfType(Of MyListPicture)().ToArray()
+                       Ui.Raise(pics(2), "OnClick", EventArgs.Empty)
+                       Assert.Equal(2, l.SelectedIndex)
+                       l.SelectOption = enmSelectOption.Any
+                       Ui.Raise(pics(0), "OnClick", EventArgs.Empty)
+                       Ui.Raise(pics(2), "OnClick", EventArgs.Empty)
+                       Assert.Equal({True, False, False}, pics.Select(Function(p) p.Selected))
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub IconColoursStoreFromAnObjectArray()
+        Dim ic As New MyIcon
+        ic.setIconColorArray(New Object() {Color.Red, Color.FromArgb(7, 1, 2, 3)})
+        Assert.Equal(Color.FromArgb(7, 1, 2, 3), ic.IconColorsFull_(1))
+        ic.setIconColorArray(New Object() {CByte(4), CByte(9)})
+        Assert.Equal(New Byte() {4, 9}, ic.IconColors_)
+    End Sub
 End Class

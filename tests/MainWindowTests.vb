@@ -149,4 +149,24 @@ Public Class MainWindowTests
                    End Try
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub PreviewLetsGoOfItsImageWhenClearedOrStartedAgain()
+        Ui.Run(Sub()
+                   Dim p As New PreviewForm
+                   Try
+                       ' ClearAll's call on a preview that holds no image.
+                       p.SetNewImage(Nothing)
+                       Dim bmp As New Bitmap(16, 16)
+                       p.SetNewImage(bmp)
+                       p.SetNewImage(Nothing)
+                       Assert.Null(p.MyPictureboxP1.Image)
+                       p.SetNewImage(bmp)
+                       p.Init(Ui.Main.rcPreview)
+                       Assert.Null(p.MyPictureboxP1.Image)
+                   Finally
+                       p.Dispose()
+                   End Try
+               End Sub)
+    End Sub
 End Class
