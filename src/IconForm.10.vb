@@ -388,6 +388,8 @@ Partial Friend Class IconForm
                 End If
             Next iY
         Next iX
+        myGraphics1.Dispose()
+        myBrush.Dispose()
 
         ' The old bitmap is disposed before bmpFont is replaced with a copy of the recoloured
         ' clone.
@@ -627,6 +629,7 @@ Partial Friend Class IconForm
                 myGraphics1.DrawImage(bmpFont, rc, intSrcStartX, intSrcStartY, intSrcEndX - intSrcStartX + 1, intSrcEndY - intSrcStartY + 1, System.Drawing.GraphicsUnit.Pixel)
             End If
             myPath.Dispose()
+            myRegion.Dispose()
 
 Quit:
 

@@ -72,6 +72,7 @@ Partial Friend Class IconForm
         ' The region keeps each non-transparent cell at Zoom size, plus one-pixel strips along the
         ' four edges, so part of the frame stays visible even where the text is transparent.
         MyPanel2.Region = New Region(grPath)
+        grPath.Dispose()
 
         '' レンダリング設定の変更
         e.Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
@@ -503,7 +504,7 @@ Partial Friend Class IconForm
 
         MyPanel1.ResumeLayout()
         HScrollBar1.ResumeLayout()
-        HScrollBar1.ResumeLayout()
+        VScrollBar1.ResumeLayout()
     End Sub
 #End Region
 #Region " バー表示、非表示に関わらず、キープするレートを格納する "

@@ -62,17 +62,17 @@ Partial Friend Class IconForm
     '**************************************
 
     ''' <summary>
-    ''' Returns Object: the raw palette index for 4-bit and 8-bit icons, and an opaque Color looked
-    ''' up from the palette at CurrentColorNo otherwise. Callers must handle both kinds of value.
+    ''' Returns Object: the raw palette index for 1-bit, 4-bit and 8-bit icons, and an opaque Color
+    ''' looked up from the palette at CurrentColorNo otherwise. Callers must handle both kinds of value.
     ''' </summary>
     Public Function getCurrentColorNo()
         Dim CurrentIcon As MyIcon
         CurrentIcon = Icons(strCurrentIcon)
 
-        ' The "^" operator yields a Double, so this compares the palette size as 16.0 or 256.0. A
-        ' 1-bit icon (2 colors) falls through to Case Else together with 24 and 32 bits.
+        ' The "^" operator yields a Double, so this compares the palette size as 2.0, 16.0 or
+        ' 256.0. 24 and 32 bits fall through to Case Else.
         Select Case (2 ^ CurrentIcon.BIBitCnts)
-            Case 16, 256
+            Case 2, 16, 256
                 Return Me.CurrentColorNo
             Case Else
                 Return Color.FromArgb(255, _
@@ -580,16 +580,16 @@ Partial Friend Class IconForm
                 MainForm.ToolStripMenuItem_Redo.Enabled = .RedoEnabled
             End With
 
-            If boMouseEnabled_org = True Then
-                Me.boMouseEnabled = True
-                Me.Cursor = Cursors.Default
-            End If
-
         Catch ex As Exception
             MessageBox.Show("以下のエラーが発生しました。" & vbCrLf & ex.Message, _
                             "アプリケーションエラー", _
                             MessageBoxButtons.OK, _
                             MessageBoxIcon.Error)
+        Finally
+            If boMouseEnabled_org = True Then
+                Me.boMouseEnabled = True
+                Me.Cursor = Cursors.Default
+            End If
         End Try
 
     End Sub

@@ -34,7 +34,7 @@ Partial Friend Class IconForm
                 End If
             Next
             ' intWork past the right end means no matching pixel remains in the range.
-            If intWork <= intCurrentRightX Then
+            If intWork <= intCurrentRightX AndAlso intIndexEnd <= intMaxX Then
                 intX = intWork
                 stcSeed(intIndexEnd).leftX = intX
                 For intWork = intX To intCurrentRightX
@@ -328,6 +328,8 @@ Partial Friend Class IconForm
                             rect = Nothing
                     End Select
                 Next
+                foreBrush.Dispose()
+                objBrush.Dispose()
                 ' Neighbour rows are scanned only while the seed array has room.
                 If intIndexEnd < intMaxX Then
                     intWork = intWork - 1

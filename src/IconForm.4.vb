@@ -36,6 +36,7 @@ Partial Friend Class IconForm
                     ' and pen 1 does not shift it.
                     DrawShape(PaintGr, PaintBrush, rctClipRect2.X + penAdjust, rctClipRect2.Y + penAdjust, penSize, Module1.enmDrawShapeMode.Pen)
                     PaintGr.Dispose()
+                    PaintBrush.Dispose()
                     ' The screen uses SourceOver so that transparent canvas pixels let the
                     ' checkerboard drawn first show through.
                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
@@ -223,19 +224,19 @@ Partial Friend Class IconForm
                         Dim roi As Rectangle
                         Dim cr As Rectangle
                         With roi
-                            ' roi is the span of source pixels that covers the view, and cr is its
-                            ' zoomed size plus the offset of the scroll position inside the first
-                            ' cell. srcR is the part of cr that is actually shown. Example with
-                            ' Zoom 8, scroll 21 and clip width 100: roi.X is 2, cr.X is 5,
-                            ' roi.Width is 12 and cr.Width is 96.
-                            .X = HScrollBar1.Value \ Zoom
-                            .Y = VScrollBar1.Value \ Zoom
+                            ' roi is the span of source pixels that covers the clip, and cr is its
+                            ' zoomed size plus the offset of the scrolled clip position inside the
+                            ' first cell. srcR is the part of cr that is actually shown. Example
+                            ' with Zoom 8, scroll 21 and a clip at 0 of width 100: roi.X is 2, cr.X
+                            ' is 5, roi.Width is 12 and cr.Width is 96.
+                            .X = (HScrollBar1.Value + e.ClipRectangle.X) \ Zoom
+                            .Y = (VScrollBar1.Value + e.ClipRectangle.Y) \ Zoom
                             .Width = e.ClipRectangle.Width \ Zoom
                             .Height = e.ClipRectangle.Height \ Zoom
                         End With
                         With cr
-                            .X = HScrollBar1.Value - roi.X * Zoom
-                            .Y = VScrollBar1.Value - roi.Y * Zoom
+                            .X = HScrollBar1.Value + e.ClipRectangle.X - roi.X * Zoom
+                            .Y = VScrollBar1.Value + e.ClipRectangle.Y - roi.Y * Zoom
                             .Width = roi.Width * Zoom
                             .Height = roi.Height * Zoom
                         End With
@@ -246,21 +247,21 @@ Partial Friend Class IconForm
                         End With
                         Dim instR As Rectangle = srcR
                         With instR
-                            .X = HScrollBar1.Value
-                            .Y = VScrollBar1.Value
+                            .X = HScrollBar1.Value + e.ClipRectangle.X
+                            .Y = VScrollBar1.Value + e.ClipRectangle.Y
                         End With
-                        ' If the scroll is not on a cell boundary, srcR would run past cr. Two
+                        ' If the scrolled clip is off a cell boundary, srcR would run past cr. Two
                         ' extra cells cover the partial cells at both ends, so in the example
                         ' cr.Width becomes 112 and srcR covers 5 to 105. When only the clip width
                         ' is uneven, one extra cell is enough.
-                        If HScrollBar1.Value Mod Zoom <> 0 Then
+                        If (HScrollBar1.Value + e.ClipRectangle.X) Mod Zoom <> 0 Then
                             roi.Width = roi.Width + 2
                             cr.Width = cr.Width + Zoom * 2
                         ElseIf e.ClipRectangle.Width Mod Zoom <> 0 Then
                             roi.Width = roi.Width + 1
                             cr.Width = cr.Width + Zoom
                         End If
-                        If VScrollBar1.Value Mod Zoom <> 0 Then
+                        If (VScrollBar1.Value + e.ClipRectangle.Y) Mod Zoom <> 0 Then
                             roi.Height = roi.Height + 2
                             cr.Height = cr.Height + Zoom * 2
                         ElseIf e.ClipRectangle.Height Mod Zoom <> 0 Then
@@ -312,6 +313,8 @@ Partial Friend Class IconForm
                         End If
                     End If
                     PaintGr.Dispose()
+                    PaintBrush.Dispose()
+                    tPaintBrush.Dispose()
                     ' Only this branch sets boPaintDone.
                     boPaintDone = True
                 Case 11, 12 '四角(枠), 四角(カラー)
@@ -394,6 +397,7 @@ Partial Friend Class IconForm
                         If rctEraser.Width <= penSize OrElse rctEraser.Height <= penSize Then
                             Dim bgClear As New SolidBrush(Color.FromArgb(0, 0, 0, 0)) 'Colors.Transparent
                             GrNew.FillRectangle(bgClear, roi.X, roi.Y, rctEraser.Width + 1, rctEraser.Height + 1)
+                            bgClear.Dispose()
                         Else
                             ClearPen.Alignment = Drawing2D.PenAlignment.Center
                             Dim ox As Integer = CInt(Math.Truncate(penSize / 2))
@@ -405,6 +409,7 @@ Partial Friend Class IconForm
                             ' The edge lines start one pixel inside roi, so the corner pixel is
                             ' cleared separately.
                             GrNew.FillRectangle(bgClear, roi.X, roi.Y, 1, 1)
+                            bgClear.Dispose()
                             GrNew.DrawLine(ClearPen, rctEraser.X + ox - oy, rctEraser.Y + rctEraser.Height, rctEraser.X + ox - oy, rctEraser.Y)
                             GrNew.DrawLine(ClearPen, rctEraser.X + rctEraser.Width, rctEraser.Y + ox - oy, rctEraser.X, rctEraser.Y + ox - oy)
                             GrNew.DrawLine(ClearPen, rctEraser.X, rctEraser.Y + rctEraser.Height - ox, rctEraser.X + rctEraser.Width, rctEraser.Y + rctEraser.Height - ox)
@@ -415,6 +420,7 @@ Partial Friend Class IconForm
                         'D2Dモードのみ初期化する
                         Dim bgClear As New SolidBrush(Color.FromArgb(0, 0, 0, 0)) 'Colors.Transparent)
                         GrNew.FillRectangle(bgClear, roi.X, roi.Y, roi.Width, roi.Height)
+                        bgClear.Dispose()
                     End If
 
                     ' With SourceCopy on GrNew, a transparent brush cuts alpha-0 pixels into the
@@ -472,14 +478,14 @@ Partial Friend Class IconForm
                     Dim roi3 As Rectangle
                     Dim cr As Rectangle
                     With roi3
-                        .X = HScrollBar1.Value \ Zoom
-                        .Y = VScrollBar1.Value \ Zoom
+                        .X = (HScrollBar1.Value + e.ClipRectangle.X) \ Zoom
+                        .Y = (VScrollBar1.Value + e.ClipRectangle.Y) \ Zoom
                         .Width = e.ClipRectangle.Width \ Zoom
                         .Height = e.ClipRectangle.Height \ Zoom
                     End With
                     With cr
-                        .X = HScrollBar1.Value - roi3.X * Zoom
-                        .Y = VScrollBar1.Value - roi3.Y * Zoom
+                        .X = HScrollBar1.Value + e.ClipRectangle.X - roi3.X * Zoom
+                        .Y = VScrollBar1.Value + e.ClipRectangle.Y - roi3.Y * Zoom
                         .Width = roi3.Width * Zoom
                         .Height = roi3.Height * Zoom
                     End With
@@ -490,17 +496,17 @@ Partial Friend Class IconForm
                     End With
                     Dim instR As Rectangle = srcR
                     With instR
-                        .X = HScrollBar1.Value
-                        .Y = VScrollBar1.Value
+                        .X = HScrollBar1.Value + e.ClipRectangle.X
+                        .Y = VScrollBar1.Value + e.ClipRectangle.Y
                     End With
-                    If HScrollBar1.Value Mod Zoom <> 0 Then
+                    If (HScrollBar1.Value + e.ClipRectangle.X) Mod Zoom <> 0 Then
                         roi3.Width = roi3.Width + 2
                         cr.Width = cr.Width + Zoom * 2
                     ElseIf e.ClipRectangle.Width Mod Zoom <> 0 Then
                         roi3.Width = roi3.Width + 1
                         cr.Width = cr.Width + Zoom
                     End If
-                    If VScrollBar1.Value Mod Zoom <> 0 Then
+                    If (VScrollBar1.Value + e.ClipRectangle.Y) Mod Zoom <> 0 Then
                         roi3.Height = roi3.Height + 2
                         cr.Height = cr.Height + Zoom * 2
                     ElseIf e.ClipRectangle.Height Mod Zoom <> 0 Then
@@ -517,6 +523,9 @@ Partial Friend Class IconForm
                     GrNew2.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                     GrNew2.DrawImage(z, New Rectangle(0, 0, cr.Width, cr.Height), roi3.X, roi3.Y, roi3.Width, roi3.Height, GraphicsUnit.Pixel)
                     GrNew2.Dispose()
+                    GrNew.Dispose()
+                    z.Dispose()
+                    brushCurr.Dispose()
                     e.Graphics.DrawImage(MainForm.bmpHatchBack(Zoom - 1), e.ClipRectangle, instR, GraphicsUnit.Pixel)
                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
                     e.Graphics.DrawImage(z2, e.ClipRectangle, srcR, GraphicsUnit.Pixel)
@@ -721,19 +730,20 @@ Partial Friend Class IconForm
                         End If
                     End If
                     penTmp.Dispose()
+                    Circlebrush.Dispose()
 
                     Dim bi As MyIcon = Icons.Item(strCurrentIcon)
                     Dim roi As Rectangle
                     Dim cr As Rectangle
                     With roi
-                        .X = HScrollBar1.Value \ Zoom
-                        .Y = VScrollBar1.Value \ Zoom
+                        .X = (HScrollBar1.Value + e.ClipRectangle.X) \ Zoom
+                        .Y = (VScrollBar1.Value + e.ClipRectangle.Y) \ Zoom
                         .Width = e.ClipRectangle.Width \ Zoom
                         .Height = e.ClipRectangle.Height \ Zoom
                     End With
                     With cr
-                        .X = HScrollBar1.Value - roi.X * Zoom
-                        .Y = VScrollBar1.Value - roi.Y * Zoom
+                        .X = HScrollBar1.Value + e.ClipRectangle.X - roi.X * Zoom
+                        .Y = VScrollBar1.Value + e.ClipRectangle.Y - roi.Y * Zoom
                         .Width = roi.Width * Zoom
                         .Height = roi.Height * Zoom
                     End With
@@ -744,17 +754,17 @@ Partial Friend Class IconForm
                     End With
                     Dim instR As Rectangle = srcR
                     With instR
-                        .X = HScrollBar1.Value
-                        .Y = VScrollBar1.Value
+                        .X = HScrollBar1.Value + e.ClipRectangle.X
+                        .Y = VScrollBar1.Value + e.ClipRectangle.Y
                     End With
-                    If HScrollBar1.Value Mod Zoom <> 0 Then
+                    If (HScrollBar1.Value + e.ClipRectangle.X) Mod Zoom <> 0 Then
                         roi.Width = roi.Width + 2
                         cr.Width = cr.Width + Zoom * 2
                     ElseIf e.ClipRectangle.Width Mod Zoom <> 0 Then
                         roi.Width = roi.Width + 1
                         cr.Width = cr.Width + Zoom
                     End If
-                    If VScrollBar1.Value Mod Zoom <> 0 Then
+                    If (VScrollBar1.Value + e.ClipRectangle.Y) Mod Zoom <> 0 Then
                         roi.Height = roi.Height + 2
                         cr.Height = cr.Height + Zoom * 2
                     ElseIf e.ClipRectangle.Height Mod Zoom <> 0 Then
@@ -771,6 +781,8 @@ Partial Friend Class IconForm
                     GrNew.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                     GrNew.DrawImage(pz, New Rectangle(0, 0, cr.Width, cr.Height), roi.X, roi.Y, roi.Width, roi.Height, GraphicsUnit.Pixel)
                     GrNew.Dispose()
+                    pzG.Dispose()
+                    pz.Dispose()
                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceCopy
                     e.Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
                     e.Graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.Half
@@ -931,6 +943,7 @@ Partial Friend Class IconForm
                     GrNew2.SmoothingMode = Drawing2D.SmoothingMode.None
                     GrNew2.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                     GrNew2.DrawImage(bmpBuffer, New Rectangle(0, 0, cr3.Width, cr3.Height), roi2, GraphicsUnit.Pixel)
+                    GrNew2.Dispose()
                     PaintGr.Dispose()
                     ' The backdrop and grid are sampled at scroll plus clip position, so the
                     ' checkerboard stays fixed to the canvas while scrolling.

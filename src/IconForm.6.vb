@@ -811,6 +811,7 @@ Partial Friend Class IconForm
                         ' The ellipse area goes back into bmpBuffer at its original place and
                         ' replaces it outright, since g uses SourceCopy.
                         g.DrawImage(bmpCircle, New Rectangle(copyRect.X, copyRect.Y, copyRect.Width, copyRect.Height), 0, 0, bmpCircle.Width, bmpCircle.Height, GraphicsUnit.Pixel)
+                        bmpCircle.Dispose()
 
                         g.Dispose()
 

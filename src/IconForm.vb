@@ -434,8 +434,8 @@ Partial Friend Class IconForm
 
     Friend ReadOnly Property IconFormatText() As String
         Get
-            ' Returns the first item in sorted order, not the selected one. An empty list throws.
-            Return cmbFormat.Items(0).ToString()
+            ' Returns the selected item's text.
+            Return cmbFormat.Text
         End Get
     End Property
 

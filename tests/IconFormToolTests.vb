@@ -314,4 +314,41 @@ Public Class IconFormToolTests
                    End Try
                End Sub)
     End Sub
+
+    ' Paints the canvas as the framework does when only clip needs it, into a bitmap of the panel's size.
+    Private Shared Function Painted(ByVal frm As IconForm, ByVal clip As Rectangle) As Bitmap
+        Dim b As New Bitmap(frm.MyPanel1.Width, frm.MyPanel1.Height)
+        Dim g As Graphics = Graphics.FromImage(b)
+        Ui.Raise(frm.MyPanel1, "OnPaint", New PaintEventArgs(g, clip))
+        g.Dispose()
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub APartialRepaintWhileDraggingAShapeShowsThatPartOfTheView()
+        For Each button As ToolStripButton In {Ui.Main.ToolStripButton_Line, Ui.Main.ToolStripButton_Square, Ui.Main.ToolStripButton_Circle}
+            Ui.Run(Sub()
+                       Dim frm As IconForm = NewIcon()
+                       Try
+                           Bar(frm)
+                           button.PerformClick()
+                           Mouse(frm, frm.MyPanel1, "OnMouseDown", 2, 2)
+                           Mouse(frm, frm.MyPanel1, "OnMouseMove", 12, 9)
+                           Dim z As Integer = frm.Zoom
+                           Dim clip As New Rectangle(8 * z + 3, 3 * z + 1, 6 * z, 5 * z)
+                           Dim full As Bitmap = Painted(frm, New Rectangle(Point.Empty, frm.MyPanel1.Size))
+                           Dim part As Bitmap = Painted(frm, clip)
+                           For x As Integer = 0 To 15
+                               For y As Integer = 0 To 15
+                                   Dim p As New Point(x * z + z \ 2, y * z + z \ 2)
+                                   If clip.Contains(p) Then Assert.True(full.GetPixel(p.X, p.Y) = part.GetPixel(p.X, p.Y), button.Name & " " & x & "," & y)
+                               Next
+                           Next
+                           Mouse(frm, frm.MyPanel1, "OnMouseUp", 12, 9)
+                       Finally
+                           CloseIcon(frm)
+                       End Try
+                   End Sub)
+        Next
+    End Sub
 End Class
