@@ -73,8 +73,7 @@ Partial Friend Class IconForm
 
         frmicn.FHReserved = 0       'Reserved; must be 0 
         frmicn.FHResourceType = 1   '2 bytes—Resource type (1 for icons) 
-        ' This is raised before any early exit below, so it also grows for images that are
-        ' skipped.
+        ' Each early exit below lowers it again, so it counts only the images added.
         frmicn.FHResourceCount = CObj(frmicn.FHResourceCount) + 1       'Number of icons in this resource 
 
         With icn
@@ -133,6 +132,8 @@ Partial Friend Class IconForm
                 ' skipped and nothing is added.
                 If ReferenceEquals(frmicn.Icons, Nothing) = False Then
                     If frmicn.Icons.Contains(.IconFormatText) = True Then
+                        frmicn.FHResourceCount -= 1
+                        bmpPng.Dispose()
                         Exit Sub
                     End If
                 End If
@@ -166,7 +167,6 @@ Partial Friend Class IconForm
                         ' the bit depth the directory entry gave.
                         If colourKey.Count > 256 Then .IHReserved3 = 24
                 End Select
-                m.Close()
 
                 ' A directory byte of 0 stands for 256. If either side is 256, both are written as
                 ' 0.
@@ -200,8 +200,9 @@ Partial Friend Class IconForm
                         .setMaskDataSize(intIconImageSize)
 
                         ' Palette entries keep the order in which the scan first met each colour,
-                        ' top row first. Alpha goes into the reserved byte.
-                        For i = 1 To colourKey.Count
+                        ' top row first, as many as the palette holds. Alpha goes into the
+                        ' reserved byte.
+                        For i = 1 To Math.Min(colourKey.Count, CInt(.getPaletteSize()) + 1)
                             rgb = colourKey.Item(i)
                             .setPaletteBlue(i - 1, rgb.B)
                             .setPaletteGreen(i - 1, rgb.G)
@@ -217,7 +218,7 @@ Partial Friend Class IconForm
                                 intColorIndex = (intIconSizeY - intSizeY - 1) * intIconSizeX + intSizeX
                                 intColor = 0
                                 ' A pixel with no matching palette entry gets index 0.
-                                For i = 0 To colourKey.Count - 1
+                                For i = 0 To Math.Min(colourKey.Count - 1, CInt(.getPaletteSize()))
                                     If .getPalette()(i).Blue = rgb.B AndAlso .getPalette()(i).Green = rgb.G AndAlso .getPalette()(i).Red = rgb.R Then
                                         intColor = i
                                         Exit For
@@ -255,6 +256,8 @@ Partial Friend Class IconForm
                             Next
                         Next
                 End Select
+                m.Close()
+                bmpPng.Dispose()
                 ' Only 32-bit images are flagged as carrying alpha.
                 If .IHReserved3 = 32 Then
                     .SupportsAlpha = True
@@ -288,7 +291,7 @@ Partial Friend Class IconForm
                 .IHIcoDIBOffset = 22
                 '上記の４バイトをベースに書き込み先のポインタを進める。
                 'マーシャリングを使うことにより、2進数を変換せずに読み込める。
-                If iri.size < 40 Then Exit Sub
+                If iri.size < 40 Then frmicn.FHResourceCount -= 1 : Exit Sub
                 ' These fields are read in BITMAPINFOHEADER order and advance intOffset by exactly
                 ' 40 bytes, so the palette reads below start right after them.
                 .BISize = System.Runtime.InteropServices.Marshal.ReadInt32(hinst, intOffset)
@@ -363,7 +366,7 @@ Partial Friend Class IconForm
                         .IHReserved3 = 4
                         intByteImage = 0
                         intByteImage = .BIWidth \ 2
-                        If intByteImage Mod 2 <> 0 Then intByteImage = intByteImage + 1
+                        If .BIWidth Mod 2 <> 0 Then intByteImage = intByteImage + 1
                         If intByteImage Mod 4 <> 0 Then intByteImage = intByteImage + (4 - (intByteImage Mod 4))
                         .IHIcoDIBSize = 104 + (.BIHeight / 2 * intByteImage) + intMaskSize
                         .BIBitCnts = 4
@@ -377,7 +380,7 @@ Partial Friend Class IconForm
                         .IHReserved3 = 1
                         intByteImage = 0
                         intByteImage = .BIWidth \ 8
-                        If intByteImage = 0 Then intByteImage = intByteImage + 1
+                        If .BIWidth Mod 8 <> 0 Then intByteImage = intByteImage + 1
                         If intByteImage Mod 4 <> 0 Then intByteImage = intByteImage + (4 - (intByteImage Mod 4))
                         .IHIcoDIBSize = 48 + (.BIHeight / 2 * intByteImage) + intMaskSize
                         .BIBitCnts = 1
@@ -388,6 +391,7 @@ Partial Friend Class IconForm
                 ' image is given up here unless iri.size covers the header, palette, colour rows
                 ' and mask. On this exit nothing is added to Icons.
                 If Not DibDataFits(.BIWidth, .BIHeight, .BIBitCnts, iri.size) Then
+                    frmicn.FHResourceCount -= 1
                     Exit Sub
                 End If
 
@@ -410,6 +414,7 @@ Partial Friend Class IconForm
 
                 If ReferenceEquals(frmicn.Icons, Nothing) = False Then
                     If frmicn.Icons.Contains(.IconFormatText) = True Then
+                        frmicn.FHResourceCount -= 1
                         Exit Sub
                     End If
                 End If
@@ -652,10 +657,10 @@ Partial Friend Class IconForm
 
                 ' The mask follows the colour data directly, one bit per pixel.
                 .setMaskDataSize(CInt(.BIHeight / 2 * .BIWidth))
-                Select Case (.BIHeight / 2)
-                    ' At a height of 32, the whole mask of height × width / 8 bytes is read as one
-                    ' run, with no pad bytes skipped.
-                    Case 32 'ignore y value
+                Select Case .BIWidth Mod 32
+                    ' With a width that is a multiple of 32, mask rows carry no padding, so the
+                    ' whole mask of height × width / 8 bytes is read as one run.
+                    Case 0
 
                         intIconImageSize = CInt(.BIHeight / 2 * .BIWidth / 8)
                         For intSizeY = 0 To intIconImageSize - 1

@@ -60,7 +60,9 @@ Partial Friend Class IconForm
 				.IconFormatText = bmpPic.Width & "×" & bmpPic.Height & strIconFormatText(intPixelFormatInt)
 				If Not frmicn.Icons Is Nothing Then
 					If frmicn.Icons.Contains(.IconFormatText) Then
-						mems.Seek(intOffset + .IHIcoDIBSize, System.IO.SeekOrigin.Begin)
+						frmicn.FHResourceCount -= 1
+						bmpPic.Dispose()
+						mems.Seek(intOffset + intBytesDelta, System.IO.SeekOrigin.Begin)
 						GoTo JMP01
 					End If
 				End If
@@ -94,7 +96,6 @@ Partial Friend Class IconForm
 						bmpPic.UnlockBits(bmpdt)
 						If col.Count > 256 Then .IHReserved3 = 32
 				End Select
-				mems_pic.Close()
 				.BISize = 40
 				.BIWidth = bmpPic.Width
 				.BIHeight = bmpPic.Height * 2
@@ -113,7 +114,7 @@ Partial Friend Class IconForm
 						'カラーパレットを作成。
 						.setMaskDataSize(imgbytrd)
 						Dim i As Integer
-						For i = 1 To col.Count
+						For i = 1 To Math.Min(col.Count, CInt(.getPaletteSize()) + 1)
 							Dim cc As Color = col(i)
 							pixcolor = cc
 							.setPaletteBlue(i - 1, pixcolor.B)
@@ -129,7 +130,7 @@ Partial Friend Class IconForm
 								intTemp = (intArrayXBytes - intIcoY - 1) * intArrayYBytes + intIcoX
 								Dim intCol As Integer = 0
 								
-								For i = 0 To col.Count - 1
+								For i = 0 To Math.Min(col.Count - 1, CInt(.getPaletteSize()))
 									If .getPalette(i).Blue = pixcolor.B AndAlso .getPalette(i).Green = pixcolor.G AndAlso .getPalette(i).Red = pixcolor.R Then
 										intCol = i
 										Exit For
@@ -169,6 +170,8 @@ Partial Friend Class IconForm
 							Next
 						Next
 				End Select
+				mems_pic.Close()
+				bmpPic.Dispose()
 				If .IHReserved3 = 32 Then
 					.SupportsAlpha = True
 				Else
@@ -256,7 +259,7 @@ Partial Friend Class IconForm
 						intsUsePalette = 0
 						intsUsePalette = .BIWidth \ 2
 						
-						If intsUsePalette Mod 2 <> 0 Then intsUsePalette += 1
+						If .BIWidth Mod 2 <> 0 Then intsUsePalette += 1
 						
 						If intsUsePalette Mod 4 <> 0 Then
 							intsUsePalette += (4 - (intsUsePalette Mod 4))
@@ -270,7 +273,7 @@ Partial Friend Class IconForm
 						intsUsePalette = 0
 						intsUsePalette = .BIWidth \ 8
 						
-						If intsUsePalette = 0 Then intsUsePalette += 1
+						If .BIWidth Mod 8 <> 0 Then intsUsePalette += 1
 						
 						If intsUsePalette Mod 4 <> 0 Then
 							intsUsePalette += (4 - (intsUsePalette Mod 4))
@@ -295,7 +298,8 @@ Partial Friend Class IconForm
 				.IconFormatText = .BIWidth & "×" & CStr(.BIHeight / 2) & strIconFormatText(intPixelFormatInt)
 				If Not frmicn.Icons Is Nothing Then
 					If frmicn.Icons.Contains(.IconFormatText) Then
-						mems.Seek(intOffset + .IHIcoDIBSize, System.IO.SeekOrigin.Begin)
+						frmicn.FHResourceCount -= 1
+						mems.Seek(intHeadreader + .IHIcoDIBSize, System.IO.SeekOrigin.Begin)
 						GoTo JMP01
 					End If
 				End If
@@ -560,8 +564,8 @@ Partial Friend Class IconForm
 				End Select
 				.setMaskDataSize((.BIHeight / 2) * .BIWidth)
 				If blnInit = True Then
-					Select Case .BIHeight / 2
-						Case 32
+					Select Case .BIWidth Mod 32
+						Case 0
 							Dim intMaskBytes As Integer = ((.BIHeight / 2) * .BIWidth) / 8
 							Dim p3 As Integer
 							For p3 = 0 To intMaskBytes - 1

@@ -55,8 +55,8 @@ Partial Public Class MainForm
                     Try
                         ' 62 bytes is the smallest file that can hold one bitmap image: a 6-byte
                         ' file header, one 16-byte directory entry and a 40-byte bitmap header (6
-                        ' + 16 + 40). A shorter file goes to the Else branch, which closes the
-                        ' form without a message.
+                        ' + 16 + 40). A shorter file goes to the Else branch, which closes a new
+                        ' form without a message and leaves a merge target as it is.
                         If fs.Length >= 62 Then
                             Dim IconCount As Integer = 0
                             If icnform Is Nothing Then
@@ -71,7 +71,7 @@ Partial Public Class MainForm
                                 nPrevCount = .FHResourceCount
                                 ' When merging, the reserved and type words are skipped. Only the
                                 ' new count is added to FHResourceCount. nPrevCount keeps the old
-                                ' total so a failed load can roll it back.
+                                ' total; entries that are not loaded are taken off again below.
                                 For i = 0 To 1
                                     nDummy = br.ReadInt16()
                                 Next
@@ -180,8 +180,6 @@ Partial Public Class MainForm
                                                 End If
                                             End If
 
-                                            ms.Close()
-
                                             ' A 40-byte bitmap header is built for the PNG so it
                                             ' is stored like a bitmap entry.
                                             IconDIB.BISize = 40
@@ -211,7 +209,7 @@ Partial Public Class MainForm
                                                 Dim c As Color
                                                 ' keycolor is a 1-based Collection, so entry i goes
                                                 ' to palette slot i - 1.
-                                                For i = 1 To keycolor.Count
+                                                For i = 1 To Math.Min(keycolor.Count, CInt(IconDIB.getPaletteSize()) + 1)
                                                     c = keycolor(i)
 
                                                     IconDIB.setPaletteBlue(i - 1, c.B)
@@ -231,7 +229,7 @@ Partial Public Class MainForm
                                                         ' key. A color that is not found keeps index 0.
                                                         Dim palno As Integer = 0
                                                         'パレット指定
-                                                        For l = 0 To keycolor.Count - 1
+                                                        For l = 0 To Math.Min(keycolor.Count - 1, CInt(IconDIB.getPaletteSize()))
                                                             If IconDIB.getPalette(l).Blue = col.B AndAlso _
                                                                IconDIB.getPalette(l).Green = col.G AndAlso _
                                                                IconDIB.getPalette(l).Red = col.R Then
@@ -298,12 +296,13 @@ Partial Public Class MainForm
                                                     Next
                                                 Next
                                             End If
+                                            ms.Close()
+                                            bmpDib.Dispose()
                                         Catch ex As Exception
-                                            ' If the PNG fails to decode, the count is set to the
-                                            ' previous total plus the entries before this one, and
-                                            ' the loop moves on to the next entry. This entry
-                                            ' never reaches Icons.
-                                            .FHResourceCount = nPrevCount + nIndex
+                                            ' If the PNG fails to decode, the count drops by this
+                                            ' entry and the loop moves on to the next entry. This
+                                            ' entry never reaches Icons.
+                                            .FHResourceCount -= 1
                                             Continue For
                                         End Try
                                     Else
@@ -600,11 +599,11 @@ Partial Public Class MainForm
                                         '-> 2色、16色モードのマスクデータのサイズを計算する。
                                         IconDIB.setMaskDataSize((IconDIB.BIHeight / 2) * IconDIB.BIWidth)
 
-                                        ' For a height of 32, the mask is read as one packed run
-                                        ' of pixel count / 8 bytes with no row padding. For 32×32
-                                        ' that is 128 bytes.
-                                        Select Case IconDIB.BIHeight / 2
-                                            Case 32
+                                        ' For a width that is a multiple of 32, mask rows have no
+                                        ' padding, so the mask is read as one packed run of pixel
+                                        ' count / 8 bytes. For 32×32 that is 128 bytes.
+                                        Select Case IconDIB.BIWidth Mod 32
+                                            Case 0
                                                 '------------8色/2色アイコン
                                                 k = ((IconDIB.BIHeight / 2) * IconDIB.BIWidth) / 8
                                                 For l = 0 To (k - 1)
@@ -713,8 +712,9 @@ Partial Public Class MainForm
                                     End If
                                 Else
                                     ' If an entry's data runs past the end of the file, loading
-                                    ' stops. The count then covers only the earlier entries.
-                                    .FHResourceCount = nPrevCount + nIndex
+                                    ' stops. The count then drops by this entry and the ones after
+                                    ' it.
+                                    .FHResourceCount -= IconCount - nIndex
                                     Exit For
                                 End If
 
@@ -824,7 +824,10 @@ Partial Public Class MainForm
                                 Application.DoEvents()
                             End If
                         Else
-                            .Close()
+                            If icnform Is Nothing Then .Close()
+                            boEnd = True
+                            Me.Cursor = Cursors.Default
+                            Return
                         End If
                     Catch ex As Exception
                         boEnd = True

@@ -93,6 +93,7 @@ Partial Public Class MainForm
                             Case Else
                                 bmp.Save(fName, System.Drawing.Imaging.ImageFormat.Jpeg)
                         End Select
+                        bmp.Dispose()
 
                     End With
                 End If
@@ -326,17 +327,20 @@ Partial Public Class MainForm
 
                 ' iconがｴﾗｰ
                 If hresource = 0 Then
+                    Marshal.FreeHGlobal(hGlobal)
                     Return False
                 End If
 
                 hloaded = (LoadResource(hFile, hresource))
                 ' ｴﾗｰ
                 If hloaded = 0 Then
+                    Marshal.FreeHGlobal(hGlobal)
                     Return False
                 End If
                 hdata = LockResource(hloaded) ' アイコン画像データのロック
                 ' ｴﾗｰ
                 If hdata = 0 Then
+                    Marshal.FreeHGlobal(hGlobal)
                     Return False
                 End If
 
@@ -344,6 +348,7 @@ Partial Public Class MainForm
                 size(cnt) = SizeofResource(hFile, hresource)
                 ' ｴﾗｰ
                 If size(cnt) = 0 Then
+                    Marshal.FreeHGlobal(hGlobal)
                     Return False
                 End If
 

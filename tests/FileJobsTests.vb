@@ -408,4 +408,65 @@ Public Class FileJobsTests
         ic.setIconColorArray(New Object() {CByte(4), CByte(9)})
         Assert.Equal(New Byte() {4, 9}, ic.IconColors_)
     End Sub
+
+    <Fact>
+    Public Sub OpenReadsPaddedMasksAndPngsBeyondTheirDepthAndCountsOnlyTheImagesKept()
+        Ui.Run(Sub()
+                   Dim reds = Function(n As Integer) Function(i As Integer) Color.FromArgb(255, i Mod n * 12, 0, 0)
+                   Try
+                       ' 32 rows high with padded mask rows; PNGs declared 1- and 4-bit with more colours than that.
+                       Dim f = Open(Ico("padded.ico", {16, 32, 4, Dib(16, 32, 4)}, {48, 32, 8, Dib(48, 32, 8)}, {8, 8, 1, Png(8, 8, reds(3))}, {8, 8, 4, Png(8, 8, reds(20))}))
+                       Assert.Equal({"16×32 - 16色", "48×32 - 256色", "8×8 - 16色", "8×8 - 2色"}, f.Icons.Cast(Of MyIcon).Select(Function(m) m.IconFormatText).OrderBy(Function(k) k))
+                       AssertPixels(CType(f.Icons("16×32 - 16色"), MyIcon).bmpBuffer, Function(i) DibColor(i, 4))
+                       AssertPixels(CType(f.Icons("48×32 - 256色"), MyIcon).bmpBuffer, Function(i) DibColor(i, 8))
+
+                       ' A PNG that does not decode, then a DIB; a merge with a duplicate, then an entry past the end.
+                       Dim broken = Png(32, 32, Function(i) Color.Red)
+                       broken(18) = 9
+                       f = Open(Ico("broken2.ico", {16, 16, 4, Dib(16, 16, 4)}, {32, 32, 32, broken}, {32, 32, 8, Dib(32, 32, 8)}))
+                       Assert.Equal(2, f.FHResourceCount)
+                       Dim cut = Ico("cut.ico", {16, 16, 4, Dib(16, 16, 4)}, {24, 24, 8, Dib(24, 24, 8)}, {32, 32, 1, Dib(32, 32, 1)})
+                       IO.File.WriteAllBytes(cut, IO.File.ReadAllBytes(cut).Reverse().Skip(10).Reverse().ToArray())
+                       Dim g = NewIcon("rd16", "rdSize16")
+                       Open(cut, g, "同じ形式のものが既に存在するため、以下のアイコンは追加されませんでした。")
+                       Assert.Equal(2, g.Icons.Count)
+                       Assert.Equal(2, g.FHResourceCount)
+
+                       ' A file too short for one image opens nothing.
+                       Ui.CloseAll()
+                       Dim tiny = Path.Combine(Dir, "tiny.ico")
+                       IO.File.WriteAllBytes(tiny, New Byte(39) {})
+                       Assert.Equal("", Dialogs(Sub() GetType(MainForm).GetMethod("IconOpen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Ui.Main, New Object() {tiny, Nothing})))
+                       Assert.Equal(0, Ui.Main.MdiChildren.Length)
+                       Assert.False(Ui.Main.ToolStripMenuItem_SaveAs.Enabled)
+                   Finally
+                       Ui.CloseAll()
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnIconReadFromAStreamKeepsItsSizesPaletteAndCount()
+        Ui.Run(Sub()
+                   Dim f As New IconForm
+                   Try
+                       Dim read = Function(w As Integer, h As Integer, bits As Integer, data As Byte())
+                                      Dim ms As New MemoryStream(data), br As New BinaryReader(ms)
+                                      Return f.CreateIconfromStream(f, ms, br, 0, New ICON_ENTRY With {.Width = w, .Height = h, .BitCount = bits, .BytesInRes = data.Length})
+                                  End Function
+                       For Each d In {({36, 36, 1}), ({9, 9, 4})}
+                           Dim data = Dib(d(0), d(1), d(2))
+                           Assert.Equal(data.Length, read(d(0), d(1), d(2), data))
+                           Assert.Equal(data.Length, read(d(0), d(1), d(2), data))
+                       Next
+                       Dim many = Png(8, 8, Function(i) Color.FromArgb(255, i Mod 20 * 12, 0, 0))
+                       read(8, 8, 4, many)
+                       read(8, 8, 4, many)
+                       Assert.Equal(3, f.Icons.Count)
+                       Assert.Equal(3, f.FHResourceCount)
+                   Finally
+                       f.Dispose()
+                   End Try
+               End Sub)
+    End Sub
 End Class
