@@ -137,12 +137,15 @@ Partial Public Class LoadImageForm
             palette_ = value
         End Set
     End Property
+    ''' <summary>
+    ''' The image reads from its stream for as long as it lives (frames, copies), so the file's
+    ''' bytes go into a MemoryStream that is left open; the file itself is closed at once.
+    ''' </summary>
     Private Sub setLoadImage(ByVal strFname As String)
-        Dim stream As FileStream
+        Dim stream As MemoryStream
         If Not bmpLoadImage Is Nothing Then bmpLoadImage_.Dispose()
-        stream = New FileStream(strFname, FileMode.Open, FileAccess.Read)
+        stream = New MemoryStream(File.ReadAllBytes(strFname))
         bmpLoadImage_ = System.Drawing.Image.FromStream(stream)
-        stream.Close()
     End Sub
     ''' <summary>
     ''' Copies the picture into a new Bitmap owned by this form, so the caller may dispose its own
@@ -180,6 +183,7 @@ Partial Public Class LoadImageForm
         g.DrawImage(img, New Rectangle(0, 0, sz.Width, sz.Height), _
                     0, 0, img.Width, img.Height, _
                     GraphicsUnit.Pixel)
+        g.Dispose()
 
     End Sub
 
@@ -855,7 +859,6 @@ Partial Public Class LoadImageForm
                                 g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.NearestNeighbor
                             End If
 
-                            g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.Low
                             g.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy
                             g.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighQuality
                             g.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
@@ -1921,7 +1924,6 @@ Partial Public Class LoadImageForm
                        pbLoadImage.Right, _
                        pbLoadImage.Bottom, _
                        GraphicsUnit.Pixel)
-        e.Dispose()
 
     End Sub
     Private Sub HandleScroll(ByVal sender As Object, ByVal se As ScrollEventArgs) Handles HScrollBar1.Scroll, VScrollBar1.Scroll

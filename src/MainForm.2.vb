@@ -297,6 +297,7 @@ Partial Public Class MainForm
         Catch ex As Exception
             ' An exception skips the clearing above, so the palette may keep the colours added
             ' before the failure.
+            If Not fStream Is Nothing Then fStream.Close()
             MessageBox.Show("設定ファイルの読み込み中に以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, False)
         End Try
     End Sub

@@ -61,6 +61,7 @@ Partial Public Class MainForm
                     ' still shows the tool windows but skips switching the current icon below.
                     If DlgResult = DialogResult.Abort Then
                         frmLoadImageForm.Close()
+                        frmLoadImageForm.Dispose()
                         frmIconForm.Close()
                         boEnd = True
                         Exit Sub
@@ -150,6 +151,7 @@ Partial Public Class MainForm
                 If frmicn Is Nothing Then frmIconForm.Close()
             End If
             frmLoadImageForm.Close()
+            frmLoadImageForm.Dispose()
             '保存メニュー使用可能
             If DlgResult = DialogResult.OK Then
                 ToolStripMenuItem_Save.Enabled = True
@@ -162,6 +164,7 @@ Partial Public Class MainForm
             boEnd = True
         Catch ex As Exception
             boEnd = True
+            If frmLoadImageForm IsNot Nothing Then frmLoadImageForm.Dispose()
             MessageBox.Show("ファイルの読込み中に以下のエラーが発生しました。" +
                             vbCrLf + ex.Message,
                             "アプリケーションエラー", MessageBoxButtons.OK,
@@ -194,7 +197,7 @@ Partial Public Class MainForm
                 sw.WriteLine("<meta http-equiv=""Content-Type"" content=""text/html; charset=UTF-8"">")
                 sw.WriteLine("</head>")
                 sw.WriteLine("<body>")
-                sw.WriteLine("<table cellspacing=0 cellpadding=0 width=" & it.BIWidth & " height=" & (it.BIHeight / 2) - 1 & ">")
+                sw.WriteLine("<table cellspacing=0 cellpadding=0 width=" & it.BIWidth & " height=" & (it.BIHeight / 2) & ">")
                 Dim x As Integer
                 Dim y As Integer
                 ' BIHeight is twice the image height, because an icon's bitmap header counts the
@@ -350,8 +353,11 @@ MessageBoxIcon.Error)
         Try
             If Clipboard.ContainsImage Then
                 ' Passing a Bitmap sends LoadFromImage down its non-String branch.
-                bmp = New Bitmap(Clipboard.GetImage)
+                Dim clip As Image = Clipboard.GetImage
+                bmp = New Bitmap(clip)
+                clip.Dispose()
                 LoadFromImage(bmp)
+                bmp.Dispose()
             Else
                 MessageBox.Show("クリップボードに画像データがありません。", "インフォメーション", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
             End If

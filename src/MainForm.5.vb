@@ -32,10 +32,10 @@ Partial Public Class MainForm
                             FileName = FileName & ".ico"
                         End If
                         If UCase(FileName) Like "*.ICO" Then
+                            ' Only the ICO branch clears boChanged, inside IconSave and only
+                            ' when the file was written; the PNG branch writes bmpBuffer and
+                            ' leaves the flag as it is.
                             IconSave(FileName)
-                            ' Only the ICO branch clears boChanged; the PNG branch writes
-                            ' bmpBuffer and leaves the flag as it is.
-                            CType(Me.ActiveMdiChild, IconForm).boChanged = False
                         ElseIf UCase(FileName) Like "*.PNG" Then
                             CType(Me.ActiveMdiChild, IconForm).bmpBuffer.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
                         End If
@@ -59,6 +59,7 @@ Partial Public Class MainForm
         Dim FileName As String
 
         Try
+            If IsNothing(Me.ActiveMdiChild) Then Exit Sub
             SaveFileDialog1.Filter = "アイコンファイル(*.ico)|*.ico"
             If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 FileName = SaveFileDialog1.FileName
@@ -68,8 +69,8 @@ Partial Public Class MainForm
                     FileName = FileName & ".ico"
                 End If
                 If UCase(FileName) Like "*.ICO" Then
+                    ' IconSave clears boChanged when the file was written.
                     IconSave(FileName)
-                    CType(Me.ActiveMdiChild, IconForm).boChanged = False
                 End If
             End If
 

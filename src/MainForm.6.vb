@@ -44,6 +44,7 @@ Partial Public Class MainForm
 
             'ダイアログの表示
             NewFileResult = newWin.ShowDialog()  'Show new window
+            newWin.Dispose()
             If NewFileResult = DialogResult.OK Then 'OKボタンが押されたとき
                 Me.Cursor = Cursors.WaitCursor
 
@@ -153,13 +154,10 @@ Partial Public Class MainForm
                                     End Select
                                 Case 32 '32x32の場合
                                     ' For 32×32 the 128-byte mask (32 rows of 4 bytes) is counted
-                                    ' only when transparency is supported; otherwise
-                                    ' intMaskDataSize stays 0. Sizes: 4136 = 40+4096, 3112 =
-                                    ' 40+3072, 2088 = 40+1024+1024 palette, 616 = 40+512+64, 176 =
-                                    ' 40+128+8.
-                                    If NewFileForm.enmTransparent = enmTransparent.Support Then
-                                        intMaskDataSize = 128 '透過色ありの場合、32x32は128バイトのマスクデータサイズ
-                                    End If
+                                    ' whether or not transparency was chosen, as the mask is
+                                    ' always written. Sizes: 4136 = 40+4096, 3112 = 40+3072, 2088 =
+                                    ' 40+1024+1024 palette, 616 = 40+512+64, 176 = 40+128+8.
+                                    intMaskDataSize = 128 '透過色ありなし場合、32x32は128バイトのマスクデータサイズ
                                     Select Case NewFileForm.intColor
                                         Case 1678 '32Bit
                                             .IHReserved3 = 32
@@ -578,8 +576,8 @@ Partial Public Class MainForm
                         End If
 
                     Catch ex As Exception
-                        ' This path also runs when adding to an open document, and then disposes
-                        ' that document's form too.
+                        ' This path also runs when adding to an open document; that document's
+                        ' form and the tool windows then stay.
                         Me.Cursor = Cursors.Default
                         If icoform Is Nothing Then
                             MessageBox.Show("新規アイコン作成で以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -588,10 +586,12 @@ Partial Public Class MainForm
                         End If
                         boEnd = True
                         '開かれていたアイコンを閉じる
-                        frmSuperSyringeForm.Hide()
-                        frmCurrentColorForm.Hide()
-                        frmColorPaletteForm.Hide()
-                        Call .Dispose()
+                        If icoform Is Nothing Then
+                            frmSuperSyringeForm.Hide()
+                            frmCurrentColorForm.Hide()
+                            frmColorPaletteForm.Hide()
+                            Call .Dispose()
+                        End If
                         Exit Sub
                     End Try
 

@@ -29,6 +29,7 @@ Partial Public Class MainForm
         Dim ms As IO.MemoryStream
         Dim l As UInteger
         Dim maxw As Integer
+        Dim boSaved As Boolean
 
         Dim bImgAry() As Byte
         Dim bImgAryX As Integer
@@ -449,6 +450,7 @@ Partial Public Class MainForm
                         End With
                     Next
                     IconList.Clear()
+                    boSaved = True
                 Catch ex As Exception
                     ' The circled number tells which stage failed: ① before the file was open
                     ' (format text, sorting, file creation), ② creating the writer or writing the
@@ -458,16 +460,19 @@ Partial Public Class MainForm
                     If bw IsNot Nothing Then bw.Close()
                 End Try
             Catch ex As Exception
+                boSaved = False
                 MessageBox.Show("ファイルの保存中に以下のエラーが発生しました。(②)" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 If fs IsNot Nothing Then fs.Close()
-                ' Runs whenever the file was created, also after dialog ② or ③. The form then
-                ' shows strFname and counts as unchanged.
-                With CurrForm
-                    .Text = strFname
-                    .Tag = strFname
-                    .boChanged = False
-                End With
+                ' Only a file written and closed without dialog ② or ③ makes the form show
+                ' strFname and count as unchanged.
+                If boSaved Then
+                    With CurrForm
+                        .Text = strFname
+                        .Tag = strFname
+                        .boChanged = False
+                    End With
+                End If
             End Try
         Catch ex As Exception
             MessageBox.Show("ファイルの保存中に以下のエラーが発生しました。(①)" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)

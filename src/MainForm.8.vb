@@ -610,8 +610,11 @@ Partial Public Class MainForm
 				If Clipboard.ContainsImage Then
 					' The clipboard image is copied into a new Bitmap before it is passed to
 					' LoadFromImage.
-					Dim w_bmp As New Bitmap(Clipboard.GetImage)
+					Dim w_clip As Image = Clipboard.GetImage
+					Dim w_bmp As New Bitmap(w_clip)
+					w_clip.Dispose()
 					Me.LoadFromImage(w_bmp, DirectCast(Me.ActiveMdiChild, IconForm))
+					w_bmp.Dispose()
 				Else
 					MessageBox.Show("クリップボードに画像データがありません。", "インフォメーション", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
 				End If

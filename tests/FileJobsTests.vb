@@ -469,4 +469,27 @@ Public Class FileJobsTests
                    End Try
                End Sub)
     End Sub
+    <Fact>
+    Public Sub AFailedSaveOrAddLeavesTheIconWindowAsItWas()
+        Ui.Run(Sub()
+                   Dim pal = Ui.Main.colDefPalette2, n = pal.Count
+                   Try
+                       Dim f = NewIcon("rd256", "rdSize32")
+                       f.boChanged = True
+                       Dim title = f.Text
+                       ' /dev/full opens but takes no data: the file is created and the writing fails.
+                       Assert.StartsWith("ファイルの保存中に以下のエラーが発生しました。", Dialogs(Sub() Ui.Main.IconSave("/dev/full")))
+                       Assert.Equal({title, "", "True"}, {f.Text, f.Tag & "", CStr(f.boChanged)})
+
+                       ' A default 2-colour palette of more colours than 2 makes building the added image throw.
+                       For k = 1 To 3 : pal.Add(Color.Red) : Next
+                       Assert.StartsWith("新規アイコン追加で以下のエラーが発生しました。", Dialogs(Sub() Ui.Main.IconNew(f), , {"rd2", "rdSize16"}))
+                       Assert.False(f.IsDisposed)
+                       Assert.Equal({f}, Ui.Main.MdiChildren)
+                   Finally
+                       While pal.Count > n : pal.Remove(pal.Count) : End While
+                       Ui.CloseAll()
+                   End Try
+               End Sub)
+    End Sub
 End Class
