@@ -1016,7 +1016,6 @@ Partial Friend Class IconForm
                         e.Graphics.DrawImage(MainForm.bmpGrid(Zoom - 1), clip, HScrollBar1.Value + clip.X, VScrollBar1.Value + clip.Y, clip.Width, clip.Height, GraphicsUnit.Pixel)
                     End If
             End Select
-            e.Dispose()
         Catch ex As Exception
             ' Any exception ends this paint and shows a message box. Each paint that fails shows
             ' its own box.

@@ -10,7 +10,7 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' Returns True after saving to the Tag path or to the name confirmed in the dialog. With no
-    ''' active child, a cancelled dialog or an error, the result stays False.
+    ''' active child, a cancelled dialog, a failed .ico write or an error, the result stays False.
     ''' </summary>
     Friend Function CallIconSave() As Boolean
         Try
@@ -18,6 +18,8 @@ Partial Public Class MainForm
                 ' A non-empty Tag is used as the path to save to without asking.
                 If Me.ActiveMdiChild.Tag <> "" Then
                     IconSave(CStr(Me.ActiveMdiChild.Tag))
+                    ' A failed write leaves boChanged set, and the result stays False.
+                    If CType(Me.ActiveMdiChild, IconForm).boChanged Then Exit Function
                     CallIconSave = True
                 Else
                     SaveFileDialog1.Filter = "アイコンファイル(*.ico)|*.ico"
@@ -36,6 +38,7 @@ Partial Public Class MainForm
                             ' when the file was written; the PNG branch writes bmpBuffer and
                             ' leaves the flag as it is.
                             IconSave(FileName)
+                            If CType(Me.ActiveMdiChild, IconForm).boChanged Then Exit Function
                         ElseIf UCase(FileName) Like "*.PNG" Then
                             CType(Me.ActiveMdiChild, IconForm).bmpBuffer.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
                         End If

@@ -41,6 +41,5 @@ Public Class MyListPictureBox
 
             End If
         End If
-        e.Dispose()
     End Sub
 End Class

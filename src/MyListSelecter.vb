@@ -55,6 +55,5 @@ Public Class MyListSelecter
             ' An unselected item is cleared to BackColor, which removes any frame drawn earlier.
             e.Graphics.Clear(BackColor)
         End If
-        e.Dispose()
     End Sub
 End Class

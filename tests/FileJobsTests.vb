@@ -480,6 +480,11 @@ Public Class FileJobsTests
                        ' /dev/full opens but takes no data: the file is created and the writing fails.
                        Assert.StartsWith("ファイルの保存中に以下のエラーが発生しました。", Dialogs(Sub() Ui.Main.IconSave("/dev/full")))
                        Assert.Equal({title, "", "True"}, {f.Text, f.Tag & "", CStr(f.boChanged)})
+                       ' Saving to that path from the close prompt reports failure, so the window stays.
+                       f.Tag = "/dev/full"
+                       Dim saved As Boolean = True
+                       Dialogs(Sub() saved = Ui.Main.CallIconSave())
+                       Assert.False(saved)
 
                        ' A default 2-colour palette of more colours than 2 makes building the added image throw.
                        For k = 1 To 3 : pal.Add(Color.Red) : Next
