@@ -37,8 +37,6 @@ Public Class ExtractIconTests
     <Fact>
     Public Sub ExtractedImagesKeepOddWidthSizesPaddedMasksAndPngsBeyondTheirDepth()
         Ui.Run(Sub()
-                   ' The test images of FileJobsTests: Dib(w, h, bits), DibColor(i, bits), Png(w, h, px).
-                   Dim helper = Function(name As String, args As Object()) GetType(FileJobsTests).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
                    Dim f As New IconForm
                    Dim add = Sub(w As Integer, h As Integer, bits As Integer, data As Byte())
                                  Dim p = Runtime.InteropServices.Marshal.AllocHGlobal(data.Length)
@@ -48,15 +46,15 @@ Public Class ExtractIconTests
                              End Sub
                    Try
                        For Each d In {({36, 36, 1}), ({9, 9, 4}), ({16, 32, 4}), ({48, 32, 8})}
-                           Dim dib As Byte() = helper("Dib", {d(0), d(1), d(2)})
+                           Dim dib = FileJobsTests.Dib(d(0), d(1), d(2))
                            add(d(0), d(1), d(2), dib)
                            add(d(0), d(1), d(2), dib)
                            Dim m As MyIcon = f.Icons(f.Icons.Count)
                            Assert.Equal(dib.Length, m.IHIcoDIBSize)
-                           helper("AssertPixels", {m.bmpBuffer, New Func(Of Integer, Color)(Function(i) helper("DibColor", {i, d(2)}))})
+                           FileJobsTests.AssertPixels(m.bmpBuffer, Function(i) FileJobsTests.DibColor(i, d(2)))
                        Next
                        For Each bits In {1, 4}
-                           add(8, 8, bits, helper("Png", {8, 8, New Func(Of Integer, Color)(Function(i) Color.FromArgb(255, i Mod 20 * 12, 0, 0))}))
+                           add(8, 8, bits, FileJobsTests.Png(8, 8, Function(i) Color.FromArgb(255, i Mod 20 * 12, 0, 0)))
                        Next
                        Assert.Equal(6, f.Icons.Count)
                        Assert.Equal(6, f.FHResourceCount)

@@ -55,7 +55,7 @@ Public Class FileJobsTests
     End Sub
 
     ''' <summary>A DIB of the test pattern: BITMAPINFOHEADER, palette, colour rows and mask rows, rows padded to 4 bytes.</summary>
-    Private Shared Function Dib(ByVal w As Integer, ByVal h As Integer, ByVal bits As Integer) As Byte()
+    Friend Shared Function Dib(ByVal w As Integer, ByVal h As Integer, ByVal bits As Integer) As Byte()
         Dim ms As New MemoryStream, bw As New BinaryWriter(ms)
         For Each v In {40, w, h * 2} : bw.Write(v) : Next
         bw.Write(CShort(1)) : bw.Write(CShort(bits))
@@ -84,14 +84,14 @@ Public Class FileJobsTests
     End Function
 
     ''' <summary>The colour a DIB test image shows at stored pixel i (alpha 0 where masked).</summary>
-    Private Shared Function DibColor(ByVal i As Integer, ByVal bits As Integer) As Color
+    Friend Shared Function DibColor(ByVal i As Integer, ByVal bits As Integer) As Color
         Dim k = Idx(i, bits)
         Dim c = If(bits > 8, Argb(i, bits), Color.FromArgb(k * 7 Mod 256, k * 5 Mod 256, k * 3 Mod 256))
         Return If(Msk(i) = 1, Color.Transparent, c)
     End Function
 
     ''' <summary>A PNG whose stored pixel i has colour px(i).</summary>
-    Private Shared Function Png(ByVal w As Integer, ByVal h As Integer, ByVal px As Func(Of Integer, Color)) As Byte()
+    Friend Shared Function Png(ByVal w As Integer, ByVal h As Integer, ByVal px As Func(Of Integer, Color)) As Byte()
         Using bmp As New Bitmap(w, h), ms As New MemoryStream
             For i = 0 To w * h - 1 : bmp.SetPixel(i Mod w, h - 1 - i \ w, px(i)) : Next
             bmp.Save(ms, Imaging.ImageFormat.Png)
@@ -132,7 +132,7 @@ Public Class FileJobsTests
     End Function
 
     ''' <summary>Compares the bitmap with px of stored pixel i; any colour with alpha 0 counts as transparent.</summary>
-    Private Shared Sub AssertPixels(ByVal bmp As Bitmap, ByVal px As Func(Of Integer, Color))
+    Friend Shared Sub AssertPixels(ByVal bmp As Bitmap, ByVal px As Func(Of Integer, Color))
         For i = 0 To bmp.Width * bmp.Height - 1
             Dim c = bmp.GetPixel(i Mod bmp.Width, bmp.Height - 1 - i \ bmp.Width)
             Assert.Equal(If(px(i).A = 0, 0, px(i).ToArgb()), If(c.A = 0, 0, c.ToArgb()))
