@@ -11,11 +11,11 @@ Partial Friend Class IconForm
     Private Sub ScanLine(ByVal intCurrentLeftX As Integer, ByVal intCurrentRightX As Integer, ByVal y As Integer, ByVal intParentY As Integer, ByRef stcSeed As stcSeedFill(), ByRef intIndexEnd As Integer, ByVal colorno As Object, ByVal transparent As Integer)
         Dim intX As Integer
         Dim intWork As Integer
-        Dim intMaxX As Integer
+        Dim intLastSeed As Integer
         Dim objIcon As MyIcon
 
         objIcon = CType(Icons(strCurrentIcon), MyIcon)
-        intMaxX = (objIcon.BIWidth * ((objIcon.BIHeight / 2))) - 1
+        intLastSeed = (objIcon.BIWidth * ((objIcon.BIHeight / 2))) - 1
 
         ' Mode 2 (fill with transparency) spreads over opaque pixels, so it matches mask 0, the
         ' same as mode 0.
@@ -34,7 +34,7 @@ Partial Friend Class IconForm
                 End If
             Next
             ' intWork past the right end means no matching pixel remains in the range.
-            If intWork <= intCurrentRightX AndAlso intIndexEnd <= intMaxX Then
+            If intWork <= intCurrentRightX AndAlso intIndexEnd <= intLastSeed Then
                 intX = intWork
                 stcSeed(intIndexEnd).leftX = intX
                 For intWork = intX To intCurrentRightX
@@ -57,7 +57,7 @@ Partial Friend Class IconForm
                 intIndexEnd += 1
                 ' Seeds are appended and never reused, so the pixel-count-sized array caps how
                 ' many runs one fill can queue. Scanning stops when it is full.
-                If intIndexEnd = intMaxX Then
+                If intIndexEnd = intLastSeed Then
                     Exit For
                 End If
             Else
@@ -123,7 +123,7 @@ Partial Friend Class IconForm
     ''' Tells whether a pixel already holds what the fill writes: the current colour or palette
     ''' number with mask 0 for modes 0 and 1, or mask 1 for mode 2.
     ''' </summary>
-    Private Function ColorEquals2(ByVal intColorLocation As Integer, ByVal transparent As Byte) As Boolean
+    Private Function IsAlreadyFilled(ByVal intColorLocation As Integer, ByVal transparent As Byte) As Boolean
         Dim go As Boolean = False
         Dim objIcon As MyIcon
 
@@ -184,16 +184,16 @@ Partial Friend Class IconForm
     ''' <param name="colorno">開始位置の色No</param>
     Private Sub FillColor(ByVal x As Integer, ByVal y As Integer, ByVal colorno As Object, Optional ByVal transparent As Integer = 2)
         Dim objIcon As MyIcon
-        Dim intMaxX As Integer
+        Dim intLastSeed As Integer
         Dim intI As Integer
-        Dim intJ As Integer
+        Dim intRightLimit As Integer
         Dim intParentY As Integer
         Dim intKeepLeftX As Integer
         Dim intKeepRightX As Integer
         Dim intWork As Integer
         Dim intIndex As Integer
         Dim intIndexEnd As Integer
-        Dim intMaxY As Integer
+        Dim intLastX As Integer
         Dim intLimitY As Integer
         Dim intLeftLimit As Integer
         Dim intY As Integer
@@ -209,10 +209,10 @@ Partial Friend Class IconForm
         Dim objBrush As SolidBrush
 
         objIcon = CType(Icons(strCurrentIcon), MyIcon)
-        ' intMaxX is the pixel count minus one and sizes the seed array. intMaxY is the last
+        ' intLastSeed is the pixel count minus one and sizes the seed array. intLastX is the last
         ' column index and bounds the rightward scan. intLimitY is the last row index.
-        intMaxX = (objIcon.BIWidth * objIcon.BIHeight) / 2 - 1
-        intMaxY = objIcon.BIWidth - 1
+        intLastSeed = (objIcon.BIWidth * objIcon.BIHeight) / 2 - 1
+        intLastX = objIcon.BIWidth - 1
         intLimitY = (objIcon.BIHeight / 2) - 1
         ' intIndexEnd briefly holds the start pixel's data position. It is reset to the queue end
         ' below.
@@ -220,7 +220,7 @@ Partial Friend Class IconForm
         ' The span widening matches the start pixel's colour, while ScanLine matches the colorno
         ' argument.
         objcolor = objIcon.getIconColor(intIndexEnd)
-        ReDim stcSeed(intMaxX)
+        ReDim stcSeed(intLastSeed)
         intIndex = 0
         intIndexEnd = 1
         stcSeed(intIndex).leftX = x
@@ -241,7 +241,7 @@ Partial Friend Class IconForm
         graphic.InterpolationMode = InterpolationMode.NearestNeighbor
         ' Seeds are taken in the order queued. The fill ends when the read index catches up with
         ' the write index.
-        For intI = 0 To intMaxX
+        For intI = 0 To intLastSeed
             If intIndex >= intIndexEnd Then
                 Exit For
             Else
@@ -250,21 +250,21 @@ Partial Friend Class IconForm
                 intY = stcSeed(intIndex).Y
                 intWork = stcSeed(intIndex).Y
                 intParentY = stcSeed(intIndex).parentY
-                ' intLeftLimit and intJ keep the edges of the seed's run before widening, for the
+                ' intLeftLimit and intRightLimit keep the edges of the seed's run before widening, for the
                 ' parent-row check below.
                 intLeftLimit = stcSeed(intIndex).leftX - 1
                 If intLeftLimit < 0 Then intLeftLimit = 0
-                intJ = stcSeed(intIndex).rightX + 1
+                intRightLimit = stcSeed(intIndex).rightX + 1
                 intIndex = intIndex + 1
                 intColorLocation = (((objIcon.BIHeight / 2) - 1) - intY) * objIcon.BIWidth + intKeepLeftX
                 ' A seed whose first pixel already holds the fill result is skipped. ScanLine can
                 ' queue the same run more than once, and this check stops it being filled and
                 ' expanded again, also when the fill colour equals the existing colour.
-                If ColorEquals2(intColorLocation, CByte(transparent)) Then
+                If IsAlreadyFilled(intColorLocation, CByte(transparent)) Then
                     Continue For
                 End If
 
-                While intKeepRightX < intMaxY
+                While intKeepRightX < intLastX
                     intColorLocation = (((objIcon.BIHeight / 2) - 1) - intY) * objIcon.BIWidth + (intKeepRightX + 1)
                     If ColorEquals(objcolor, intColorLocation, CByte(transparent)) Then
                         intKeepRightX = intKeepRightX + 1
@@ -331,7 +331,7 @@ Partial Friend Class IconForm
                 foreBrush.Dispose()
                 objBrush.Dispose()
                 ' Neighbour rows are scanned only while the seed array has room.
-                If intIndexEnd < intMaxX Then
+                If intIndexEnd < intLastSeed Then
                     intWork = intWork - 1
                     If intWork >= 0 Then
                         If intWork = intParentY Then
@@ -340,7 +340,7 @@ Partial Friend Class IconForm
                             ' not widen, its range has left greater than right and ScanLine adds
                             ' nothing.
                             ScanLine(intKeepLeftX, intLeftLimit, intWork, intWork + 1, stcSeed, intIndexEnd, colorno, transparent)
-                            ScanLine(intJ, intKeepRightX, intWork, intWork + 1, stcSeed, intIndexEnd, colorno, transparent)
+                            ScanLine(intRightLimit, intKeepRightX, intWork, intWork + 1, stcSeed, intIndexEnd, colorno, transparent)
                         Else
                             ScanLine(intKeepLeftX, intKeepRightX, intWork, intWork + 1, stcSeed, intIndexEnd, colorno, transparent)
                         End If
@@ -349,7 +349,7 @@ Partial Friend Class IconForm
                     If intY <= intLimitY Then
                         If intY = intParentY Then
                             ScanLine(intKeepLeftX, intLeftLimit, intY, intY - 1, stcSeed, intIndexEnd, colorno, transparent)
-                            ScanLine(intJ, intKeepRightX, intY, intY - 1, stcSeed, intIndexEnd, colorno, transparent)
+                            ScanLine(intRightLimit, intKeepRightX, intY, intY - 1, stcSeed, intIndexEnd, colorno, transparent)
                         Else
                             ScanLine(intKeepLeftX, intKeepRightX, intY, intY - 1, stcSeed, intIndexEnd, colorno, transparent)
                         End If
