@@ -107,7 +107,7 @@ Partial Friend Class IconForm
             Case enmDrawShapeMode.Square
                 Dim i As Integer
                 Dim j As Integer
-                Dim x As Integer
+                Dim indx As Integer
                 For j = ix To (ix + LineWidth - 1)
                     For i = iy To (iy + LineWidth - 1)
                         With CType(Me.Icons(Me.strCurrentIcon), MyIcon)
@@ -117,8 +117,8 @@ Partial Friend Class IconForm
                             ' The outer loop runs over X and the inner over Y, and this path calls
                             ' the one-argument overload directly, so the range checks of the
                             ' two-argument overload are not applied here.
-                            x = (((.BIHeight / 2 - 1) - i) * .BIWidth + (j))
-                            setCurrentColor(x)
+                            indx = (((.BIHeight / 2 - 1) - i) * .BIWidth + (j))
+                            setCurrentColor(indx)
                         End With
                     Next
                 Next
@@ -383,7 +383,7 @@ Partial Friend Class IconForm
     ''' </summary>
     Sub setCurrentColor(ByVal X As Integer, ByVal Y As Integer)
 
-        Dim x2 As Integer = 0
+        Dim indx As Integer = 0
 
         With CType(Me.Icons(Me.strCurrentIcon), MyIcon)
             '<  X-軸負領域
@@ -406,8 +406,8 @@ Partial Friend Class IconForm
             ' a 16x16 icon (BIHeight 32), X=15, Y=15 gives (15 - 15) * 16 + 15 = 15, the first
             ' stored row. The Double from "/" is assigned to an Integer, which is exact while
             ' BIHeight is even.
-            x2 = (((.BIHeight / 2 - 1) - Y) * .BIWidth + (X))
-            Call setCurrentColor(x2)
+            indx = (((.BIHeight / 2 - 1) - Y) * .BIWidth + (X))
+            Call setCurrentColor(indx)
 
         End With
     End Sub
