@@ -638,11 +638,10 @@ Partial Friend Class IconForm
 
             '拡大/縮小処理
             With CType(Me.Icons(keyname), MyIcon)
-                Dim e As New System.EventArgs
                 ' The zoom handler is called directly with the key string as sender. boRefresh is
                 ' False only for the length of this call.
                 boRefresh = False
-                Me.ToolStripButton_cmbZoom_SelectedIndexChanged(keyname, e)
+                Me.ToolStripButton_cmbZoom_SelectedIndexChanged(keyname, New System.EventArgs)
                 boRefresh = True
             End With
 
