@@ -3,8 +3,8 @@ Partial Friend Class IconForm
     Inherits System.Windows.Forms.Form
 
     Private Sub SuperSyringe(ByVal intColorLocation As Integer)
-        Dim oldColor As System.Drawing.Color
-        Dim newColor As System.Drawing.Color
+        Dim paletteColor As System.Drawing.Color
+        Dim pixelColor As System.Drawing.Color
         Dim CurrentIcon As MyIcon
 
         CurrentIcon = Me.Icons.Item(Me.strCurrentIcon)
@@ -12,16 +12,16 @@ Partial Friend Class IconForm
         ' eyedropper form keeps its color.
         If CurrentIcon.getMaskData(intColorLocation) = 1 Then Exit Sub
 
-        Dim BItemp As Object = CurrentIcon.BIBitCnts
+        Dim bitCount As Object = CurrentIcon.BIBitCnts
         ' For 1-, 4- and 8-bit icons, getIconColor returns a palette index; for other depths it
         ' returns a Color.
-        If (BItemp = 1) OrElse _
-            (BItemp = 4) OrElse (BItemp = 8) Then
-            oldColor = System.Drawing.Color.FromArgb(255, CurrentIcon.getPaletteRed(CurrentIcon.getIconColor(intColorLocation)), CurrentIcon.getPaletteGreen(CurrentIcon.getIconColor(intColorLocation)), CurrentIcon.getPaletteBlue(CurrentIcon.getIconColor(intColorLocation)))
-            Me.frmSuperSyringeForm.SetColor(oldColor)
+        If (bitCount = 1) OrElse _
+            (bitCount = 4) OrElse (bitCount = 8) Then
+            paletteColor = System.Drawing.Color.FromArgb(255, CurrentIcon.getPaletteRed(CurrentIcon.getIconColor(intColorLocation)), CurrentIcon.getPaletteGreen(CurrentIcon.getIconColor(intColorLocation)), CurrentIcon.getPaletteBlue(CurrentIcon.getIconColor(intColorLocation)))
+            Me.frmSuperSyringeForm.SetColor(paletteColor)
         Else
-            newColor = System.Drawing.Color.FromArgb(CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).A, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).R, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).G, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).B)
-            Me.frmSuperSyringeForm.SetColor(newColor)
+            pixelColor = System.Drawing.Color.FromArgb(CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).A, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).R, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).G, CType(CurrentIcon.getIconColor(intColorLocation), System.Drawing.Color).B)
+            Me.frmSuperSyringeForm.SetColor(pixelColor)
         End If
         CurrentIcon = Nothing
     End Sub
@@ -29,12 +29,12 @@ Partial Friend Class IconForm
     Friend Sub UpdateCurrentColor(ByVal clr As System.Drawing.Color)
         Dim newColor As System.Drawing.Color
         Dim CurrentIcon As MyIcon
-        Dim BItemp As Object
+        Dim bitCount As Object
 
         CurrentIcon = Me.Icons.Item(Me.strCurrentIcon)
-        BItemp = CurrentIcon.BIBitCnts
-        If (BItemp = 1) OrElse _
-            (BItemp = 4) OrElse (BItemp = 8) Then
+        bitCount = CurrentIcon.BIBitCnts
+        If (bitCount = 1) OrElse _
+            (bitCount = 4) OrElse (bitCount = 8) Then
             ' Palette entries have no alpha, so alpha is forced to 255.
             newColor = System.Drawing.Color.FromArgb(255, clr.R, clr.G, clr.B)
             ' For 1-, 4- and 8-bit icons this changes the palette entry itself, so every pixel
