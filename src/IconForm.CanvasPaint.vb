@@ -56,16 +56,16 @@ Partial Friend Class IconForm
                         ' 15.5, and the loop runs from Left-0.5 to Left+15.5 in steps of 8, giving
                         ' 3 lines. With penSize 1 it runs exactly once.
                         Dim GridAdjust As Single = (-0.5) + penAdjust * 2 * Zoom
-                        For r As Single = e.ClipRectangle.Left + 0.5 - 1 To e.ClipRectangle.Left + GridAdjust Step Zoom
-                            For c As Single = e.ClipRectangle.Top + 0.5 - 1 To e.ClipRectangle.Top + GridAdjust Step Zoom
+                        For gx As Single = e.ClipRectangle.Left + 0.5 - 1 To e.ClipRectangle.Left + GridAdjust Step Zoom
+                            For gy As Single = e.ClipRectangle.Top + 0.5 - 1 To e.ClipRectangle.Top + GridAdjust Step Zoom
                                 If e.ClipRectangle.X + Zoom <> bmpBuffer.Width * Zoom Then
-                                    e.Graphics.DrawLine(GridPen, r + Zoom, CSng(c - 0.5), r + Zoom, c + Zoom)
+                                    e.Graphics.DrawLine(GridPen, gx + Zoom, CSng(gy - 0.5), gx + Zoom, gy + Zoom)
                                 End If
                                 If e.ClipRectangle.Y + Zoom <> bmpBuffer.Height * Zoom Then
-                                    e.Graphics.DrawLine(GridPen, CSng(r - 0.5), c + Zoom, r + Zoom, c + Zoom)
+                                    e.Graphics.DrawLine(GridPen, CSng(gx - 0.5), gy + Zoom, gx + Zoom, gy + Zoom)
                                 End If
-                            Next c
-                        Next r
+                            Next gy
+                        Next gx
                         GridPen.Dispose()
                     End If
                 Case 8, 9, 10 '直線, 四角形, 円
@@ -563,39 +563,39 @@ Partial Friend Class IconForm
                     t.Width = rctLineClip.Width + 1
                     t.Height = rctLineClip.Height + 1
                     ' 得られた座標を元に楕円を描画
-                    Dim penSize As Rectangle
+                    Dim rctEllipse As Rectangle
                     If ptFirstPoint.X <= ptSecondPoint.X Then
                         If ptFirstPoint.Y <= ptSecondPoint.Y Then
-                            penSize.X = ptFirstPoint.X + 1
-                            penSize.Y = ptFirstPoint.Y + 1
-                            penSize.Width = ptSecondPoint.X - ptFirstPoint.X
-                            penSize.Height = ptSecondPoint.Y - ptFirstPoint.Y
+                            rctEllipse.X = ptFirstPoint.X + 1
+                            rctEllipse.Y = ptFirstPoint.Y + 1
+                            rctEllipse.Width = ptSecondPoint.X - ptFirstPoint.X
+                            rctEllipse.Height = ptSecondPoint.Y - ptFirstPoint.Y
                         Else
-                            penSize.X = ptFirstPoint.X + 1
-                            penSize.Y = ptSecondPoint.Y + 1
-                            penSize.Width = ptSecondPoint.X - ptFirstPoint.X
-                            penSize.Height = ptFirstPoint.Y - ptSecondPoint.Y
+                            rctEllipse.X = ptFirstPoint.X + 1
+                            rctEllipse.Y = ptSecondPoint.Y + 1
+                            rctEllipse.Width = ptSecondPoint.X - ptFirstPoint.X
+                            rctEllipse.Height = ptFirstPoint.Y - ptSecondPoint.Y
                         End If
                     Else
                         If ptFirstPoint.Y <= ptSecondPoint.Y Then
-                            penSize.X = ptSecondPoint.X + 1
-                            penSize.Y = ptFirstPoint.Y + 1
-                            penSize.Width = ptFirstPoint.X - ptSecondPoint.X
-                            penSize.Height = ptSecondPoint.Y - ptFirstPoint.Y
+                            rctEllipse.X = ptSecondPoint.X + 1
+                            rctEllipse.Y = ptFirstPoint.Y + 1
+                            rctEllipse.Width = ptFirstPoint.X - ptSecondPoint.X
+                            rctEllipse.Height = ptSecondPoint.Y - ptFirstPoint.Y
                         Else
-                            penSize.X = ptSecondPoint.X + 1
-                            penSize.Y = ptSecondPoint.Y + 1
-                            penSize.Width = ptFirstPoint.X - ptSecondPoint.X
-                            penSize.Height = ptFirstPoint.Y - ptSecondPoint.Y
+                            rctEllipse.X = ptSecondPoint.X + 1
+                            rctEllipse.Y = ptSecondPoint.Y + 1
+                            rctEllipse.Width = ptFirstPoint.X - ptSecondPoint.X
+                            rctEllipse.Height = ptFirstPoint.Y - ptSecondPoint.Y
                         End If
                     End If
                     ' A zero span is raised to 1 so that a2 and b2 are never 0. Otherwise x*b2/a2
                     ' would be infinite and CInt would throw an OverflowException.
-                    If penSize.Width = 0 Then
-                        penSize.Width = 1
+                    If rctEllipse.Width = 0 Then
+                        rctEllipse.Width = 1
                     End If
-                    If penSize.Height = 0 Then
-                        penSize.Height = 1
+                    If rctEllipse.Height = 0 Then
+                        rctEllipse.Height = 1
                     End If
                     Dim Circlebrush As SolidBrush
                     If frmCurrentColorForm.ChkTransparent.Checked = False Then
@@ -605,10 +605,10 @@ Partial Friend Class IconForm
                     End If
                     '楕円を描く
                     '左上を原点とする
-                    Dim x0 As Integer = penSize.X - 1
-                    Dim y0 As Integer = penSize.Y - 1
-                    Dim a As Integer = penSize.Width
-                    Dim b As Integer = penSize.Height
+                    Dim x0 As Integer = rctEllipse.X - 1
+                    Dim y0 As Integer = rctEllipse.Y - 1
+                    Dim a As Integer = rctEllipse.Width
+                    Dim b As Integer = rctEllipse.Height
                     Dim a2 As Integer = a * a
                     Dim b2 As Integer = b * b
                     Dim x As Integer
@@ -772,8 +772,8 @@ Partial Friend Class IconForm
                         cr.Height = cr.Height + Zoom
                     End If
                     bi = Nothing
-                    Dim SquareSetPen As New Bitmap(cr.Width, cr.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-                    Dim GrNew As Graphics = Graphics.FromImage(SquareSetPen)
+                    Dim bmpZoomed As New Bitmap(cr.Width, cr.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                    Dim GrNew As Graphics = Graphics.FromImage(bmpZoomed)
                     GrNew.CompositingMode = Drawing2D.CompositingMode.SourceCopy
                     GrNew.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
                     GrNew.PixelOffsetMode = Drawing2D.PixelOffsetMode.Half
@@ -790,8 +790,8 @@ Partial Friend Class IconForm
                     e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                     e.Graphics.DrawImage(MainForm.bmpHatchBack(Zoom - 1), e.ClipRectangle, instR, GraphicsUnit.Pixel)
                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
-                    e.Graphics.DrawImage(SquareSetPen, e.ClipRectangle, srcR, GraphicsUnit.Pixel)
-                    SquareSetPen.Dispose()
+                    e.Graphics.DrawImage(bmpZoomed, e.ClipRectangle, srcR, GraphicsUnit.Pixel)
+                    bmpZoomed.Dispose()
                     If DisplayGrid AndAlso Zoom >= 4 Then
                         e.Graphics.DrawImage(MainForm.bmpGrid(Zoom - 1), e.ClipRectangle, instR, GraphicsUnit.Pixel)
                     End If
@@ -815,14 +815,14 @@ Partial Friend Class IconForm
 
                     ' This is the same Bitmap object as bmpBuffer, not a copy, so the bytes
                     ' written through the lock land in bmpBuffer.
-                    Dim bitmap_clone As Bitmap = bmpBuffer
+                    Dim bitmap_locked As Bitmap = bmpBuffer
                     Dim rect As Rectangle = New Rectangle(0, 0, _
                       bmpBuffer.Width, bmpBuffer.Height)
 
                     ' bitmap データのロックと、アクセスフォーマットの指定
                     ' PixelFormat.Format32bppArgb: アルファ付き ARGB フォーマット
                     Dim bitmap_data As System.Drawing.Imaging.BitmapData = _
-                      bitmap_clone.LockBits(rect, _
+                      bitmap_locked.LockBits(rect, _
                       System.Drawing.Imaging.ImageLockMode.WriteOnly, _
                       System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                     ' バイト数を算出するための値
@@ -838,7 +838,7 @@ Partial Friend Class IconForm
                         Dim pos As Integer
                         Dim lineStart As Integer
                         Dim x As Integer
-                        Dim y As Integer
+                        Dim dataIndex As Integer
                         Dim R As Byte
                         Dim G As Byte
                         Dim B As Byte
@@ -847,13 +847,13 @@ Partial Friend Class IconForm
                         ' Maps the top-down buffer position back to the icon's row order, where
                         ' rows are stored bottom-up as in a BMP image. For pixel k (row, col), pos
                         ' = W*H - k, because CInt rounds away the -0.25 left by dividing
-                        ' num_bytes-1-idx by 4. Then x = col and y = (H-1-row)*W + col. With a
-                        ' 16×16 icon, the top-left pixel k = 0 gives pos 256, x 0 and y 240, which
+                        ' num_bytes-1-idx by 4. Then x = col and dataIndex = (H-1-row)*W + col. With a
+                        ' 16×16 icon, the top-left pixel k = 0 gives pos 256, x 0 and dataIndex 240, which
                         ' is the first pixel of the last stored row.
                         pos = CInt((num_bytes - 1 - idx) / num_pixel_bytes)
                         lineStart = pos - 1 - ((pos - 1) Mod bitmap_data.Width)
                         x = bitmap_data.Width - 1 - ((pos - 1) Mod bitmap_data.Width)
-                        y = lineStart + x
+                        dataIndex = lineStart + x
                         With Icons.Item(strCurrentIcon)
                             ' At 24 or 32 bits getIconColor yields a Color, which is used
                             ' directly, and its alpha applies only where the mask byte is 0. At
@@ -862,21 +862,21 @@ Partial Friend Class IconForm
                             ' alpha 0, so that pixel shows the checkerboard.
                             If .BIBitCnts = 24 OrElse .BIBitCnts = 32 Then
                                 Dim clr As Color
-                                clr = CType(.getIconColor(y), Color)
+                                clr = CType(.getIconColor(dataIndex), Color)
                                 R = .getPaletteRed(clr)
                                 G = .getPaletteGreen(clr)
                                 B = .getPaletteBlue(clr)
-                                If .getMaskData(y) = 0 Then
+                                If .getMaskData(dataIndex) = 0 Then
                                     A = .getPaletteAlpha(clr)
                                 Else
                                     A = 0
                                 End If
                             Else
-                                iconColor = .getIconColor(y)
+                                iconColor = .getIconColor(dataIndex)
                                 R = .getPaletteRed(iconColor)
                                 G = .getPaletteGreen(iconColor)
                                 B = .getPaletteBlue(iconColor)
-                                If .getMaskData(y) = 0 Then
+                                If .getMaskData(dataIndex) = 0 Then
                                     A = 255
                                 Else
                                     A = 0
@@ -999,8 +999,8 @@ Partial Friend Class IconForm
                         cr.Height = cr.Height + Zoom
                     End If
                     bi = Nothing
-                    Dim PaintDC As New Bitmap(cr.Width, cr.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-                    Dim GrNew As Graphics = Graphics.FromImage(PaintDC)
+                    Dim bmpZoomed As New Bitmap(cr.Width, cr.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                    Dim GrNew As Graphics = Graphics.FromImage(bmpZoomed)
                     GrNew.CompositingMode = Drawing2D.CompositingMode.SourceCopy
                     GrNew.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
                     GrNew.PixelOffsetMode = Drawing2D.PixelOffsetMode.Half
@@ -1010,8 +1010,8 @@ Partial Friend Class IconForm
                     GrNew.Dispose()
                     e.Graphics.DrawImage(MainForm.bmpHatchBack(Zoom - 1), clip, HScrollBar1.Value + clip.X, VScrollBar1.Value + clip.Y, clip.Width, clip.Height, GraphicsUnit.Pixel)
                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
-                    e.Graphics.DrawImage(PaintDC, clip, srcR, GraphicsUnit.Pixel)
-                    PaintDC.Dispose()
+                    e.Graphics.DrawImage(bmpZoomed, clip, srcR, GraphicsUnit.Pixel)
+                    bmpZoomed.Dispose()
                     If DisplayGrid AndAlso Zoom >= 4 Then
                         e.Graphics.DrawImage(MainForm.bmpGrid(Zoom - 1), clip, HScrollBar1.Value + clip.X, VScrollBar1.Value + clip.Y, clip.Width, clip.Height, GraphicsUnit.Pixel)
                     End If
