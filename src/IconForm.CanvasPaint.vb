@@ -901,8 +901,8 @@ Partial Friend Class IconForm
                         With roi2
                             ' The clip rectangle is in panel coordinates, so the scroll offset is
                             ' added before dividing by Zoom to find the source pixels.
-                            .X = CInt(HScrollBar1.Value + cr2.X) \ Zoom
-                            .Y = CInt(VScrollBar1.Value + cr2.Y) \ Zoom
+                            .X = (HScrollBar1.Value + cr2.X) \ Zoom
+                            .Y = (VScrollBar1.Value + cr2.Y) \ Zoom
                             .Width = cr2.Width \ Zoom
                             .Height = cr2.Height \ Zoom
                         End With
@@ -968,8 +968,8 @@ Partial Friend Class IconForm
                     Dim roi As Rectangle
                     Dim cr As Rectangle
                     With roi
-                        .X = CInt(HScrollBar1.Value + clip.X) \ Zoom
-                        .Y = CInt(VScrollBar1.Value + clip.Y) \ Zoom
+                        .X = (HScrollBar1.Value + clip.X) \ Zoom
+                        .Y = (VScrollBar1.Value + clip.Y) \ Zoom
                         .Width = clip.Width \ Zoom
                         .Height = clip.Height \ Zoom
                     End With
