@@ -179,14 +179,14 @@ Partial Friend Class IconForm
                         g.SmoothingMode = Drawing2D.SmoothingMode.None
                         g.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
 
-                        Dim DummyClear As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
-                        Dim DummyClearRect As Rectangle
+                        Dim canvasIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                        Dim canvasRect As Rectangle
 
-                        DummyClearRect.X = 0
-                        DummyClearRect.Y = 0
-                        DummyClearRect.Width = (DummyClear.BIWidth * Zoom)
-                        DummyClearRect.Height = (DummyClear.BIHeight / 2) * Zoom
-                        DummyClear = Nothing
+                        canvasRect.X = 0
+                        canvasRect.Y = 0
+                        canvasRect.Width = (canvasIcon.BIWidth * Zoom)
+                        canvasRect.Height = (canvasIcon.BIHeight / 2) * Zoom
+                        canvasIcon = Nothing
 
                         If bmpSquare IsNot Nothing Then
                             bmpSquare.Dispose()
@@ -227,17 +227,17 @@ Partial Friend Class IconForm
                         'コピー返し高速化
                         g2.DrawImage(bmpBuffer, New Rectangle(0, 0, bmpSquare.Width, bmpSquare.Height), squareRect.X, squareRect.Y, squareRect.Width, squareRect.Height, GraphicsUnit.Pixel)
 
-                        Dim FilterRect As Rectangle = squareRect
+                        Dim gdiRect As Rectangle = squareRect
 
                         ' A 1-pixel side is widened to 2 only for the GDI+ fill and outline.
                         ' bmpSquare keeps its size, so the extra column or row falls outside
                         ' it and is clipped. squareRect itself stays unchanged for the icon
                         ' pixel loops.
                         If squareRect.Width = 1 Then
-                            FilterRect.Width = 2
+                            gdiRect.Width = 2
                         End If
                         If squareRect.Height = 1 Then
-                            FilterRect.Height = 2
+                            gdiRect.Height = 2
                         End If
 
                         If MainForm.CmdPaintTool = 11 Then
@@ -269,7 +269,7 @@ Partial Friend Class IconForm
                                     myBrush = New SolidBrush(Color.FromArgb(0, 0, 0, 0))
                                 End If
 
-                                g2.FillRectangle(myBrush, New Rectangle(0, 0, FilterRect.Width, FilterRect.Height))
+                                g2.FillRectangle(myBrush, New Rectangle(0, 0, gdiRect.Width, gdiRect.Height))
 
                                 For x As Integer = squareRect.X To squareRect.X + squareRect.Width - 1
                                     For y As Integer = squareRect.Y To squareRect.Y + squareRect.Height - 1
@@ -295,12 +295,12 @@ Partial Friend Class IconForm
                                 ' rows, so the size is reduced by one to keep the right and
                                 ' bottom edges inside bmpSquare.
                                 If Asize = 1 Then
-                                    g2.DrawRectangle(myPen, New Rectangle(0, 0, FilterRect.Width - 1, FilterRect.Height - 1))
+                                    g2.DrawRectangle(myPen, New Rectangle(0, 0, gdiRect.Width - 1, gdiRect.Height - 1))
                                 Else
-                                    g2.DrawRectangle(myPen, New Rectangle(0, 0, FilterRect.Width, FilterRect.Height))
+                                    g2.DrawRectangle(myPen, New Rectangle(0, 0, gdiRect.Width, gdiRect.Height))
                                 End If
 
-                                Dim DummyIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                                Dim curIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
                                 Dim x As Integer
                                 Dim y As Integer
 
@@ -322,7 +322,7 @@ Partial Friend Class IconForm
                                     x = squareRect.X + squareRect.Width - Asize
                                     setCurrentColor(x, y, Asize, enmDrawShapeMode.Square)
                                 Next
-                                DummyIcon = Nothing
+                                curIcon = Nothing
 
                                 myPen.Dispose()
                             End If
@@ -336,7 +336,7 @@ Partial Friend Class IconForm
                                 myBrush = New SolidBrush(Color.FromArgb(0, 0, 0, 0))
                             End If
 
-                            g2.FillRectangle(myBrush, New Rectangle(0, 0, FilterRect.Width, FilterRect.Height))
+                            g2.FillRectangle(myBrush, New Rectangle(0, 0, gdiRect.Width, gdiRect.Height))
                             myBrush.Dispose()
 
                             For x As Integer = squareRect.X To squareRect.X + squareRect.Width - 1
@@ -360,7 +360,7 @@ Partial Friend Class IconForm
                         Dim bmpCircle As Bitmap
                         Dim myPen As Pen
                         Dim LNG As Integer
-                        Dim jnd As Integer
+                        Dim decision As Integer
                         Dim ji As Integer
                         Dim yi As Integer
                         Dim endX As Integer
@@ -368,7 +368,7 @@ Partial Friend Class IconForm
                         Dim curY As Integer
                         Dim Aline As Integer
                         Dim AlineHalf As Integer
-                        Dim tmpStartPoint As Rectangle
+                        Dim canvasRect As Rectangle
                         Dim copyRect As Rectangle
                         Dim tmpRect2 As Rectangle
 
@@ -380,7 +380,7 @@ Partial Friend Class IconForm
                         Dim SY As Integer
                         Dim HX As Integer
                         Dim HY As Integer
-                        Dim X1 As Integer
+                        Dim offsetLimit As Integer
 
                         g = Graphics.FromImage(bmpBuffer)
 
@@ -390,13 +390,13 @@ Partial Friend Class IconForm
                         g.SmoothingMode = Drawing2D.SmoothingMode.None
                         g.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
 
-                        Dim DummyIcon2 As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
-                        tmpStartPoint.X = 0
-                        tmpStartPoint.Y = 0
+                        Dim canvasIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                        canvasRect.X = 0
+                        canvasRect.Y = 0
 
-                        tmpStartPoint.Width = CInt(DummyIcon2.BIWidth * Zoom)
-                        tmpStartPoint.Height = CInt((DummyIcon2.BIHeight / 2) * Zoom)
-                        DummyIcon2 = Nothing
+                        canvasRect.Width = CInt(canvasIcon.BIWidth * Zoom)
+                        canvasRect.Height = CInt((canvasIcon.BIHeight / 2) * Zoom)
+                        canvasIcon = Nothing
 
                         If frmCurrentColorForm.ChkTransparent.Checked = False Then
                             myPen = New Pen(CurrentColor, 1)
@@ -526,15 +526,15 @@ Partial Friend Class IconForm
                         If SX > 0 And SY > 0 Then
                             ' This is region 1 of a midpoint ellipse. b2 is the X offset and
                             ' starts at the X radius, and a2 is the Y offset. Y moves one step
-                            ' per pass, and X drops by one when jnd is positive. The loop runs
+                            ' per pass, and X drops by one when decision is positive. The loop runs
                             ' while a2 <= b2*bb/aa, the part of the curve steeper than 45
-                            ' degrees, and X1 is recomputed whenever b2 changes.
+                            ' degrees, and offsetLimit is recomputed whenever b2 changes.
                             b2 = SX
                             a2 = 0
                             ' 描画する開始位置
-                            jnd = bb * (-2 * b2 + 1) + 2 * aa
-                            X1 = CInt(b2 * bb / aa)
-                            Do While a2 <= X1
+                            decision = bb * (-2 * b2 + 1) + 2 * aa
+                            offsetLimit = CInt(b2 * bb / aa)
+                            Do While a2 <= offsetLimit
 
                                 ' Every point is drawn twice: into bmpCircle with DrawShape,
                                 ' and at icon coordinates through setCurrentColor, both with
@@ -552,7 +552,7 @@ Partial Friend Class IconForm
                                     g2.DrawLine(myPen, qb - b2 + 1, qc + a2, qb - b2 + 1, qc - a2)
                                 End If
 
-                                Dim DummyIcon4 As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                                Dim curIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
 
                                 HX = tmpRect2.X - 1 + b2
                                 HY = tmpRect2.Y - 1 + a2
@@ -577,13 +577,13 @@ Partial Friend Class IconForm
                                         ' bitmaps together, so the visible rows are
                                         ' BIHeight/2. Fill pixels outside the icon are skipped
                                         ' here.
-                                        If HY >= 0 AndAlso HY < DummyIcon4.BIHeight / 2 Then
+                                        If HY >= 0 AndAlso HY < curIcon.BIHeight / 2 Then
                                             HX = tmpRect2.X - 1 + b2
-                                            If HX >= 0 AndAlso HX <= DummyIcon4.BIWidth - 1 Then
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then
                                                 setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
                                             End If
                                             HX = tmpRect2.X - 1 - b2
-                                            If HX >= 0 AndAlso HX <= DummyIcon4.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
 
                                         End If
                                     Next
@@ -593,26 +593,26 @@ Partial Friend Class IconForm
                                 If MainForm.CmdPaintTool = 14 Then
 
                                     For HY = tmpRect2.Y - 1 - a2 To tmpRect2.Y - 1 + a2
-                                        If HY >= 0 AndAlso HY < DummyIcon4.BIHeight / 2 Then
+                                        If HY >= 0 AndAlso HY < curIcon.BIHeight / 2 Then
                                             HX = tmpRect2.X - 1 + b2 - 1
-                                            If HX >= 0 AndAlso HX <= DummyIcon4.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
 
                                             HX = tmpRect2.X - 1 - b2 + 1
-                                            If HX >= 0 AndAlso HX <= DummyIcon4.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
 
                                         End If
                                     Next
 
                                 End If
 
-                                DummyIcon4 = Nothing
+                                curIcon = Nothing
 
-                                If jnd > 0 Then
-                                    jnd = jnd + (bb * (-4 * b2 + 4) + aa * (4 * a2 + 6))
+                                If decision > 0 Then
+                                    decision = decision + (bb * (-4 * b2 + 4) + aa * (4 * a2 + 6))
                                     b2 = b2 - 1
-                                    X1 = CInt(b2 * bb / aa)
+                                    offsetLimit = CInt(b2 * bb / aa)
                                 Else
-                                    jnd = jnd + aa * (4 * a2 + 6)
+                                    decision = decision + aa * (4 * a2 + 6)
                                 End If
                                 a2 = a2 + 1
                             Loop
@@ -624,14 +624,14 @@ Partial Friend Class IconForm
                             LNG = b2
                             yi = a2
                             ' Region 2 starts at the top, with X offset 0 and Y offset equal
-                            ' to the Y radius. X moves every pass and Y drops when jnd is
+                            ' to the Y radius. X moves every pass and Y drops when decision is
                             ' positive, until b2 exceeds a2*aa/bb.
                             b2 = 0
                             a2 = SY
                             ' まだ完了していない部分を更新
-                            jnd = 2 * bb + aa * (-2 * a2 + 1)
-                            X1 = CInt(a2 * aa / bb)
-                            Do While b2 <= X1
+                            decision = 2 * bb + aa * (-2 * a2 + 1)
+                            offsetLimit = CInt(a2 * aa / bb)
+                            Do While b2 <= offsetLimit
                                 ' 描画
                                 DrawShape(g2, brushColor, qb + b2 + AlineHalf, qc + a2 + AlineHalf, Aline, enmDrawShapeMode.Circle)
                                 DrawShape(g2, brushColor, qb + b2 + AlineHalf, qc - a2 + AlineHalf, Aline, enmDrawShapeMode.Circle)
@@ -642,7 +642,7 @@ Partial Friend Class IconForm
                                     g2.DrawLine(myPen, qb - b2, qc + a2, qb - b2, qc - a2)
                                 End If
 
-                                Dim DummyIcon5 As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                                Dim curIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
 
                                 HX = tmpRect2.X - 1 + b2
                                 HY = tmpRect2.Y - 1 + a2
@@ -663,28 +663,28 @@ Partial Friend Class IconForm
                                 If MainForm.CmdPaintTool = 14 Then
 
                                     For HY = tmpRect2.Y - 1 - a2 To tmpRect2.Y - 1 + a2
-                                        If HY >= 0 AndAlso HY < DummyIcon5.BIHeight / 2 Then
+                                        If HY >= 0 AndAlso HY < curIcon.BIHeight / 2 Then
                                             HX = tmpRect2.X - 1 + b2
-                                            If HX >= 0 AndAlso HX <= DummyIcon5.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
 
                                             HX = tmpRect2.X - 1 - b2
-                                            If HX >= 0 AndAlso HX <= DummyIcon5.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
+                                            If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
 
                                         End If
                                     Next
 
                                 End If
 
-                                DummyIcon5 = Nothing
+                                curIcon = Nothing
 
-                                If jnd > 0 Then
+                                If decision > 0 Then
                                     ' y側の更新
-                                    jnd = jnd + (bb * (4 * b2 + 6) + aa * (-4 * a2 + 4))
+                                    decision = decision + (bb * (4 * b2 + 6) + aa * (-4 * a2 + 4))
                                     a2 = a2 - 1
-                                    X1 = CInt(a2 * aa / bb)
+                                    offsetLimit = CInt(a2 * aa / bb)
                                 Else
                                     ' y側は更新の必要なし
-                                    jnd = jnd + bb * (4 * b2 + 6)
+                                    decision = decision + bb * (4 * b2 + 6)
                                 End If
                                 b2 = b2 + 1
                             Loop
@@ -710,7 +710,7 @@ Partial Friend Class IconForm
                                             g2.DrawLine(myPen, qb + ji, qc - curY, qb + ji, qc + curY)
                                         End If
 
-                                        Dim DummyIcon7 As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                                        Dim curIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
 
                                         HX = tmpRect2.X - 1 + ji + 1
                                         HY = tmpRect2.Y - 1 + curY
@@ -731,9 +731,9 @@ Partial Friend Class IconForm
                                         If MainForm.CmdPaintTool = 14 Then
 
                                             For HY = tmpRect2.Y - 1 - curY To tmpRect2.Y - 1 + curY
-                                                If HY >= 0 AndAlso HY < DummyIcon7.BIHeight / 2 Then
+                                                If HY >= 0 AndAlso HY < curIcon.BIHeight / 2 Then
                                                     HX = tmpRect2.X - 1 + ji
-                                                    If HX >= 0 AndAlso HX <= DummyIcon7.BIWidth - 1 Then
+                                                    If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then
 
                                                         setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
                                                     End If
@@ -743,7 +743,7 @@ Partial Friend Class IconForm
 
                                         End If
 
-                                        DummyIcon7 = Nothing
+                                        curIcon = Nothing
 
                                         curY = curY - 1
                                     Loop
@@ -763,7 +763,7 @@ Partial Friend Class IconForm
                                             g2.DrawLine(myPen, qb - LNG, qc + endY, qb + LNG, qc + endY)
                                         End If
 
-                                        Dim DummyIcon6 As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
+                                        Dim curIcon As MyIcon = DirectCast(Icons(strCurrentIcon), MyIcon)
 
                                         HX = tmpRect2.X - 1 + LNG
                                         HY = tmpRect2.Y - 1 + endY + 1
@@ -784,9 +784,9 @@ Partial Friend Class IconForm
                                         If MainForm.CmdPaintTool = 14 Then
 
                                             For HX = tmpRect2.X - 1 - LNG To tmpRect2.X - 1 + LNG
-                                                If HX >= 0 AndAlso HX <= DummyIcon6.BIWidth - 1 Then
+                                                If HX >= 0 AndAlso HX <= curIcon.BIWidth - 1 Then
                                                     HY = tmpRect2.Y - 1 + endY
-                                                    If HY >= 0 AndAlso HY < DummyIcon6.BIHeight / 2 Then
+                                                    If HY >= 0 AndAlso HY < curIcon.BIHeight / 2 Then
                                                         setCurrentColor(HX, HY, 1, enmDrawShapeMode.Square)
                                                     End If
                                                 End If
@@ -794,7 +794,7 @@ Partial Friend Class IconForm
 
                                         End If
 
-                                        DummyIcon6 = Nothing
+                                        curIcon = Nothing
 
                                         LNG = LNG - 1
                                     Loop
