@@ -11,7 +11,7 @@ Partial Class IconForm
 
 
         ' 1 resets the main window's painting tool to its default.
-        MainForm.CmdPaintTool = 1
+        MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
 
         lblCoordinates.Text = "         "
     End Sub

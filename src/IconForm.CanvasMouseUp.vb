@@ -856,7 +856,7 @@ Partial Friend Class IconForm
             Else
                 boMouseDown = False
                 boMouseUP = True
-                MainForm.CmdPaintTool = 1
+                MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 ' The canvas is repainted from bmpBuffer, replacing the shape's preview.
                 MyPanel1.Invalidate()
             End If

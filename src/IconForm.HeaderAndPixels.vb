@@ -560,7 +560,7 @@ Partial Friend Class IconForm
             ' Without it the paint would be deferred until after the value is set back to 1.
             Me.MyPanel1.Update()
             'アイコン表示ON
-            MainForm.CmdPaintTool = 1
+            MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
 
             'プレビュー再描画
             If Not (Me.frmPreviewForm Is Nothing) Then

@@ -60,7 +60,7 @@ Partial Friend Class IconForm
         ' Update paints at once, so the paint runs while CmdPaintTool is 0; it is then set to 1,
         ' not back to its earlier value.
         Me.MyPanel1.Update()
-        My.Forms.MainForm.CmdPaintTool = 1
+        My.Forms.MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
 
         CurrentIcon = Nothing
     End Sub
