@@ -12,11 +12,11 @@ Partial Friend Class IconForm
 
         If boMouseEnabled = False OrElse e.Button <> MouseButtons.Left Then Exit Sub
 
-        Dim MyIcon As MyIcon = CType(Icons.Item(strCurrentIcon), MyIcon)
+        Dim curIcon As MyIcon = CType(Icons.Item(strCurrentIcon), MyIcon)
         Dim xPos As Integer = (e.X + HScrollBar1.Value) \ Zoom
         Dim yPos As Integer = (e.Y + VScrollBar1.Value) \ Zoom
 
-        If xPos < 0 OrElse xPos > MyIcon.BIWidth - 1 OrElse yPos < 0 OrElse yPos > MyIcon.BIHeight / 2 - 1 Then Exit Sub
+        If xPos < 0 OrElse xPos > curIcon.BIWidth - 1 OrElse yPos < 0 OrElse yPos > curIcon.BIHeight / 2 - 1 Then Exit Sub
 
         If MyPanel2.Visible Then
             TextSet()
@@ -24,7 +24,7 @@ Partial Friend Class IconForm
         End If
 
         ' Data rows are stored bottom-up.
-        Dim intLocation As Integer = ((MyIcon.BIHeight / 2 - 1) - yPos) * MyIcon.BIWidth + xPos
+        Dim intLocation As Integer = ((curIcon.BIHeight / 2 - 1) - yPos) * curIcon.BIWidth + xPos
 
         boMouseDown = True
         boMouseUP = False
@@ -42,9 +42,9 @@ Partial Friend Class IconForm
             ElseIf .ToolStripButton_Fill.Checked Then
                 .CmdPaintTool = 6
                 If frmCurrentColorForm.ChkTransparent.Checked Then
-                    FillColor(xPos, yPos, MyIcon.getIconColor(intLocation), 2)
+                    FillColor(xPos, yPos, curIcon.getIconColor(intLocation), 2)
                 Else
-                    FillColor(xPos, yPos, MyIcon.getIconColor(intLocation), MyIcon.getMaskData(intLocation))
+                    FillColor(xPos, yPos, curIcon.getIconColor(intLocation), curIcon.getMaskData(intLocation))
                 End If
                 MyPanel1.Invalidate()
                 MyPanel1.Update()
@@ -125,10 +125,10 @@ Partial Friend Class IconForm
 
         If boMouseEnabled = False Then Exit Sub
 
-        Dim MyIcon As MyIcon = CType(Icons.Item(strCurrentIcon), MyIcon)
+        Dim curIcon As MyIcon = CType(Icons.Item(strCurrentIcon), MyIcon)
         Dim xPos As Integer = (e.X + HScrollBar1.Value) \ Zoom
         Dim yPos As Integer = (e.Y + VScrollBar1.Value) \ Zoom
-        Dim boInside As Boolean = xPos >= 0 AndAlso xPos <= MyIcon.BIWidth - 1 AndAlso yPos >= 0 AndAlso yPos <= MyIcon.BIHeight / 2 - 1
+        Dim boInside As Boolean = xPos >= 0 AndAlso xPos <= curIcon.BIWidth - 1 AndAlso yPos >= 0 AndAlso yPos <= curIcon.BIHeight / 2 - 1
 
         If boInside Then
             lblCoordinates.Text = "X:" & xPos & " Y:" & yPos
@@ -159,8 +159,8 @@ Partial Friend Class IconForm
                 PreviousDrawPoint = New Point(xPos, yPos)
 
             Case 8, 11, 12, 13, 14
-                xPos = Math.Max(0, Math.Min(MyIcon.BIWidth - 1, xPos))
-                yPos = Math.Max(0, Math.Min(MyIcon.BIHeight / 2 - 1, yPos))
+                xPos = Math.Max(0, Math.Min(curIcon.BIWidth - 1, xPos))
+                yPos = Math.Max(0, Math.Min(curIcon.BIHeight / 2 - 1, yPos))
                 If xPos = ptSecondPoint.X AndAlso yPos = ptSecondPoint.Y Then Exit Sub
                 ptSecondPoint = New Point(xPos, yPos)
                 SetLineClip()
