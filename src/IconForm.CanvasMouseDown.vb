@@ -197,17 +197,17 @@ Partial Friend Class IconForm
 
     ''' <summary>
     ''' Pen or eraser stamp at an icon pixel: the data here, the screen through MyPanel1_Paint
-    ''' (tools 2/3), which stamps rctClipRect2 into bmpBuffer and shows it at rctClipRect3.
+    ''' (tools 2/3), which stamps rctPenCells into bmpBuffer and shows it at rctPenScreen.
     ''' </summary>
     Private Sub PenDraw(ByVal xPos As Integer, ByVal yPos As Integer)
 
         Dim penSize As Integer = MainForm.MyListItem21.SelectedIndex + 1
 
         setCurrentColor(xPos, yPos, penSize, enmDrawShapeMode.Pen)
-        rctClipRect2 = New Rectangle(xPos - penSize \ 2, yPos - penSize \ 2, penSize, penSize)
-        rctClipRect = New Rectangle(rctClipRect2.X * Zoom, rctClipRect2.Y * Zoom, penSize * Zoom, penSize * Zoom)
-        rctClipRect3 = New Rectangle(rctClipRect.X - HScrollBar1.Value, rctClipRect.Y - VScrollBar1.Value, rctClipRect.Width, rctClipRect.Height)
-        MyPanel1.CallPaint(rctClipRect3)
+        rctPenCells = New Rectangle(xPos - penSize \ 2, yPos - penSize \ 2, penSize, penSize)
+        rctClipRect = New Rectangle(rctPenCells.X * Zoom, rctPenCells.Y * Zoom, penSize * Zoom, penSize * Zoom)
+        rctPenScreen = New Rectangle(rctClipRect.X - HScrollBar1.Value, rctClipRect.Y - VScrollBar1.Value, rctClipRect.Width, rctClipRect.Height)
+        MyPanel1.CallPaint(rctPenScreen)
 
     End Sub
 

@@ -34,7 +34,7 @@ Partial Friend Class IconForm
                     End If
                     ' The stroke position is offset by penSize \ 2, so pen 3 shifts it by 1 pixel
                     ' and pen 1 does not shift it.
-                    DrawShape(PaintGr, PaintBrush, rctClipRect2.X + penAdjust, rctClipRect2.Y + penAdjust, penSize, Module1.enmDrawShapeMode.Pen)
+                    DrawShape(PaintGr, PaintBrush, rctPenCells.X + penAdjust, rctPenCells.Y + penAdjust, penSize, Module1.enmDrawShapeMode.Pen)
                     PaintGr.Dispose()
                     PaintBrush.Dispose()
                     ' The screen uses SourceOver so that transparent canvas pixels let the
@@ -46,8 +46,8 @@ Partial Friend Class IconForm
                     e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                     ' bmpHatchBack and bmpGrid are indexed by Zoom - 1, so Zoom must be at least 1
                     ' and within the length of those arrays.
-                    e.Graphics.DrawImage(MainForm.bmpHatchBack(Zoom - 1), rctClipRect3, rctClipRect, GraphicsUnit.Pixel)
-                    e.Graphics.DrawImage(bmpBuffer, rctClipRect3, rctClipRect2, GraphicsUnit.Pixel)
+                    e.Graphics.DrawImage(MainForm.bmpHatchBack(Zoom - 1), rctPenScreen, rctClipRect, GraphicsUnit.Pixel)
+                    e.Graphics.DrawImage(bmpBuffer, rctPenScreen, rctPenCells, GraphicsUnit.Pixel)
                     If DisplayGrid AndAlso Zoom >= 4 Then
                         Dim GridPen As New Pen(Color.FromArgb(255, 128, 128, 128))
                         GridPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot

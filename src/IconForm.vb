@@ -90,8 +90,8 @@ Partial Friend Class IconForm
     Private ptSecondPoint As Drawing.Point 'マウスアップ：（ドラッグ・直線・四角・文字用）
     Private rctLineClip As Rectangle '直線の範囲（マウスダウン＆ドラッグ）×ズーム値
     Private rctClipRect As Rectangle '選択範囲
-    Private rctClipRect2 As Rectangle '移動範囲（左上座標）
-    Private rctClipRect3 As Rectangle '移動範囲（右下座標）
+    Private rctPenCells As Rectangle '移動範囲（左上座標）
+    Private rctPenScreen As Rectangle '移動範囲（右下座標）
     '--------------------1ピクセル幅の直線用（高速化）
     Private bmpLine As Bitmap
     '--------------------四角用（高速化）
