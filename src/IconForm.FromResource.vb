@@ -74,7 +74,7 @@ Partial Friend Class IconForm
         frmicn.FHReserved = 0       'Reserved; must be 0 
         frmicn.FHResourceType = 1   '2 bytes—Resource type (1 for icons) 
         ' Each early exit below lowers it again, so it counts only the images added.
-        frmicn.FHResourceCount = CObj(frmicn.FHResourceCount) + 1       'Number of icons in this resource 
+        frmicn.FHResourceCount = frmicn.FHResourceCount + 1       'Number of icons in this resource 
 
         With icn
 
@@ -188,7 +188,7 @@ Partial Friend Class IconForm
                 ' For example, 32×32 gives 1024 pixels, one colour entry and one mask entry each.
                 intIconSizeY = CInt(.BIHeight / 2)
                 intIconSizeX = CInt(.BIWidth)
-                intIconImageSize = CInt(intIconSizeY * intIconSizeX)
+                intIconImageSize = intIconSizeY * intIconSizeX
 
 
                 Select Case .IHReserved3
@@ -490,8 +490,8 @@ Partial Friend Class IconForm
                                         ' Shifting left by n and then right by 7 yields bit 7 - n,
                                         ' so the most significant bit is the leftmost pixel. Byte
                                         ' &HA0 gives 1, 0, 1, 0, 0, 0, 0, 0.
-                                        bystmp = CByte((byBit2 << (byBitOr And 7)))
-                                        bystmp = CByte(bystmp >> 7)
+                                        bystmp = byBit2 << (byBitOr And 7)
+                                        bystmp = bystmp >> 7
                                         .setIconColor(intSizeX * 8 + byBitOr, bystmp)
                                     Next
                                 Next
@@ -518,8 +518,8 @@ Partial Friend Class IconForm
                                         End If
                                         For byBitOr = 0 To intColor
                                             bystmp = 0
-                                            bystmp = CByte((byBit2 << (byBitOr And 7)))
-                                            bystmp = CByte(bystmp >> 7)
+                                            bystmp = byBit2 << (byBitOr And 7)
+                                            bystmp = bystmp >> 7
                                             .setIconColor(intSizeY * .BIWidth + intSizeX * 8 + byBitOr, bystmp)
                                         Next
                                     Next
@@ -543,9 +543,9 @@ Partial Friend Class IconForm
                                     intOffset += 1
                                     ' The high nibble is the left pixel and the low nibble the
                                     ' right one.
-                                    byteTmp3 = CByte((byBit2 << 4))
-                                    byteTmp3 = CByte((byteTmp3 >> 4))
-                                    byteTmp2 = CByte((byBit2 >> 4))
+                                    byteTmp3 = byBit2 << 4
+                                    byteTmp3 = byteTmp3 >> 4
+                                    byteTmp2 = byBit2 >> 4
                                     .setIconColor(intSizeX * 2, byteTmp2)
                                     .setIconColor(intSizeX * 2 + 1, byteTmp3)
                                 Next
@@ -565,11 +565,11 @@ Partial Friend Class IconForm
                                         byteTmp3 = 0
                                         byBit2 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                         intOffset += 1
-                                        byteTmp2 = CByte((byBit2 >> 4))
+                                        byteTmp2 = byBit2 >> 4
                                         .setIconColor(intSizeY * .BIWidth + intSizeX * 2, byteTmp2)
                                         If intSizeX < intByteImage - 1 OrElse intColor <> 1 Then
-                                            byteTmp3 = CByte((byBit2 << 4))
-                                            byteTmp3 = CByte((byteTmp3 >> 4))
+                                            byteTmp3 = byBit2 << 4
+                                            byteTmp3 = byteTmp3 >> 4
 
                                             .setIconColor(intSizeY * .BIWidth + intSizeX * 2 + 1, byteTmp3)
                                         End If
@@ -667,8 +667,8 @@ Partial Friend Class IconForm
                             byBit = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                             intOffset += 1
                             For byBitOr = 0 To 7
-                                bystmpth = CByte(byBit << (byBitOr And 7))
-                                .setMaskData(intSizeY * 8 + byBitOr, CByte(bystmpth >> 7))
+                                bystmpth = byBit << (byBitOr And 7)
+                                .setMaskData(intSizeY * 8 + byBitOr, bystmpth >> 7)
                             Next
                         Next
                     Case Else
@@ -688,16 +688,16 @@ Partial Friend Class IconForm
                                     intOffset += 1
 
                                     For byBitOr = 0 To 7
-                                        bystmpth = CByte(byte1 << (byBitOr And 7))
-                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + byBitOr, CByte(bystmpth >> 7))
+                                        bystmpth = byte1 << (byBitOr And 7)
+                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + byBitOr, bystmpth >> 7)
                                     Next
                                 Else
                                     byte1 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                     intOffset += 1
 
                                     For intByteOfset = 0 To intLeastBits - 1
-                                        bystmpth = CByte(byte1 << (intByteOfset And 7))
-                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + intByteOfset, CByte(bystmpth >> 7))
+                                        bystmpth = byte1 << (intByteOfset And 7)
+                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + intByteOfset, bystmpth >> 7)
                                     Next
 
                                 End If

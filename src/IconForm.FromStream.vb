@@ -575,7 +575,7 @@ Partial Friend Class IconForm
 								Dim p0 As Integer
 								For p0 = 0 To 7
 									p2 = p1 << p0
-									.setMaskData((p3 * 8) + p0, CByte(p2 >> 7))
+									.setMaskData((p3 * 8) + p0, p2 >> 7)
 								Next
 							Next
 						Case Else
@@ -601,7 +601,7 @@ Partial Friend Class IconForm
 										Dim intY2 As Integer
 										For intY2 = 0 To 7
 											Dim pcol2 As Byte = psix << intY2
-											.setMaskData((intX * .BIWidth) + (intY * 8) + intY2, CByte(pcol2 >> 7))
+											.setMaskData((intX * .BIWidth) + (intY * 8) + intY2, pcol2 >> 7)
 										Next
 									Else
 										psix = hReader.ReadByte()
@@ -609,7 +609,7 @@ Partial Friend Class IconForm
 										Dim intY2 As Integer
 										For intY2 = 0 To mo2c - 1
 											Dim pcol2 As Byte = psix << intY2
-											.setMaskData((intX * .BIWidth) + (intY * 8) + intY2, CByte(pcol2 >> 7))
+											.setMaskData((intX * .BIWidth) + (intY * 8) + intY2, pcol2 >> 7)
 										Next
 									End If
 								Next

@@ -126,7 +126,7 @@ Partial Friend Class IconForm
 
                     ' 22 is the 6-byte directory header plus one 16-byte directory entry, which is
                     ' the image offset for a file holding a single image.
-                    .IHIcoDIBOffset = CInt(22)
+                    .IHIcoDIBOffset = 22
                     .BISize = 40
                     '色面数
                     .BIPlanes = 1

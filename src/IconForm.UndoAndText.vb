@@ -454,9 +454,9 @@ Partial Friend Class IconForm
         For Byt_pos = 0 To Byt_Length - 1 Step Byt_Incl
 
             Byt_y = CInt(((Byt_Length - 1 - Byt_pos) / Byt_Incl) - 1)
-            Byt_real = CInt(Byt_y - (Byt_y Mod bmpdata.Width))
-            Byt_x = CInt(bmpdata.Width - 1 - (Byt_y Mod bmpdata.Width))
-            Byt_y = CInt(Byt_real + Byt_x)
+            Byt_real = Byt_y - (Byt_y Mod bmpdata.Width)
+            Byt_x = bmpdata.Width - 1 - (Byt_y Mod bmpdata.Width)
+            Byt_y = Byt_real + Byt_x
 
             Dim MyIcon As MyIcon
             MyIcon = CType(Icons.Item(strCurrentIcon), MyIcon)
