@@ -43,21 +43,21 @@ Partial Friend Class IconForm
 				Else
 					.IHReserved3 = 8
 				End If
-				Dim intPixelFormatInt As Integer
+				Dim formatTextIndex As Integer
 				Select Case .IHReserved3
 					Case 1
-						intPixelFormatInt = 0
+						formatTextIndex = 0
 						
 					Case 4
-						intPixelFormatInt = 1
+						formatTextIndex = 1
 					Case 8
-						intPixelFormatInt = 2
+						formatTextIndex = 2
 					Case 24
-						intPixelFormatInt = 3
+						formatTextIndex = 3
 					Case Else
-						intPixelFormatInt = 4
+						formatTextIndex = 4
 				End Select
-				.IconFormatText = bmpPic.Width & "×" & bmpPic.Height & strIconFormatText(intPixelFormatInt)
+				.IconFormatText = bmpPic.Width & "×" & bmpPic.Height & strIconFormatText(formatTextIndex)
 				If Not frmicn.Icons Is Nothing Then
 					If frmicn.Icons.Contains(.IconFormatText) Then
 						frmicn.FHResourceCount -= 1
@@ -101,11 +101,11 @@ Partial Friend Class IconForm
 				.BIHeight = bmpPic.Height * 2
 				.BIPlanes = 1
 				.BIBitCnts = .IHReserved3
-				Dim intArrayXBytes As Integer
-				intArrayXBytes = .BIHeight / 2
-				Dim intArrayYBytes As Integer
-				intArrayYBytes = .BIWidth
-				imgbytrd = intArrayXBytes * intArrayYBytes
+				Dim iconHeight As Integer
+				iconHeight = .BIHeight / 2
+				Dim iconWidth As Integer
+				iconWidth = .BIWidth
+				imgbytrd = iconHeight * iconWidth
 				Select Case .IHReserved3
 					Case 1, 4, 8
 						Dim pixcolor As Color
@@ -124,10 +124,10 @@ Partial Friend Class IconForm
 						Next
 						Dim intIcoY As Integer
 						Dim intIcoX As Integer
-						For intIcoY = 0 To intArrayXBytes - 1
-							For intIcoX = 0 To intArrayYBytes - 1
+						For intIcoY = 0 To iconHeight - 1
+							For intIcoX = 0 To iconWidth - 1
 								pixcolor = bmpPic.GetPixel(intIcoX, intIcoY)
-								intTemp = (intArrayXBytes - intIcoY - 1) * intArrayYBytes + intIcoX
+								intTemp = (iconHeight - intIcoY - 1) * iconWidth + intIcoX
 								Dim intCol As Integer = 0
 								
 								For i = 0 To Math.Min(col.Count - 1, CInt(.getPaletteSize()))
@@ -157,10 +157,10 @@ Partial Friend Class IconForm
 						.setMaskDataSize(imgbytrd)
 						Dim intIcoY As Integer
 						Dim intIcoX As Integer
-						For intIcoY = 0 To intArrayXBytes - 1
-							For intIcoX = 0 To intArrayYBytes - 1
+						For intIcoY = 0 To iconHeight - 1
+							For intIcoX = 0 To iconWidth - 1
 								pixcolor = bmpPic.GetPixel(intIcoX, intIcoY)
-								intTemp = (intArrayXBytes - intIcoY - 1) * intArrayYBytes + intIcoX
+								intTemp = (iconHeight - intIcoY - 1) * iconWidth + intIcoX
 								.setIconColor(intTemp, pixcolor)
 								If pixcolor.A = 0 Then
 									.setMaskData(intTemp, 1)
@@ -213,15 +213,14 @@ Partial Friend Class IconForm
 				intOffset += 4
 				.BIColorImportant = hReader.ReadInt32
 				intOffset += 4
-				Dim intsUsePalette As Integer
-				Dim mxk As Integer = .BIWidth
-				intsUsePalette = mxk \ 8
-				If .BIWidth Mod 8 <> 0 Then intsUsePalette += 1
-				If intsUsePalette Mod 4 <> 0 Then
-					intsUsePalette += (4 - (intsUsePalette Mod 4))
+				Dim rowBytes As Integer
+				rowBytes = .BIWidth \ 8
+				If .BIWidth Mod 8 <> 0 Then rowBytes += 1
+				If rowBytes Mod 4 <> 0 Then
+					rowBytes += (4 - (rowBytes Mod 4))
 				End If
-				intTemp = (.BIHeight / 2) * intsUsePalette
-				Dim intPixelFormatInt As Integer
+				intTemp = (.BIHeight / 2) * rowBytes
+				Dim formatTextIndex As Integer
 				Select Case .BIBitCnts
 					Case 32
 						.PngCompressed = False
@@ -232,70 +231,70 @@ Partial Friend Class IconForm
 					Case 24
 						.PngCompressed = False
 						.IHReserved3 = 24
-						intsUsePalette = 0
-						intsUsePalette = .BIWidth * 3
-						If intsUsePalette Mod 4 <> 0 Then
-							intsUsePalette += (4 - (intsUsePalette Mod 4))
+						rowBytes = 0
+						rowBytes = .BIWidth * 3
+						If rowBytes Mod 4 <> 0 Then
+							rowBytes += (4 - (rowBytes Mod 4))
 						End If
-						.IHIcoDIBSize = 40 + ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.IHIcoDIBSize = 40 + ((.BIHeight / 2) * rowBytes) + intTemp
 						.BIBitCnts = 24
-						.BISizeImage = ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.BISizeImage = ((.BIHeight / 2) * rowBytes) + intTemp
 						
 					Case 8
 						.PngCompressed = False
 						.IHReserved3 = 8
-						intsUsePalette = 0
-						intsUsePalette = .BIWidth
-						If intsUsePalette Mod 4 <> 0 Then
-							intsUsePalette += (4 - (intsUsePalette Mod 4))
+						rowBytes = 0
+						rowBytes = .BIWidth
+						If rowBytes Mod 4 <> 0 Then
+							rowBytes += (4 - (rowBytes Mod 4))
 						End If
-						.IHIcoDIBSize = 1064 + ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.IHIcoDIBSize = 1064 + ((.BIHeight / 2) * rowBytes) + intTemp
 						.BIBitCnts = 8
-						.BISizeImage = ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.BISizeImage = ((.BIHeight / 2) * rowBytes) + intTemp
 						
 					Case 4
 						.PngCompressed = False
 						.IHReserved3 = 4
-						intsUsePalette = 0
-						intsUsePalette = .BIWidth \ 2
+						rowBytes = 0
+						rowBytes = .BIWidth \ 2
 						
-						If .BIWidth Mod 2 <> 0 Then intsUsePalette += 1
+						If .BIWidth Mod 2 <> 0 Then rowBytes += 1
 						
-						If intsUsePalette Mod 4 <> 0 Then
-							intsUsePalette += (4 - (intsUsePalette Mod 4))
+						If rowBytes Mod 4 <> 0 Then
+							rowBytes += (4 - (rowBytes Mod 4))
 						End If
-						.IHIcoDIBSize = 104 + ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.IHIcoDIBSize = 104 + ((.BIHeight / 2) * rowBytes) + intTemp
 						.BIBitCnts = 4
-						.BISizeImage = ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.BISizeImage = ((.BIHeight / 2) * rowBytes) + intTemp
 					Case Else
 						.PngCompressed = False
 						.IHReserved3 = 1
-						intsUsePalette = 0
-						intsUsePalette = .BIWidth \ 8
+						rowBytes = 0
+						rowBytes = .BIWidth \ 8
 						
-						If .BIWidth Mod 8 <> 0 Then intsUsePalette += 1
+						If .BIWidth Mod 8 <> 0 Then rowBytes += 1
 						
-						If intsUsePalette Mod 4 <> 0 Then
-							intsUsePalette += (4 - (intsUsePalette Mod 4))
+						If rowBytes Mod 4 <> 0 Then
+							rowBytes += (4 - (rowBytes Mod 4))
 						End If
-						.IHIcoDIBSize = 48 + ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.IHIcoDIBSize = 48 + ((.BIHeight / 2) * rowBytes) + intTemp
 						.BIBitCnts = 1
-						.BISizeImage = ((.BIHeight / 2) * intsUsePalette) + intTemp
+						.BISizeImage = ((.BIHeight / 2) * rowBytes) + intTemp
 				End Select
 				intBytesDelta = CInt(.IHIcoDIBSize)
 				Select Case .BIBitCnts
 					Case 1
-						intPixelFormatInt = 0
+						formatTextIndex = 0
 					Case 4
-						intPixelFormatInt = 1
+						formatTextIndex = 1
 					Case 8
-						intPixelFormatInt = 2
+						formatTextIndex = 2
 					Case 24
-						intPixelFormatInt = 3
+						formatTextIndex = 3
 					Case Else
-						intPixelFormatInt = 4
+						formatTextIndex = 4
 				End Select
-				.IconFormatText = .BIWidth & "×" & CStr(.BIHeight / 2) & strIconFormatText(intPixelFormatInt)
+				.IconFormatText = .BIWidth & "×" & CStr(.BIHeight / 2) & strIconFormatText(formatTextIndex)
 				If Not frmicn.Icons Is Nothing Then
 					If frmicn.Icons.Contains(.IconFormatText) Then
 						frmicn.FHResourceCount -= 1
@@ -351,7 +350,7 @@ Partial Friend Class IconForm
 					.SupportsAlpha = False
 				End If
 				Dim intIconColor As Integer = 0
-				Dim intcolr As Integer
+				Dim padCount As Integer
 				
 				Select Case .BIBitCnts
 					Case 1
@@ -373,33 +372,33 @@ Partial Friend Class IconForm
 									Next
 								Next
 							Case Else
-								intsUsePalette = 0
-								intsUsePalette = .BIWidth
-								intsUsePalette = intsUsePalette \ 8
+								rowBytes = 0
+								rowBytes = .BIWidth
+								rowBytes = rowBytes \ 8
 								
-								If .BIWidth Mod 8 <> 0 Then intsUsePalette += 1
+								If .BIWidth Mod 8 <> 0 Then rowBytes += 1
 								
 								'最後の余白
-								If intsUsePalette Mod 4 <> 0 Then
-									intcolr = (4 - (intsUsePalette Mod 4))
+								If rowBytes Mod 4 <> 0 Then
+									padCount = (4 - (rowBytes Mod 4))
 								Else
-									intcolr = 0
+									padCount = 0
 								End If
 								'余白を除く1行あたりの画素数
-								Dim mo2c As Integer = .BIWidth Mod 8
+								Dim lastBytePixels As Integer = .BIWidth Mod 8
 								Dim intY As Integer
 								For intY = 0 To (.BIHeight / 2) - 1
 									Dim intX As Integer
-									For intX = 0 To intsUsePalette - 1
+									For intX = 0 To rowBytes - 1
 										Dim p7 As Byte = Nothing
 										p7 = hReader.ReadByte()
 										intOffset += 1
 										
 										Dim lastPixelCount As Integer
-										If intX < intsUsePalette - 1 OrElse mo2c = 0 Then
+										If intX < rowBytes - 1 OrElse lastBytePixels = 0 Then
 											lastPixelCount = 7
 										Else
-											lastPixelCount = mo2c - 1
+											lastPixelCount = lastBytePixels - 1
 										End If
 										Dim intY2 As Integer
 										For intY2 = 0 To lastPixelCount
@@ -412,7 +411,7 @@ Partial Friend Class IconForm
 									'余白部分
 									Dim callx As Integer
 									Dim padByte As Byte
-									For callx = 0 To intcolr - 1
+									For callx = 0 To padCount - 1
 										padByte = hReader.ReadByte()
 										intOffset += 1
 									Next
@@ -438,21 +437,21 @@ Partial Friend Class IconForm
 									.setIconColor(intY * 2 + 1, p9)
 								Next
 							Case Else
-								intsUsePalette = 0
-								intsUsePalette = .BIWidth \ 2
-								If .BIWidth Mod 2 <> 0 Then intsUsePalette += 1
+								rowBytes = 0
+								rowBytes = .BIWidth \ 2
+								If .BIWidth Mod 2 <> 0 Then rowBytes += 1
 								
-								If intsUsePalette Mod 4 <> 0 Then
-									intcolr = (4 - (intsUsePalette Mod 4))
+								If rowBytes Mod 4 <> 0 Then
+									padCount = (4 - (rowBytes Mod 4))
 								Else
-									intcolr = 0
+									padCount = 0
 								End If
-								Dim mokg As Integer = .BIWidth Mod 2
+								Dim oddWidth As Integer = .BIWidth Mod 2
 								Dim intY As Integer
 								For intY = 0 To (.BIHeight / 2) - 1
 									Dim p, p1, p9 As Byte
 									Dim intX As Integer
-									For intX = 0 To intsUsePalette - 1
+									For intX = 0 To rowBytes - 1
 										p = 0
 										p1 = 0
 										p9 = 0
@@ -460,7 +459,7 @@ Partial Friend Class IconForm
 										intOffset += 1
 										p1 = p >> 4
 										.setIconColor((intY * .BIWidth) + (intX * 2), p1)
-										If intX < intsUsePalette - 1 OrElse mokg <> 1 Then
+										If intX < rowBytes - 1 OrElse oddWidth <> 1 Then
 											p9 = p << 4
 											p9 >>= 4
 											.setIconColor((intY * .BIWidth) + (intX * 2) + 1, p9)
@@ -469,7 +468,7 @@ Partial Friend Class IconForm
 									'余白部分
 									Dim callx As Integer
 									Dim padByte As Byte
-									For callx = 0 To intcolr - 1
+									For callx = 0 To padCount - 1
 										padByte = hReader.ReadByte()
 										intOffset += 1
 									Next
@@ -514,13 +513,13 @@ Partial Friend Class IconForm
 						.setIconColorSize(intIconColor, True)
 						Select Case .BIBitCnts
 							Case 24
-								intsUsePalette = 0
+								rowBytes = 0
 								'24ビット（余白付）
-								intsUsePalette = 3 * .BIWidth
-								If intsUsePalette Mod 4 <> 0 Then
-									intcolr = (4 - (intsUsePalette Mod 4))
+								rowBytes = 3 * .BIWidth
+								If rowBytes Mod 4 <> 0 Then
+									padCount = (4 - (rowBytes Mod 4))
 								Else
-									intcolr = 0
+									padCount = 0
 								End If
 								Dim intY As Integer
 								For intY = 0 To (.BIHeight / 2) - 1
@@ -540,7 +539,7 @@ Partial Friend Class IconForm
 									'余白部分
 									Dim callx As Integer
 									Dim padByte As Byte
-									For callx = 0 To intcolr - 1
+									For callx = 0 To padCount - 1
 										padByte = hReader.ReadByte()
 										intOffset += 1
 									Next
@@ -579,23 +578,23 @@ Partial Friend Class IconForm
 								Next
 							Next
 						Case Else
-							intsUsePalette = 0
-							intsUsePalette = .BIWidth \ 8
-							If .BIWidth Mod 8 <> 0 Then intsUsePalette += 1
+							rowBytes = 0
+							rowBytes = .BIWidth \ 8
+							If .BIWidth Mod 8 <> 0 Then rowBytes += 1
 							'余白を除く1行あたりの画素数
-							Dim mo2c As Integer = .BIWidth Mod 8
+							Dim lastBytePixels As Integer = .BIWidth Mod 8
 							'最後の余白
-							If intsUsePalette Mod 4 <> 0 Then
-								intcolr = (4 - (intsUsePalette Mod 4))
+							If rowBytes Mod 4 <> 0 Then
+								padCount = (4 - (rowBytes Mod 4))
 							Else
-								intcolr = 0
+								padCount = 0
 							End If
 							Dim intX As Integer
 							For intX = 0 To (.BIHeight / 2) - 1
 								Dim intY As Integer
-								For intY = 0 To intsUsePalette - 1
+								For intY = 0 To rowBytes - 1
 									Dim psix As Byte
-									If intY < intsUsePalette - 1 OrElse mo2c = 0 Then
+									If intY < rowBytes - 1 OrElse lastBytePixels = 0 Then
 										psix = hReader.ReadByte()
 										intOffset += 1
 										Dim intY2 As Integer
@@ -607,7 +606,7 @@ Partial Friend Class IconForm
 										psix = hReader.ReadByte()
 										intOffset += 1
 										Dim intY2 As Integer
-										For intY2 = 0 To mo2c - 1
+										For intY2 = 0 To lastBytePixels - 1
 											Dim pcol2 As Byte = psix << intY2
 											.setMaskData((intX * .BIWidth) + (intY * 8) + intY2, pcol2 >> 7)
 										Next
@@ -616,7 +615,7 @@ Partial Friend Class IconForm
 								'余白部分
 								Dim callx As Integer
 								Dim padByte As Byte
-								For callx = 0 To intcolr - 1
+								For callx = 0 To padCount - 1
 									padByte = hReader.ReadByte()
 									intOffset += 1
 								Next
