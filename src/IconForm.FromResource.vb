@@ -53,7 +53,7 @@ Partial Friend Class IconForm
 
         Dim intPinPoint As Integer
         Dim byBit2 As Byte
-        Dim byBitOr As Integer
+        Dim bitIndex As Integer
 
         Dim intSizeX As Integer
         Dim intSizeY As Integer
@@ -63,8 +63,8 @@ Partial Friend Class IconForm
         Dim intByteOfset As Integer
         Dim bystmp As Byte
         Dim bystmpth As Byte
-        Dim byteTmp2 As Byte
-        Dim byteTmp3 As Byte
+        Dim highNibble As Byte
+        Dim lowNibble As Byte
         Dim byBit As Byte
         Dim byBit3 As Byte
         Dim byBit4 As Byte
@@ -485,14 +485,14 @@ Partial Friend Class IconForm
                                     byBit2 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                     intOffset += 1
 
-                                    For byBitOr = 0 To 7
+                                    For bitIndex = 0 To 7
                                         bystmp = 0
                                         ' Shifting left by n and then right by 7 yields bit 7 - n,
                                         ' so the most significant bit is the leftmost pixel. Byte
                                         ' &HA0 gives 1, 0, 1, 0, 0, 0, 0, 0.
-                                        bystmp = byBit2 << (byBitOr And 7)
+                                        bystmp = byBit2 << (bitIndex And 7)
                                         bystmp = bystmp >> 7
-                                        .setIconColor(intSizeX * 8 + byBitOr, bystmp)
+                                        .setIconColor(intSizeX * 8 + bitIndex, bystmp)
                                     Next
                                 Next
                             Case Else
@@ -516,11 +516,11 @@ Partial Friend Class IconForm
                                         Else
                                             intColor = intColorKey - 1
                                         End If
-                                        For byBitOr = 0 To intColor
+                                        For bitIndex = 0 To intColor
                                             bystmp = 0
-                                            bystmp = byBit2 << (byBitOr And 7)
+                                            bystmp = byBit2 << (bitIndex And 7)
                                             bystmp = bystmp >> 7
-                                            .setIconColor(intSizeY * .BIWidth + intSizeX * 8 + byBitOr, bystmp)
+                                            .setIconColor(intSizeY * .BIWidth + intSizeX * 8 + bitIndex, bystmp)
                                         Next
                                     Next
                                     For intSizeX = 0 To intPinPoint - 1
@@ -537,17 +537,17 @@ Partial Friend Class IconForm
                             Case 0
                                 For intSizeX = 0 To intIconImageSize - 1
                                     byBit2 = 0
-                                    byteTmp2 = 0
-                                    byteTmp3 = 0
+                                    highNibble = 0
+                                    lowNibble = 0
                                     byBit2 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                     intOffset += 1
                                     ' The high nibble is the left pixel and the low nibble the
                                     ' right one.
-                                    byteTmp3 = byBit2 << 4
-                                    byteTmp3 = byteTmp3 >> 4
-                                    byteTmp2 = byBit2 >> 4
-                                    .setIconColor(intSizeX * 2, byteTmp2)
-                                    .setIconColor(intSizeX * 2 + 1, byteTmp3)
+                                    lowNibble = byBit2 << 4
+                                    lowNibble = lowNibble >> 4
+                                    highNibble = byBit2 >> 4
+                                    .setIconColor(intSizeX * 2, highNibble)
+                                    .setIconColor(intSizeX * 2 + 1, lowNibble)
                                 Next
                             Case Else
                                 intByteImage = 0
@@ -561,17 +561,17 @@ Partial Friend Class IconForm
                                 For intSizeY = 0 To .BIHeight / 2 - 1
                                     For intSizeX = 0 To intByteImage - 1
                                         byBit2 = 0
-                                        byteTmp2 = 0
-                                        byteTmp3 = 0
+                                        highNibble = 0
+                                        lowNibble = 0
                                         byBit2 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                         intOffset += 1
-                                        byteTmp2 = byBit2 >> 4
-                                        .setIconColor(intSizeY * .BIWidth + intSizeX * 2, byteTmp2)
+                                        highNibble = byBit2 >> 4
+                                        .setIconColor(intSizeY * .BIWidth + intSizeX * 2, highNibble)
                                         If intSizeX < intByteImage - 1 OrElse intColor <> 1 Then
-                                            byteTmp3 = byBit2 << 4
-                                            byteTmp3 = byteTmp3 >> 4
+                                            lowNibble = byBit2 << 4
+                                            lowNibble = lowNibble >> 4
 
-                                            .setIconColor(intSizeY * .BIWidth + intSizeX * 2 + 1, byteTmp3)
+                                            .setIconColor(intSizeY * .BIWidth + intSizeX * 2 + 1, lowNibble)
                                         End If
                                     Next
                                     For intSizeX = 0 To intPinPoint - 1
@@ -666,9 +666,9 @@ Partial Friend Class IconForm
                         For intSizeY = 0 To intIconImageSize - 1
                             byBit = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                             intOffset += 1
-                            For byBitOr = 0 To 7
-                                bystmpth = byBit << (byBitOr And 7)
-                                .setMaskData(intSizeY * 8 + byBitOr, bystmpth >> 7)
+                            For bitIndex = 0 To 7
+                                bystmpth = byBit << (bitIndex And 7)
+                                .setMaskData(intSizeY * 8 + bitIndex, bystmpth >> 7)
                             Next
                         Next
                     Case Else
@@ -687,9 +687,9 @@ Partial Friend Class IconForm
                                     byte1 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
                                     intOffset += 1
 
-                                    For byBitOr = 0 To 7
-                                        bystmpth = byte1 << (byBitOr And 7)
-                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + byBitOr, bystmpth >> 7)
+                                    For bitIndex = 0 To 7
+                                        bystmpth = byte1 << (bitIndex And 7)
+                                        .setMaskData(intSizeY * .BIWidth + intSizeX * 8 + bitIndex, bystmpth >> 7)
                                     Next
                                 Else
                                     byte1 = System.Runtime.InteropServices.Marshal.ReadByte(hinst, intOffset)
