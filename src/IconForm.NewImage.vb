@@ -12,10 +12,10 @@ Partial Friend Class IconForm
                                 ByVal validSize As Point, _
                                 ByRef clrArray As Object, _
                                 ByRef mask() As Byte, _
-                                ByRef stcPalette() As Module1.stcPalette, _
+                                ByRef palette() As Module1.stcPalette, _
                                 ByVal BitCount As Integer)
 
-        Dim maskLine As Integer = 0
+        Dim maskSize As Integer = 0
         Dim icon As MyIcon
         Dim i As Integer, t As Integer
 
@@ -55,7 +55,7 @@ Partial Friend Class IconForm
                         i += (4 - i Mod 4)
                     End If
                     'マスク全体サイズ(byte)
-                    maskLine = (.BIHeight / 2) * i
+                    maskSize = (.BIHeight / 2) * i
 
                     Select Case BitCount
                         Case 32
@@ -63,9 +63,9 @@ Partial Friend Class IconForm
                             .IHReserved3 = BitCount
                             ' 40 is the bitmap info header size. 32-bit rows need no padding, so
                             ' 32×32 gives 40 + 4096 + 128 = 4264.
-                            .IHIcoDIBSize = 40 + (.BIHeight / 2 * .BIWidth * 4) + maskLine
+                            .IHIcoDIBSize = 40 + (.BIHeight / 2 * .BIWidth * 4) + maskSize
                             .BIBitCnts = BitCount
-                            .BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + maskLine
+                            .BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + maskSize
                         Case 24
                             .PngCompressed = False
                             .IHReserved3 = 24
@@ -76,9 +76,9 @@ Partial Friend Class IconForm
                             If (i Mod 4) <> 0 Then
                                 i = i + (4 - (i Mod 4))
                             End If
-                            .IHIcoDIBSize = 40 + ((.BIHeight / 2) * (i)) + maskLine
+                            .IHIcoDIBSize = 40 + ((.BIHeight / 2) * (i)) + maskSize
                             .BIBitCnts = 24
-                            .BISizeImage = ((.BIHeight / 2) * i) + maskLine
+                            .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case 8
                             .PngCompressed = False
                             .IHReserved3 = 8
@@ -89,9 +89,9 @@ Partial Friend Class IconForm
                             End If
                             ' The 256-entry palette of 4 bytes each sits between the header and
                             ' the pixels.
-                            .IHIcoDIBSize = 40 + 256 * 4 + ((.BIHeight / 2) * i) + maskLine
+                            .IHIcoDIBSize = 40 + 256 * 4 + ((.BIHeight / 2) * i) + maskSize
                             .BIBitCnts = 8
-                            .BISizeImage = ((.BIHeight / 2) * i) + maskLine
+                            .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case 4
                             .PngCompressed = False
                             .IHReserved3 = 4
@@ -104,9 +104,9 @@ Partial Friend Class IconForm
                                 i = i + (4 - (i Mod 4))
                             End If
                             ' The 16-entry palette takes 64 bytes.
-                            .IHIcoDIBSize = 40 + 16 * 4 + ((.BIHeight / 2) * i) + maskLine
+                            .IHIcoDIBSize = 40 + 16 * 4 + ((.BIHeight / 2) * i) + maskSize
                             .BIBitCnts = 4
-                            .BISizeImage = ((.BIHeight / 2) * i) + maskLine
+                            .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case Else
                             .PngCompressed = False
                             .IHReserved3 = 1
@@ -119,9 +119,9 @@ Partial Friend Class IconForm
                                 i = i + (4 - (i Mod 4))
                             End If
                             ' The 2-entry palette takes 8 bytes.
-                            .IHIcoDIBSize = 40 + 2 * 4 + ((.BIHeight / 2) * i) + maskLine
+                            .IHIcoDIBSize = 40 + 2 * 4 + ((.BIHeight / 2) * i) + maskSize
                             .BIBitCnts = 1
-                            .BISizeImage = ((.BIHeight / 2) * i) + maskLine
+                            .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                     End Select
 
                     ' 22 is the 6-byte directory header plus one 16-byte directory entry, which is
@@ -139,9 +139,9 @@ Partial Friend Class IconForm
                     .BIColorUsed = 0
                     .BIColorImportant = 0
 
-                    If stcPalette Is Nothing Then
+                    If palette Is Nothing Then
                     Else
-                        .setPalette(stcPalette)
+                        .setPalette(palette)
                     End If
 
                     ' t indexes strIconFormatText, so this order must match that array.

@@ -212,24 +212,24 @@ Partial Friend Class IconForm
         Dim bmpdata As BitmapData = bmpBitmap.LockBits(New Rectangle(0, 0, bmpBitmap.Width, bmpBitmap.Height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
         Dim MaxLen As Integer = bmpdata.Height * bmpdata.Stride
         ' For 32bpp the stride is width * 4, so this is 4 bytes per pixel.
-        Dim Step2 As Integer = Fix(bmpdata.Stride / bmpdata.Width)
+        Dim bytesPerPixel As Integer = Fix(bmpdata.Stride / bmpdata.Width)
         Dim i As Integer
         Dim j As Integer
         Dim LineStart As Integer
         Dim OffsetR As Integer
         Dim Pos As Integer
-        Dim h As Integer
+        Dim paletteIndex As Integer
         Dim clr As Color
         Dim tmpa As Byte
         Dim tmpr As Byte
         Dim tmpg As Byte
         Dim tmpb As Byte
-        For j = 0 To MaxLen - 1 Step Step2
+        For j = 0 To MaxLen - 1 Step bytesPerPixel
             ' Stored rows run bottom-up, so this maps bitmap pixel k (row r, column c) to Pos =
             ' (H-1-r)*W + c. For example, with a 16x16 icon: j = 0 gives i = CInt(1023/4) = 256,
             ' so LineStart = 240, OffsetR = 0 and Pos = 240. The top-left pixel is read from the
             ' first pixel of the last stored row.
-            i = CInt((MaxLen - 1 - j) / Step2)
+            i = CInt((MaxLen - 1 - j) / bytesPerPixel)
             LineStart = (i - 1) - (i - 1) Mod bmpdata.Width
             OffsetR = (bmpdata.Width - 1) - (i - 1) Mod bmpdata.Width
             Pos = LineStart + OffsetR
@@ -251,12 +251,12 @@ Partial Friend Class IconForm
                     End If
                 Else
                     '' 2,16,256色
-                    h = CType(.getIconColor(Pos), Integer)
+                    paletteIndex = CType(.getIconColor(Pos), Integer)
                     ' For 2, 16 and 256 colours, the stored value is a palette index. Alpha is 255
                     ' unless the mask bit is set.
-                    tmpr = CType(.getPaletteRed(h), Byte)
-                    tmpg = CType(.getPaletteGreen(h), Byte)
-                    tmpb = CType(.getPaletteBlue(h), Byte)
+                    tmpr = CType(.getPaletteRed(paletteIndex), Byte)
+                    tmpg = CType(.getPaletteGreen(paletteIndex), Byte)
+                    tmpb = CType(.getPaletteBlue(paletteIndex), Byte)
                     If .getMaskData(Pos) = 0 Then
                         '' マスク無し
                         tmpa = 255

@@ -622,9 +622,9 @@ Partial Friend Class IconForm
             If frmCurrentColorForm.ChkTransparent.Checked = True Then
                 ' A new 32bppArgb bitmap is all zero, so drawing it through the clip erases the
                 ' text shape to transparent.
-                Dim m_bmpTransparent = New Bitmap(bmpFont.Width, bmpFont.Height, Imaging.PixelFormat.Format32bppArgb)
-                myGraphics1.DrawImage(m_bmpTransparent, rc, intSrcStartX, intSrcStartY, intSrcEndX - intSrcStartX + 1, intSrcEndY - intSrcStartY + 1, System.Drawing.GraphicsUnit.Pixel)
-                m_bmpTransparent.Dispose()
+                Dim bmpTransparent = New Bitmap(bmpFont.Width, bmpFont.Height, Imaging.PixelFormat.Format32bppArgb)
+                myGraphics1.DrawImage(bmpTransparent, rc, intSrcStartX, intSrcStartY, intSrcEndX - intSrcStartX + 1, intSrcEndY - intSrcStartY + 1, System.Drawing.GraphicsUnit.Pixel)
+                bmpTransparent.Dispose()
             Else
                 myGraphics1.DrawImage(bmpFont, rc, intSrcStartX, intSrcStartY, intSrcEndX - intSrcStartX + 1, intSrcEndY - intSrcStartY + 1, System.Drawing.GraphicsUnit.Pixel)
             End If
