@@ -496,11 +496,11 @@ Partial Friend Class IconForm
 
         BmpReplaceColor2(bmpBuffer, clrTarget, clrDraw)
 
-        MainForm.CmdPaintTool = 1
+        MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
         MyPanel1.Invalidate()
         MyPanel1.Update()
 
-        MainForm.CmdPaintTool = 1
+        MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
 
     End Sub
 
@@ -655,7 +655,7 @@ Quit:
             'Undo時にデータコピー
             boMouseDown = False
             boMouseUP = True
-            MainForm.CmdPaintTool = 1
+            MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
             MyPanel1.Invalidate()
             MyPanel1.Update()
 
