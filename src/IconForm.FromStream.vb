@@ -63,7 +63,7 @@ Partial Friend Class IconForm
 						frmicn.FHResourceCount -= 1
 						bmpPic.Dispose()
 						mems.Seek(intOffset + intBytesDelta, System.IO.SeekOrigin.Begin)
-						GoTo JMP01
+						GoTo Done
 					End If
 				End If
 				Select Case .IHReserved3
@@ -299,7 +299,7 @@ Partial Friend Class IconForm
 					If frmicn.Icons.Contains(.IconFormatText) Then
 						frmicn.FHResourceCount -= 1
 						mems.Seek(intHeadreader + .IHIcoDIBSize, System.IO.SeekOrigin.Begin)
-						GoTo JMP01
+						GoTo Done
 					End If
 				End If
 				Dim dblMinPixelBytes As Double = (.BIHeight / 2) * CDbl(.BIWidth) * .BIBitCnts / 8
@@ -633,7 +633,7 @@ Partial Friend Class IconForm
 		If Icons.Count = 1 Then strCurrentIcon = frmicn.IconFormatText
 		frmicn.RedoUndoInit(MyIcnI.IconFormatText, CInt(MyIcnI.BIBitCnts))
 		MyIcnI = Nothing
-JMP01:
+Done:
 		CreateIconfromStream = intBytesDelta
 	End Function
 	
