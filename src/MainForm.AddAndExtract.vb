@@ -37,9 +37,8 @@ Partial Public Class MainForm
     Private Sub ToolStripMenuItem_AddNewIconFileCMS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_AddNewIconFileCMS.Click
         Try
             If Not ActiveMdiChild Is Nothing Then
-                Dim arg As New System.EventArgs
                 ' Same action from the context menu, passed a fresh EventArgs.
-                ToolStripMenuItem_AddNewIconFile_Click(sender, arg)
+                ToolStripMenuItem_AddNewIconFile_Click(sender, New System.EventArgs)
             End If
         Catch ex As Exception
             MessageBox.Show("アイコンファイルからアイコンの追加で以下のエラーが発生しました。" & Chr(13) & Chr(10) & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)

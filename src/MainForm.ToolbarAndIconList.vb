@@ -6,37 +6,30 @@ Partial Public Class MainForm
 	''' each command has only one implementation.
 	''' </summary>
 	Private Sub ToolStripButton_New_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_New.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_New_Click(sender, EventArgs)
+		ToolStripMenuItem_New_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_Open_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_Open.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_Open_Click(sender, EventArgs)
+		ToolStripMenuItem_Open_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_LoadFromImage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_LoadFromImage.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_LoadFromImage_Click(sender, EventArgs)
+		ToolStripMenuItem_LoadFromImage_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_LoadFromClipBoard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_LoadFromClipBoard.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_LoadFromClipBoard_Click(sender, EventArgs)
+		ToolStripMenuItem_LoadFromClipBoard_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_Save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_Save.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_Save_Click(sender, EventArgs)
+		ToolStripMenuItem_Save_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_SavetoHtml_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_SavetoHtml.Click
-		Dim EventArgs As New System.EventArgs
-		ToolStripMenuItem_SavetoHtml_Click(sender, EventArgs)
+		ToolStripMenuItem_SavetoHtml_Click(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripButton_Grid_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton_Grid.Click
-		Dim EventArgs As New System.EventArgs
 		' The menu item holds the grid state; the button only flips it and then runs the same
 		' handler.
 		If Me.ToolStripMenuItem_Grid.Checked = True Then
@@ -44,7 +37,7 @@ Partial Public Class MainForm
 		Else
 			Me.ToolStripMenuItem_Grid.Checked = True
 		End If
-		ToolStripMenuItem_Grid_CheckedChanged(sender, EventArgs)
+		ToolStripMenuItem_Grid_CheckedChanged(sender, New System.EventArgs)
 	End Sub
 
 	Private Sub ToolStripMenuItem_Undo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_Undo.Click
@@ -594,8 +587,7 @@ Partial Public Class MainForm
 	Private Sub ToolStripMenuItem_AddNewIconImageCMS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_AddNewIconImageCMS.Click
 		Try
 			If Not Me.ActiveMdiChild Is Nothing Then
-				Dim EventArgs As New System.EventArgs
-				ToolStripMenuItem_AddNewIconImage_Click(sender, EventArgs)
+				ToolStripMenuItem_AddNewIconImage_Click(sender, New System.EventArgs)
 			End If
 		Catch ex As Exception
 			MessageBox.Show("画像からアイコンの追加で以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -628,8 +620,7 @@ Partial Public Class MainForm
 	Private Sub ToolStripMenuItem_AddNewIconClipBoardCMS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem_AddNewIconClipBoardCMS.Click
 		Try
 			If Not Me.ActiveMdiChild Is Nothing Then
-				Dim EventArgs As New System.EventArgs
-				ToolStripMenuItem_AddNewIconClipBoard_Click(sender, EventArgs)
+				ToolStripMenuItem_AddNewIconClipBoard_Click(sender, New System.EventArgs)
 			End If
 		Catch ex As Exception
 			MessageBox.Show("クリップボードからアイコンの追加で以下のエラーが発生しました。" & vbCrLf & ex.Message, "アプリケーションエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
