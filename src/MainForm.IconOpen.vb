@@ -410,8 +410,8 @@ Partial Public Class MainForm
                                                                 ' Shifting the byte left by k and then right by 7
                                                                 ' isolates bit 7 - k, so pixels come out most
                                                                 ' significant bit first.
-                                                                b2 = CByte(b1 << k)
-                                                                b3 = CByte(b2 >> 7)
+                                                                b2 = b1 << k
+                                                                b3 = b2 >> 7
                                                                 IconDIB.setIconColor(j * 8 + k, b3)
                                                             Next
                                                         Next
@@ -448,8 +448,8 @@ Partial Public Class MainForm
                                                                 End If
                                                                 For l = 0 To nLastColor
                                                                     b2 = 0 : b3 = 0
-                                                                    b2 = CByte(b1 << l)
-                                                                    b3 = CByte(b2 >> 7)
+                                                                    b2 = b1 << l
+                                                                    b3 = b2 >> 7
                                                                     IconDIB.setIconColor((j * IconDIB.BIWidth) + (k * 8) + l, b3)
                                                                 Next
                                                             Next
@@ -469,9 +469,9 @@ Partial Public Class MainForm
                                                         For j = 0 To (i - 1)
                                                             b1 = 0 : b2 = 0 : b3 = 0
                                                             b1 = br.ReadByte
-                                                            b3 = CByte(b1 << 4)
-                                                            b3 = CByte(b3 >> 4)
-                                                            b2 = CByte(b1 >> 4)
+                                                            b3 = b1 << 4
+                                                            b3 = b3 >> 4
+                                                            b2 = b1 >> 4
                                                             IconDIB.setIconColor(j * 2, b2)
                                                             IconDIB.setIconColor(j * 2 + 1, b3)
                                                         Next
@@ -497,14 +497,14 @@ Partial Public Class MainForm
                                                             For k = 0 To (nWidth - 1)
                                                                 b1 = 0 : b2 = 0 : b3 = 0
                                                                 b1 = br.ReadByte()
-                                                                b2 = CByte(b1 >> 4)
+                                                                b2 = b1 >> 4
                                                                 IconDIB.setIconColor((j * IconDIB.BIWidth) + (k * 2), b2)
 
                                                                 ' With an odd width, the low nibble of a row's last
                                                                 ' byte is padding and is not stored.
                                                                 If (k < (nWidth - 1)) OrElse (nWidthMod <> 1) Then
-                                                                    b3 = CByte(b1 << 4)
-                                                                    b3 = CByte(b3 >> 4)
+                                                                    b3 = b1 << 4
+                                                                    b3 = b3 >> 4
                                                                     IconDIB.setIconColor((j * IconDIB.BIWidth) + (k * 2) + 1, b3)
                                                                 End If
                                                             Next
@@ -609,8 +609,8 @@ Partial Public Class MainForm
                                                 For l = 0 To (k - 1)
                                                     b5 = br.ReadByte
                                                     For i = 0 To 7
-                                                        b4 = CByte(b5 << i)
-                                                        IconDIB.setMaskData((l * 8) + i, CByte(b4 >> 7))
+                                                        b4 = b5 << i
+                                                        IconDIB.setMaskData((l * 8) + i, b4 >> 7)
                                                     Next
                                                 Next
                                             Case Else
@@ -641,14 +641,14 @@ Partial Public Class MainForm
                                                         If (j < (nWidth - 1)) OrElse (nWidthMod = 0) Then
                                                             b5 = br.ReadByte
                                                             For k = 0 To 7
-                                                                b4 = CByte(b5 << k)
-                                                                IconDIB.setMaskData((i * IconDIB.BIWidth) + (j * 8) + k, CByte(b4 >> 7))
+                                                                b4 = b5 << k
+                                                                IconDIB.setMaskData((i * IconDIB.BIWidth) + (j * 8) + k, b4 >> 7)
                                                             Next
                                                         Else
                                                             b5 = br.ReadByte
                                                             For k = 0 To (nWidthMod - 1)
-                                                                b4 = CByte(b5 << k)
-                                                                IconDIB.setMaskData((i * IconDIB.BIWidth) + (j * 8) + k, CByte(b4 >> 7))
+                                                                b4 = b5 << k
+                                                                IconDIB.setMaskData((i * IconDIB.BIWidth) + (j * 8) + k, b4 >> 7)
                                                             Next
                                                         End If
                                                     Next

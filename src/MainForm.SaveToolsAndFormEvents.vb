@@ -225,11 +225,11 @@ Partial Public Class MainForm
             frmCurrentColorForm.Parent = Me.Panel1
             frmColorPaletteForm.TopLevel = False
             frmColorPaletteForm.Parent = Me.Panel1
-            Me.ToolStripMenuItem_New.ShortcutKeys = CType(Keys.N Or Keys.Control, System.Windows.Forms.Keys)
-            Me.ToolStripMenuItem_Open.ShortcutKeys = CType(Keys.O Or Keys.Control, System.Windows.Forms.Keys)
-            Me.ToolStripMenuItem_Save.ShortcutKeys = CType(Keys.S Or Keys.Control, System.Windows.Forms.Keys)
-            Me.ToolStripMenuItem_Undo.ShortcutKeys = CType(Keys.Z Or Keys.Control, System.Windows.Forms.Keys)
-            Me.ToolStripMenuItem_Redo.ShortcutKeys = CType(Keys.Y Or Keys.Control, System.Windows.Forms.Keys)
+            Me.ToolStripMenuItem_New.ShortcutKeys = Keys.N Or Keys.Control
+            Me.ToolStripMenuItem_Open.ShortcutKeys = Keys.O Or Keys.Control
+            Me.ToolStripMenuItem_Save.ShortcutKeys = Keys.S Or Keys.Control
+            Me.ToolStripMenuItem_Undo.ShortcutKeys = Keys.Z Or Keys.Control
+            Me.ToolStripMenuItem_Redo.ShortcutKeys = Keys.Y Or Keys.Control
 
 
             'BMP作成
