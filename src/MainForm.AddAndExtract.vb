@@ -451,7 +451,7 @@ Partial Public Class MainForm
             IconDataSetIcons(icon.Icons, icon.strCurrentIcon, True)
 
             ' 画像更新
-            CmdPaintTool = 1
+            CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
             ' Mouse input stays off, with a wait cursor, while DoEvents processes the first paint,
             ' so queued clicks are not drawn.
             icon.boMouseEnabled = False
@@ -460,7 +460,7 @@ Partial Public Class MainForm
             icon.Invalidate()
             icon.Update()
             Application.DoEvents()
-            CmdPaintTool = 1
+            CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
             icon.boMouseEnabled = True
             icon.Cursor = Cursors.Default
 

@@ -884,7 +884,7 @@ Partial Public Class MainForm
 
                 Me.Show()
 
-                CmdPaintTool = 1
+                CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 ' Mouse input stays disabled until the panel has repainted and pending messages
                 ' have been processed.
                 .boMouseEnabled = False
@@ -893,7 +893,7 @@ Partial Public Class MainForm
                 .MyPanel1.Invalidate()
                 .MyPanel1.Update()
                 Application.DoEvents()
-                CmdPaintTool = 1
+                CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 .boMouseEnabled = True
                 .Cursor = Cursors.Default
 

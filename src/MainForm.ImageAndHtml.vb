@@ -132,7 +132,7 @@ Partial Public Class MainForm
                     End If
                 End If
 
-                CmdPaintTool = 1
+                CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 ' DoEvents runs pending input and paint messages. So the mouse is disabled and a
                 ' wait cursor shown until the panel has repainted, and the tool is set again
                 ' afterwards.
@@ -142,7 +142,7 @@ Partial Public Class MainForm
                 frmIconForm.MyPanel1.Invalidate()
                 frmIconForm.MyPanel1.Update()
                 Application.DoEvents()
-                CmdPaintTool = 1
+                CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 frmIconForm.boMouseEnabled = True
                 frmIconForm.Cursor = Cursors.Default
             Else
