@@ -21,7 +21,7 @@ Partial Public Class MainForm
         Dim j As Integer
         Dim l As Integer
         Dim nIndex As Integer
-        Dim BitCnts As Long
+        Dim PaletteColors As Long
         Dim strLastIcon As String = ""
 
         Try
@@ -346,13 +346,13 @@ Partial Public Class MainForm
                                         IconDIB.BIColorImportant = br.ReadInt32()
 
                                         If IconDIB.BIBitCnts <> 0 Then
-                                            ' BitCnts becomes the number of palette colors: 1 bit
+                                            ' PaletteColors becomes the number of palette colors: 1 bit
                                             ' gives 2, 4 bits give 16, 8 bits give 256. 24 and 32
                                             ' give values no palette Case matches, so they go to
                                             ' the TrueColor branch.
-                                            BitCnts = 2 ^ IconDIB.BIBitCnts
+                                            PaletteColors = 2 ^ IconDIB.BIBitCnts
                                         Else
-                                            BitCnts = 2 ^ IconDIB.IHReserved3
+                                            PaletteColors = 2 ^ IconDIB.IHReserved3
                                         End If
 
                                         If .FHResourceCount <> 1 Then
@@ -363,7 +363,7 @@ Partial Public Class MainForm
                                         End If
 
                                         '===カラーテーブルの読込み===============
-                                        Select Case BitCnts
+                                        Select Case PaletteColors
                                             ' Each color-table entry is 4 bytes in blue, green,
                                             ' red, reserved order.
                                             Case 2
@@ -393,7 +393,7 @@ Partial Public Class MainForm
                                         End Select
 
                                         '===アイコンデータの読込み===============
-                                        Select Case BitCnts
+                                        Select Case PaletteColors
                                             Case 2
                                                 i = (IconDIB.BIHeight / 2) * IconDIB.BIWidth
                                                 IconDIB.setIconColorSize(i, False)
@@ -418,7 +418,7 @@ Partial Public Class MainForm
                                                     Case Else
                                                         Dim nWidth As Integer
                                                         Dim nWidthMod As Integer
-                                                        Dim nLoop2 As Integer
+                                                        Dim nPadding As Integer
                                                         Dim nLastColor As Integer
 
                                                         ' bytes per row = ceil(width / 8), padded up to a
@@ -427,9 +427,9 @@ Partial Public Class MainForm
                                                         nWidth = IconDIB.BIWidth \ 8
                                                         If IconDIB.BIWidth Mod 8 <> 0 Then nWidth += 1
                                                         If (nWidth Mod 4) <> 0 Then
-                                                            nLoop2 = 4 - (nWidth Mod 4)
+                                                            nPadding = 4 - (nWidth Mod 4)
                                                         Else
-                                                            nLoop2 = 0
+                                                            nPadding = 0
                                                         End If
 
                                                         nWidthMod = IconDIB.BIWidth Mod 8
@@ -453,7 +453,7 @@ Partial Public Class MainForm
                                                                     IconDIB.setIconColor((j * IconDIB.BIWidth) + (k * 8) + l, b3)
                                                                 Next
                                                             Next
-                                                            For k = 0 To (nLoop2 - 1)
+                                                            For k = 0 To (nPadding - 1)
                                                                 b5 = br.ReadByte()
                                                             Next
                                                         Next
@@ -478,7 +478,7 @@ Partial Public Class MainForm
                                                     Case Else
                                                         Dim nWidth As Integer
                                                         Dim nWidthMod As Integer
-                                                        Dim nLoop2 As Integer
+                                                        Dim nPadding As Integer
 
                                                         ' bytes per row = ceil(width / 2). For example, a
                                                         ' width of 5 gives 3 bytes plus 1 padding byte.
@@ -487,9 +487,9 @@ Partial Public Class MainForm
                                                             nWidth += 1
                                                         End If
                                                         If (nWidth Mod 4) <> 0 Then
-                                                            nLoop2 = 4 - (nWidth Mod 4)
+                                                            nPadding = 4 - (nWidth Mod 4)
                                                         Else
-                                                            nLoop2 = 0
+                                                            nPadding = 0
                                                         End If
                                                         nWidthMod = IconDIB.BIWidth Mod 2
 
@@ -508,7 +508,7 @@ Partial Public Class MainForm
                                                                     IconDIB.setIconColor((j * IconDIB.BIWidth) + (k * 2) + 1, b3)
                                                                 End If
                                                             Next
-                                                            For k = 0 To (nLoop2 - 1)
+                                                            For k = 0 To (nPadding - 1)
                                                                 b5 = br.ReadByte()
                                                             Next
                                                         Next
@@ -527,14 +527,14 @@ Partial Public Class MainForm
                                                             IconDIB.setIconColor(j, b1)
                                                         Next
                                                     Case Else
-                                                        Dim nWidth As Integer
-                                                        nWidth = (4 - (IconDIB.BIWidth Mod 4))
+                                                        Dim nPadding As Integer
+                                                        nPadding = (4 - (IconDIB.BIWidth Mod 4))
                                                         For k = 0 To ((IconDIB.BIHeight / 2) - 1)
                                                             For j = 0 To (IconDIB.BIWidth - 1)
                                                                 b1 = br.ReadByte
                                                                 IconDIB.setIconColor((k * IconDIB.BIWidth) + j, b1)
                                                             Next
-                                                            For l = 0 To (nWidth - 1)
+                                                            For l = 0 To (nPadding - 1)
                                                                 b5 = br.ReadByte()
                                                             Next
                                                         Next
@@ -551,7 +551,7 @@ Partial Public Class MainForm
                                                 Select Case IconDIB.BIBitCnts
                                                     Case 24
                                                         Dim nWidth As Integer
-                                                        Dim nLoop2 As Integer
+                                                        Dim nPadding As Integer
                                                         Dim tColBlue As Byte
                                                         Dim tColGreen As Byte
                                                         Dim tColRed As Byte
@@ -561,9 +561,9 @@ Partial Public Class MainForm
                                                         ' padding byte. Alpha is set to 255, fully opaque.
                                                         nWidth = 3 * IconDIB.BIWidth
                                                         If (nWidth Mod 4) <> 0 Then
-                                                            nLoop2 = 4 - (nWidth Mod 4)
+                                                            nPadding = 4 - (nWidth Mod 4)
                                                         Else
-                                                            nLoop2 = 0
+                                                            nPadding = 0
                                                         End If
                                                         For k = 0 To ((IconDIB.BIHeight / 2) - 1)
                                                             For j = 0 To IconDIB.BIWidth - 1
@@ -573,7 +573,7 @@ Partial Public Class MainForm
                                                                 tColRes = 255
                                                                 IconDIB.setIconColor((k * IconDIB.BIWidth) + j, Drawing.Color.FromArgb(tColRes, tColRed, tColGreen, tColBlue))
                                                             Next
-                                                            For l = 0 To (nLoop2 - 1)
+                                                            For l = 0 To (nPadding - 1)
                                                                 tColRes = br.ReadByte()
                                                             Next
                                                         Next
@@ -616,7 +616,7 @@ Partial Public Class MainForm
                                             Case Else
                                                 Dim nWidth As Integer
                                                 Dim nWidthMod As Integer
-                                                Dim nLoop2 As Integer
+                                                Dim nPadding As Integer
 
                                                 ' The mask is 1 bit per pixel, ceil(width / 8) bytes
                                                 ' per row, padded to 4. For example, a width of 16
@@ -628,9 +628,9 @@ Partial Public Class MainForm
                                                 End If
                                                 nWidthMod = IconDIB.BIWidth Mod 8
                                                 If (nWidth Mod 4) <> 0 Then
-                                                    nLoop2 = 4 - (nWidth Mod 4)
+                                                    nPadding = 4 - (nWidth Mod 4)
                                                 Else
-                                                    nLoop2 = 0
+                                                    nPadding = 0
                                                 End If
 
                                                 For i = 0 To ((IconDIB.BIHeight / 2) - 1)
@@ -652,7 +652,7 @@ Partial Public Class MainForm
                                                             Next
                                                         End If
                                                     Next
-                                                    For j = 0 To (nLoop2 - 1)
+                                                    For j = 0 To (nPadding - 1)
                                                         b5 = br.ReadByte()
                                                     Next
                                                 Next
