@@ -20,7 +20,7 @@ Partial Public Class MainForm
 
         Dim intIndex As Integer
 
-        Dim lngtmp As Long
+        Dim lngPaletteColors As Long
 
         'アイコン作成　
         Dim icoTmp As IconForm
@@ -29,7 +29,7 @@ Partial Public Class MainForm
         Dim MyIco As MyIcon
 
         Dim intMaskDataSize As Integer
-        Dim intSurplus As Integer
+        Dim intRowBytes As Integer
 
         Dim colTmp As System.Drawing.Color
 
@@ -179,17 +179,17 @@ Partial Public Class MainForm
                                     ' Other sizes are computed. A mask row is one bit per pixel
                                     ' rounded up to whole bytes, then up to a multiple of 4: width
                                     ' 48 gives 6, then 8 bytes, times 48 rows = 384.
-                                    intSurplus = .BIWidth \ 8
+                                    intRowBytes = .BIWidth \ 8
                                     If .BIWidth Mod 8 <> 0 Then
-                                        intSurplus += 1
+                                        intRowBytes += 1
                                     End If
                                     '4の倍数にする
-                                    If intSurplus Mod 4 <> 0 Then
-                                        intSurplus += (4 - intSurplus Mod 4)
+                                    If intRowBytes Mod 4 <> 0 Then
+                                        intRowBytes += (4 - intRowBytes Mod 4)
                                     End If
                                     ' BIHeight is already doubled at this point, so half of it is
                                     ' the pixel height.
-                                    intMaskDataSize = (.BIHeight / 2) * intSurplus
+                                    intMaskDataSize = (.BIHeight / 2) * intRowBytes
                                     Select Case NewFileForm.intColor
                                         Case 1678 '32Bit
                                             .IHReserved3 = 32
@@ -199,68 +199,68 @@ Partial Public Class MainForm
                                             .BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + intMaskDataSize
                                         Case 1677 '24Bit
                                             .IHReserved3 = 24
-                                            intSurplus = 0
+                                            intRowBytes = 0
                                             ' Each 24-bit row is padded to 4 bytes: width 10 gives
                                             ' 30, then 32.
-                                            intSurplus = .BIWidth * 3
+                                            intRowBytes = .BIWidth * 3
                                             '4の倍数にする
-                                            If intSurplus Mod 4 <> 0 Then
-                                                intSurplus += (4 - intSurplus Mod 4)
+                                            If intRowBytes Mod 4 <> 0 Then
+                                                intRowBytes += (4 - intRowBytes Mod 4)
                                             End If
-                                            .IHIcoDIBSize = 40 + ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .IHIcoDIBSize = 40 + ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                             .BIBitCnts = 24
-                                            .BISizeImage = ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 256 '8Bit
                                             .IHReserved3 = 8
-                                            intSurplus = 0
-                                            intSurplus = .BIWidth
+                                            intRowBytes = 0
+                                            intRowBytes = .BIWidth
                                             '4の倍数にする
-                                            If intSurplus Mod 4 <> 0 Then
-                                                intSurplus += (4 - intSurplus Mod 4)
+                                            If intRowBytes Mod 4 <> 0 Then
+                                                intRowBytes += (4 - intRowBytes Mod 4)
                                             End If
                                             ' 1064 is the 40-byte header plus 256 palette entries
                                             ' of 4 bytes.
-                                            .IHIcoDIBSize = 1064 + ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .IHIcoDIBSize = 1064 + ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                             .BIBitCnts = 8
-                                            .BISizeImage = ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 16 '4Bit
                                             .IHReserved3 = 4
-                                            intSurplus = 0
+                                            intRowBytes = 0
                                             ' Two pixels per byte; width 48 gives 24 bytes per
                                             ' row, already a multiple of 4.
-                                            intSurplus = .BIWidth \ 2
+                                            intRowBytes = .BIWidth \ 2
                                             '2で割り切れない場合の整数
                                             If .BIWidth Mod 2 <> 0 Then
-                                                intSurplus += 1
+                                                intRowBytes += 1
                                             End If
                                             '4の倍数にする
-                                            If intSurplus Mod 4 <> 0 Then
-                                                intSurplus += (4 - intSurplus Mod 4)
+                                            If intRowBytes Mod 4 <> 0 Then
+                                                intRowBytes += (4 - intRowBytes Mod 4)
                                             End If
                                             ' 104 is the 40-byte header plus 16 palette entries of
                                             ' 4 bytes.
-                                            .IHIcoDIBSize = 104 + ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .IHIcoDIBSize = 104 + ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                             .BIBitCnts = 4
-                                            .BISizeImage = ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 2 '1Bit
                                             .IHReserved3 = 1
-                                            intSurplus = 0
+                                            intRowBytes = 0
                                             ' Eight pixels per byte, a partial byte counting as
                                             ' one, then padded to 4: width 48 gives 6, then 8.
-                                            intSurplus = .BIWidth \ 8
+                                            intRowBytes = .BIWidth \ 8
                                             '端数があれば、1バイト足す
                                             If .BIWidth Mod 8 <> 0 Then
-                                                intSurplus += 1
+                                                intRowBytes += 1
                                             End If
                                             '4の倍数にする
-                                            If intSurplus Mod 4 <> 0 Then
-                                                intSurplus += (4 - intSurplus Mod 4)
+                                            If intRowBytes Mod 4 <> 0 Then
+                                                intRowBytes += (4 - intRowBytes Mod 4)
                                             End If
                                             ' 48 is the 40-byte header plus two palette entries of
                                             ' 4 bytes.
-                                            .IHIcoDIBSize = 48 + ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .IHIcoDIBSize = 48 + ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                             .BIBitCnts = 1
-                                            .BISizeImage = ((.BIHeight / 2) * intSurplus) + intMaskDataSize
+                                            .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                     End Select
                             End Select
 
@@ -331,10 +331,10 @@ Partial Public Class MainForm
                             .BIColorImportant = 0
 
                             'パレットの設定
-                            lngtmp = 2 ^ .BIBitCnts
-                            Select Case lngtmp
+                            lngPaletteColors = 2 ^ .BIBitCnts
+                            Select Case lngPaletteColors
                                 Case 2 'モノクロ2階調
-                                    .setPaletteSize(lngtmp - 1)
+                                    .setPaletteSize(lngPaletteColors - 1)
 
                                     If colDefPalette2.Count >= 1 Then
                                         .setDefPalette(colDefPalette2) 'ファイルから取り込んだデフォルトのパレットを適用する
@@ -352,13 +352,13 @@ Partial Public Class MainForm
                                     End If
 
                                 Case 16
-                                    .setPaletteSize(lngtmp - 1) 'パレットの大きさ
+                                    .setPaletteSize(lngPaletteColors - 1) 'パレットの大きさ
 
                                     If colDefPalette16.Count >= 1 Then
                                         .setDefPalette(colDefPalette16) 'ファイルから取り込んだデフォルトのパレットを適用する
                                     Else
                                         'パレットの色
-                                        For i = 0 To lngtmp - 1
+                                        For i = 0 To lngPaletteColors - 1
                                             ' PaletteColor16 rows are read as (red, green, blue).
                                             .setPaletteBlue(i, PaletteColor16(i)(2))
                                             .setPaletteGreen(i, PaletteColor16(i)(1))
@@ -368,7 +368,7 @@ Partial Public Class MainForm
                                     End If
 
                                 Case 256
-                                    .setPaletteSize(lngtmp - 1) 'パレットの大きさ
+                                    .setPaletteSize(lngPaletteColors - 1) 'パレットの大きさ
 
                                     If colDefPalette256.Count >= 1 Then
                                         .setDefPalette(colDefPalette256) 'ファイルから取り込んだデフォルトのパレットを適用する
@@ -383,7 +383,7 @@ Partial Public Class MainForm
                             End Select
 
                             'アイコンデータの設定
-                            Select Case lngtmp
+                            Select Case lngPaletteColors
                                 Case 2
                                     inttmp = (.BIHeight / 2) * .BIWidth
                                     .setIconColorSize(inttmp, False)
