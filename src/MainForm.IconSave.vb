@@ -17,18 +17,18 @@ Partial Public Class MainForm
         Dim bw As IO.BinaryWriter
         Dim k As Integer
         Dim j As Integer
-        Dim lDBISize As Int64
+        Dim lPaletteColors As Int64
         Dim IconList As SortedList
         Dim idx As Integer
         Dim strIconFormat As String
         Dim s As String()
         Dim w As String()
         Dim IconKey As String
-        Dim myc As Collection
+        Dim pngStreams As Collection
         Dim ImageDataOffset As Integer
         Dim ms As IO.MemoryStream
-        Dim l As UInteger
-        Dim maxw As Integer
+        Dim pngLength As UInteger
+        Dim maskBytes As Integer
         Dim boSaved As Boolean
 
         Dim bImgAry() As Byte
@@ -94,7 +94,7 @@ Partial Public Class MainForm
                     ' The first image starts after the 6-byte header and one 16-byte entry per
                     ' image, so 3 images give 54.
                     ImageDataOffset = 6 + (16 * CurrForm.FHResourceCount)
-                    myc = New Collection
+                    pngStreams = New Collection
 
                     ms = New IO.MemoryStream
 
@@ -120,7 +120,7 @@ Partial Public Class MainForm
                                     ms = New IO.MemoryStream
                                 End If
                                 .bmpBuffer.Save(ms, ImageFormat.Png)
-                                myc.Add(ms, .IconFormatText)
+                                pngStreams.Add(ms, .IconFormatText)
 
 
                                 bw.Write(.IHWidth)
@@ -130,11 +130,11 @@ Partial Public Class MainForm
                                 bw.Write(.IHReserved2)
                                 bw.Write(.IHReserved3)
                                 ' The PNG is encoded here only to learn its length for the entry.
-                                ' The stream is kept in myc for the data pass.
-                                l = ms.Length
-                                bw.Write(l)
+                                ' The stream is kept in pngStreams for the data pass.
+                                pngLength = ms.Length
+                                bw.Write(pngLength)
                                 bw.Write(ImageDataOffset)
-                                ImageDataOffset = ImageDataOffset + l
+                                ImageDataOffset = ImageDataOffset + pngLength
                                 ms.Dispose()
                                 ms = Nothing
 
@@ -219,17 +219,17 @@ Partial Public Class MainForm
                             OrElse (frmEnvironment.PNGIcon _
                             AndAlso frmEnvironment.PNGSizeAll) Then
 
-                                ReDim bImgAry(l - 1)
+                                ReDim bImgAry(pngLength - 1)
 
                                 ' This stream was disposed in the directory pass;
                                 ' MemoryStream.ToArray still returns its bytes after that. The key
                                 ' is unique because the sort keys are.
-                                ms = CType(myc(.IconFormatText), IO.MemoryStream)
+                                ms = CType(pngStreams(.IconFormatText), IO.MemoryStream)
                                 bImgAry = ms.ToArray()
                                 ms.Flush()
                                 bw.Write(bImgAry)
                                 ms.Dispose()
-                                l = 0
+                                pngLength = 0
 
                             Else
                                 '実際に書き込まれていくデータ
@@ -246,11 +246,11 @@ Partial Public Class MainForm
                                 bw.Write(.BIColorImportant)
 
                                 '色数取得
-                                lDBISize = 2 ^ .BIBitCnts
-                                Select Case lDBISize
+                                lPaletteColors = 2 ^ .BIBitCnts
+                                Select Case lPaletteColors
                                     Case 2, 16, 256 '1Bitは.IHColorCnt設定値間違いが多いため、パレットの色数から割り出す。
                                         'カラーパレットの書き込み
-                                        ReDim iPalette(lDBISize * 4 - 1)
+                                        ReDim iPalette(lPaletteColors * 4 - 1)
                                         For k = 0 To .getPaletteSize()
                                             iPalette(k * 4 + 0) = .getPaletteBlue(k)
                                             iPalette(k * 4 + 1) = .getPaletteGreen(k)
@@ -263,7 +263,7 @@ Partial Public Class MainForm
                                         'データなし
                                 End Select
                                 bImgAryX = 0
-                                Select Case lDBISize
+                                Select Case lPaletteColors
                                     Case 2
 
                                         ' Eight pixels per byte, first pixel in the highest bit,
@@ -387,10 +387,10 @@ Partial Public Class MainForm
                                     ' A 32-pixel row is exactly 4 mask bytes, already aligned, so
                                     ' the 32×32 mask is 128 bytes with no padding. The division
                                     ' yields a Double, hence the conversion.
-                                    maxw = CType(((.BIHeight / 2) * .BIWidth) / 8, Integer)
+                                    maskBytes = CType(((.BIHeight / 2) * .BIWidth) / 8, Integer)
 
-                                    ReDim bImgAry(maxw - 1)
-                                    For j = 0 To maxw - 1
+                                    ReDim bImgAry(maskBytes - 1)
+                                    For j = 0 To maskBytes - 1
                                         bBit = .getMaskData(j * 8)
                                         For bBitIdx = 1 To 7
                                             bBit = bBit << 1
