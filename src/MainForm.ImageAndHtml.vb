@@ -177,13 +177,13 @@ Partial Public Class MainForm
         Dim fs As FileStream = Nothing
         Dim sw As StreamWriter = Nothing
         Try
-            Dim Extends As String
+            Dim Extension As String
             Dim Filename As String
             SaveFileDialog1.Filter = "HTMLファイル(*.htm,*.html)|*.htm;*.html"
             If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
                 Filename = SaveFileDialog1.FileName
-                Extends = Mid(Filename, Len(Filename) - 2, 3)
-                If UCase(Extends) <> "HTM" AndAlso
+                Extension = Mid(Filename, Len(Filename) - 2, 3)
+                If UCase(Extension) <> "HTM" AndAlso
             UCase(Strings.Right(Filename, 5)) <> ".HTML" Then
                     Filename = Filename & ".htm"
                 End If
@@ -213,13 +213,13 @@ Partial Public Class MainForm
                         ' otherwise. Only the Color branch applies alpha blending.
                         If TypeOf stcData Is Color Then
                             If CType(stcData, Color).A <> 255 Then
-                                Const sbRED As Byte = 255
+                                Const OpaqueAlpha As Byte = 255
                                 Dim tmpAlpha As Double = CType(stcData, Color).A / 255
                                 ' Blends a partly transparent pixel onto white: each channel is
                                 ' c*a + 255*(1-a). R=0 at A=128 gives 0 + 255*0.498, about 127.
                                 ' The first FromArgb argument is the alpha, so the result is
                                 ' opaque.
-                                stcRGB = Color.FromArgb(sbRED, CType((CType(stcData, Color).R * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer), CType((CType(stcData, Color).G * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer), CType((CType(stcData, Color).B * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer))
+                                stcRGB = Color.FromArgb(OpaqueAlpha, CType((CType(stcData, Color).R * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer), CType((CType(stcData, Color).G * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer), CType((CType(stcData, Color).B * tmpAlpha) + (255 * (1 - tmpAlpha)), Integer))
                                 stcData = stcRGB
                             End If
                             sw.Write("<td bgcolor=#" &
@@ -384,15 +384,15 @@ MessageBoxIcon.Error)
 
         Try
             If Not ActiveMdiChild Is Nothing Then
-                Dim Extends As String
+                Dim Extension As String
                 Dim Filename As String
                 SaveFileDialog1.Filter = "パレットファイル(*.plt)|*.plt"
                 If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
                     Filename = SaveFileDialog1.FileName
                     ' The same last-three-characters rule applies: "a.PLT" is kept as is, and any
                     ' other name gets ".plt" appended.
-                    Extends = Mid(Filename, Len(Filename) - 2, 3)
-                    If UCase(Extends) <> "PLT" Then
+                    Extension = Mid(Filename, Len(Filename) - 2, 3)
+                    If UCase(Extension) <> "PLT" Then
                         Filename = Filename & ".plt"
                     End If
                     CType(frmicn.Icons(frmicn.strCurrentIcon), MyIcon).savePalette(Filename)

@@ -566,8 +566,8 @@ Partial Public Class MainForm
 						' This takes the last three characters of the name, so "a.png" gives
 						' "png"; a name like "photo.jpeg" gives "PEG", matches no case and is
 						' skipped without any message.
-						Dim w_ExtDomoji As String = Mid(strFileName, Len(strFileName) - 2, 3)
-						Select Case UCase(w_ExtDomoji)
+						Dim w_Extension As String = Mid(strFileName, Len(strFileName) - 2, 3)
+						Select Case UCase(w_Extension)
 							Case "JPG", "PNG", "GIF", "BMP"
 								Me.LoadFromImage(strFileName, DirectCast(Me.ActiveMdiChild, IconForm))
 						End Select
