@@ -230,10 +230,10 @@ Partial Public Class MainForm
 
 #Region "グループのアイコン読み込み"
     ''' <summary>
-    ''' Builds one editor window from an icon group. hinst points at the locked group directory
-    ''' data, not at a module. hFile is the module that holds the individual icon images.
+    ''' Builds one editor window from an icon group. hGroupData points at the locked group directory
+    ''' data, not at a module. hModule is the module that holds the individual icon images.
     ''' </summary>
-    Friend Function CreateGroupIcon(ByRef hFile As IntPtr, ByRef hinst As IntPtr) As Boolean
+    Friend Function CreateGroupIcon(ByRef hModule As IntPtr, ByRef hGroupData As IntPtr) As Boolean
         '---ヘッダ生成
         Dim icon As New IconForm
         Try
@@ -253,11 +253,11 @@ Partial Public Class MainForm
             Dim starticon As Integer
             ' The group header is 6 bytes. The first four are kept as raw bytes, and the entry
             ' count is the Int16 at offset 4.
-            head.unknown1 = Marshal.ReadByte(hinst)
-            head.unknown2 = Marshal.ReadByte(hinst, 1)
-            head.unknown3 = Marshal.ReadByte(hinst, 2)
-            head.unknown4 = Marshal.ReadByte(hinst, 3)
-            head.num = Marshal.ReadInt16(hinst, 4)
+            head.unknown1 = Marshal.ReadByte(hGroupData)
+            head.unknown2 = Marshal.ReadByte(hGroupData, 1)
+            head.unknown3 = Marshal.ReadByte(hGroupData, 2)
+            head.unknown4 = Marshal.ReadByte(hGroupData, 3)
+            head.num = Marshal.ReadInt16(hGroupData, 4)
             '----アイコン情報の数だけインデックスを作成する、--先頭は0つまないのでマイナス一つ
             ReDim inf(head.num - 1)
 
@@ -286,21 +286,21 @@ Partial Public Class MainForm
             cntbuf = 0
             While (cntbuf <= head.num - 1)
                 '幅
-                inf(cntbuf).cx = Marshal.ReadByte(hinst, cnt)
+                inf(cntbuf).cx = Marshal.ReadByte(hGroupData, cnt)
                 '高さ
-                inf(cntbuf).cy = Marshal.ReadByte(hinst, cnt + 1)
+                inf(cntbuf).cy = Marshal.ReadByte(hGroupData, cnt + 1)
                 'カラーリソース
-                inf(cntbuf).col = Marshal.ReadByte(hinst, cnt + 2)
+                inf(cntbuf).col = Marshal.ReadByte(hGroupData, cnt + 2)
                 '予約
-                inf(cntbuf).unknown1 = Marshal.ReadByte(hinst, cnt + 3)
-                inf(cntbuf).unknown2 = Marshal.ReadByte(hinst, cnt + 4)
-                inf(cntbuf).unknown3 = Marshal.ReadByte(hinst, cnt + 5)
-                inf(cntbuf).unknown4 = Marshal.ReadByte(hinst, cnt + 6)
-                inf(cntbuf).unknown5 = Marshal.ReadByte(hinst, cnt + 7)
+                inf(cntbuf).unknown1 = Marshal.ReadByte(hGroupData, cnt + 3)
+                inf(cntbuf).unknown2 = Marshal.ReadByte(hGroupData, cnt + 4)
+                inf(cntbuf).unknown3 = Marshal.ReadByte(hGroupData, cnt + 5)
+                inf(cntbuf).unknown4 = Marshal.ReadByte(hGroupData, cnt + 6)
+                inf(cntbuf).unknown5 = Marshal.ReadByte(hGroupData, cnt + 7)
                 'サイズ
-                inf(cntbuf).size = Marshal.ReadInt32(hinst, cnt + 8)
+                inf(cntbuf).size = Marshal.ReadInt32(hGroupData, cnt + 8)
                 'ID
-                inf(cntbuf).id = Marshal.ReadInt16(hinst, cnt + 12)
+                inf(cntbuf).id = Marshal.ReadInt16(hGroupData, cnt + 12)
 
                 cnt = cnt + 14
                 iResourceSize = iResourceSize + inf(cntbuf).size
@@ -320,9 +320,9 @@ Partial Public Class MainForm
             ' so size() and inf() must stay aligned by index.
             ptr = New IntPtr(hGlobal.ToInt64)
             While (cnt <= head.num - 1)
-                ' Each entry's ID names an RT_ICON (type 3) resource in hFile. The "#" prefix is
+                ' Each entry's ID names an RT_ICON (type 3) resource in hModule. The "#" prefix is
                 ' the string form of an integer ID.
-                hresource = FindResource(hFile, "#" & inf(cnt).id, 3)
+                hresource = FindResource(hModule, "#" & inf(cnt).id, 3)
 
                 ' iconがｴﾗｰ
                 If hresource = 0 Then
@@ -330,7 +330,7 @@ Partial Public Class MainForm
                     Return False
                 End If
 
-                hloaded = (LoadResource(hFile, hresource))
+                hloaded = (LoadResource(hModule, hresource))
                 ' ｴﾗｰ
                 If hloaded = 0 Then
                     Marshal.FreeHGlobal(hGlobal)
@@ -344,7 +344,7 @@ Partial Public Class MainForm
                 End If
 
                 ' アイコンのサイズ取得
-                size(cnt) = SizeofResource(hFile, hresource)
+                size(cnt) = SizeofResource(hModule, hresource)
                 ' ｴﾗｰ
                 If size(cnt) = 0 Then
                     Marshal.FreeHGlobal(hGlobal)
