@@ -106,8 +106,8 @@ Partial Public Class MainForm
         Dim strFileName As String
         Dim intOption As Integer
         Dim strChkBuf As String
-        Dim strLimit As String
-        Dim intControlColors As Integer
+        Dim strColorLine As String
+        Dim intLineCount As Integer
         Dim intLimit As Integer
         Dim intGetColorNo As Integer
         Dim intNo As Integer    'カウンタ
@@ -165,26 +165,26 @@ Partial Public Class MainForm
                     ' file gives one line of 16, or one line of 2 for the 2-colour palette.
                     Select Case intLimit
                         Case 2
-                            intControlColors = 1      '同時設定色数
+                            intLineCount = 1      '同時設定色数
                             intGetColorNo = 2           '色数
                         Case 16                         '制約色数
                             If intMaxColorNo >= CDbl(strChkBuf) Then
-                                intControlColors = 1      '同時設定色数
+                                intLineCount = 1      '同時設定色数
                                 intGetColorNo = 16          '色数
                             Else
-                                intControlColors = 1      '同時設定色数
+                                intLineCount = 1      '同時設定色数
                                 intGetColorNo = 2           '色数
                             End If
                         Case 256                        '制約色数
                             If intMaxColorNo >= CDbl(strChkBuf) Then
-                                intControlColors = 16      '同時設定色数
+                                intLineCount = 16      '同時設定色数
                                 intGetColorNo = 16          '色数
                             Else
                                 If intMaxColorNo = 2 Then
-                                    intControlColors = 1      '同時設定色数
+                                    intLineCount = 1      '同時設定色数
                                     intGetColorNo = 2           '色数
                                 Else
-                                    intControlColors = 1      '同時設定色数
+                                    intLineCount = 1      '同時設定色数
                                     intGetColorNo = 16          '色数
                                 End If
                             End If
@@ -210,16 +210,16 @@ Partial Public Class MainForm
                     '各色範囲
                     'i: 0～15 色設定範囲(各１６色)
                     'j: 0～15 色(１０進)
-                    For intNo = 0 To intControlColors - 1
+                    For intNo = 0 To intLineCount - 1
                         ' At end of file ReadLine returns Nothing, whose length is 0, so a file
                         ' with too few colour lines is reported as a format error.
-                        strLimit = fStream.ReadLine
-                        If Len(strLimit) <> 0 Then
+                        strColorLine = fStream.ReadLine
+                        If Len(strColorLine) <> 0 Then
                             ' The split allows at most intGetColorNo+1 parts and the check
                             ' requires exactly that many, so a line needs at least intGetColorNo
                             ' semicolons. For 2 colours, "0,0,0;255,255,255;" gives 3 parts, and
                             ' any text after the last semicolon is ignored.
-                            strArray = Split(strLimit, ";", intGetColorNo + 1)
+                            strArray = Split(strColorLine, ";", intGetColorNo + 1)
                             If UBound(strArray) <> intGetColorNo Then
                                 blnError = True
                                 Exit For
