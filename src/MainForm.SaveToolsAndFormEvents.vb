@@ -160,17 +160,17 @@ Partial Public Class MainForm
             fileList = CType(e.Data.GetData(DataFormats.FileDrop, False), String())
             Dim i As Integer
             For i = 0 To fileList.Length - 1
-                ' C is reset for every file.
-                Dim C As IconForm = Nothing
+                ' targetForm is reset for every file.
+                Dim targetForm As IconForm = Nothing
                 ' Extensions are compared upper-cased, so ".ico" and ".ICO" are treated alike.
                 If UCase(System.IO.Path.GetExtension(fileList(i))) = ".ICO" Then
-                    IconOpen(fileList(i), C)
+                    IconOpen(fileList(i), targetForm)
                 ElseIf UCase(System.IO.Path.GetExtension(fileList(i))) = ".PNG" OrElse _
                        UCase(System.IO.Path.GetExtension(fileList(i))) = ".GIF" OrElse _
                        UCase(System.IO.Path.GetExtension(fileList(i))) = ".JPG" OrElse _
                        UCase(System.IO.Path.GetExtension(fileList(i))) = ".JPEG" OrElse _
                        UCase(System.IO.Path.GetExtension(fileList(i))) = ".BMP" Then
-                    LoadFromImage(fileList(i), C)
+                    LoadFromImage(fileList(i), targetForm)
                 Else
                     Continue For
                 End If
@@ -276,15 +276,15 @@ Partial Public Class MainForm
             ' unknown extensions are skipped.
             For i As Integer = 1 To strArguments.Length - 1
                 If File.Exists(strArguments(i)) = True Then
-                    Dim C As IconForm = Nothing
+                    Dim targetForm As IconForm = Nothing
                     If UCase(System.IO.Path.GetExtension(strArguments(i))) = ".ICO" Then
-                        IconOpen(strArguments(i), C)
+                        IconOpen(strArguments(i), targetForm)
                     ElseIf UCase(System.IO.Path.GetExtension(strArguments(i))) = ".PNG" OrElse _
                            UCase(System.IO.Path.GetExtension(strArguments(i))) = ".GIF" OrElse _
                            UCase(System.IO.Path.GetExtension(strArguments(i))) = ".JPG" OrElse _
                            UCase(System.IO.Path.GetExtension(strArguments(i))) = ".JPEG" OrElse _
                            UCase(System.IO.Path.GetExtension(strArguments(i))) = ".BMP" Then
-                        LoadFromImage(strArguments(i), C)
+                        LoadFromImage(strArguments(i), targetForm)
                     Else
                         Continue For
                     End If
@@ -321,20 +321,20 @@ Partial Public Class MainForm
         Try
             ' The palette settings are saved before the dialog so that only the palettes that
             ' changed are reloaded afterwards.
-            Dim B(2) As String
-            B(0) = My.Settings.DefPalette2
-            B(1) = My.Settings.DefPalette16
-            B(2) = My.Settings.DefPalette256
+            Dim oldPalettes(2) As String
+            oldPalettes(0) = My.Settings.DefPalette2
+            oldPalettes(1) = My.Settings.DefPalette16
+            oldPalettes(2) = My.Settings.DefPalette256
 
             frmEnvironment.ShowDialog()
 
-            If B(0) <> My.Settings.DefPalette2 Then
+            If oldPalettes(0) <> My.Settings.DefPalette2 Then
                 LoadFromPalette(2)
             End If
-            If B(1) <> My.Settings.DefPalette16 Then
+            If oldPalettes(1) <> My.Settings.DefPalette16 Then
                 LoadFromPalette(16)
             End If
-            If B(2) <> My.Settings.DefPalette256 Then
+            If oldPalettes(2) <> My.Settings.DefPalette256 Then
                 LoadFromPalette(256)
             End If
 
