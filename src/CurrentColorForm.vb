@@ -574,14 +574,14 @@ Public Class CurrentColorForm
     ''' reaches TextChanged, which returns because the text now equals the track bar.
     ''' </summary>
     Private Sub TrackBarRGB_R_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarRGB_R.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxRGB_R.Text = CStr(TrackBarRGB_R.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
         RGBtoHSV(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value)
@@ -603,13 +603,13 @@ Public Class CurrentColorForm
         SetPreviewImage()
     End Sub
     Private Sub TrackBarRGB_G_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarRGB_G.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxRGB_G.Text = CStr(TrackBarRGB_G.Value)
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
         RGBtoHSV(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value)
@@ -631,13 +631,13 @@ Public Class CurrentColorForm
         SetPreviewImage()
     End Sub
     Private Sub TrackBarRGB_B_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarRGB_B.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
         TextBoxRGB_B.Text = CStr(TrackBarRGB_B.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
         RGBtoHSV(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value)
@@ -655,7 +655,7 @@ Public Class CurrentColorForm
         Try
             Dim iconview As IconForm, myico As MyIcon
 
-            Dim recipe As Rectangle       'カレントイメージ表示画像 
+            Dim rect As Rectangle       'カレントイメージ表示画像 
             ' With no icon window there is nothing to update, and the swatch keeps its old colour.
             If MainForm.ActiveMdiChild Is Nothing Then
                 Exit Sub
@@ -681,11 +681,11 @@ Public Class CurrentColorForm
             If myico.BIBitCnts = 32 OrElse myico.BIBitCnts = 24 Then
                 pbCurrentColor.BackColor = Color.FromArgb(rgbcolor.A, rgbcolor.R, rgbcolor.G, rgbcolor.B)
 
-                recipe.X = 0
-                recipe.Y = 0
-                recipe.Width = Me.pbCurrentColor.Width
-                recipe.Height = Me.pbCurrentColor.Height
-                Me.pbCurrentColor.Invalidate(recipe)
+                rect.X = 0
+                rect.Y = 0
+                rect.Width = Me.pbCurrentColor.Width
+                rect.Height = Me.pbCurrentColor.Height
+                Me.pbCurrentColor.Invalidate(rect)
                 pbCurrentColor.Update()
 
                 Me.CurrentColor = Me.pbCurrentColor.BackColor
@@ -786,11 +786,11 @@ Public Class CurrentColorForm
                 ColPalArray.setSelectPaletteColor(ColPalArray.SelectPaletteNo, ColPal)
                 ColPalArray = Nothing
 
-                recipe.X = 0
-                recipe.Y = 0
-                recipe.Width = Me.pbCurrentColor.Width
-                recipe.Height = Me.pbCurrentColor.Height
-                Me.pbCurrentColor.Invalidate(recipe)
+                rect.X = 0
+                rect.Y = 0
+                rect.Width = Me.pbCurrentColor.Width
+                rect.Height = Me.pbCurrentColor.Height
+                Me.pbCurrentColor.Invalidate(rect)
                 pbCurrentColor.Update()
 
                 If boRefreshIcon Then
@@ -1029,9 +1029,9 @@ Public Class CurrentColorForm
     ''' RGB track bars after that call.
     ''' </summary>
     Private Sub TrackBarHSV_H_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarHSV_H.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxHSV_H.Text = CStr(TrackBarHSV_H.Value)
 
@@ -1039,7 +1039,7 @@ Public Class CurrentColorForm
         HSVtoRGB(TrackBarRGB_A.Value, TrackBarHSV_H.Value, TrackBarHSV_S.Value, TrackBarHSV_V.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
     End Sub
@@ -1060,9 +1060,9 @@ Public Class CurrentColorForm
         SetPreviewImage()
     End Sub
     Private Sub TrackBarHSV_S_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarHSV_S.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxHSV_S.Text = CStr(TrackBarHSV_S.Value)
 
@@ -1070,7 +1070,7 @@ Public Class CurrentColorForm
         HSVtoRGB(TrackBarRGB_A.Value, TrackBarHSV_H.Value, TrackBarHSV_S.Value, TrackBarHSV_V.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
     End Sub
@@ -1091,9 +1091,9 @@ Public Class CurrentColorForm
         SetPreviewImage()
     End Sub
     Private Sub TrackBarHSV_V_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarHSV_V.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxHSV_V.Text = CStr(TrackBarHSV_V.Value)
 
@@ -1101,7 +1101,7 @@ Public Class CurrentColorForm
         HSVtoRGB(TrackBarRGB_A.Value, TrackBarHSV_H.Value, TrackBarHSV_S.Value, TrackBarHSV_V.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
     End Sub
@@ -1449,14 +1449,14 @@ Public Class CurrentColorForm
         SetPreviewImage()
     End Sub
     Private Sub TrackBarRGB_A_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBarRGB_A.Scroll
-        Dim noentercolor As Color
+        Dim oldColor As Color
 
-        noentercolor = pbCurrentColor.BackColor
+        oldColor = pbCurrentColor.BackColor
 
         TextBoxRGB_A.Text = CStr(TrackBarRGB_A.Value)
 
         '作業中の色を拡大画面の色に変える
-        ReplaceIconformColor(noentercolor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
+        ReplaceIconformColor(oldColor, Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
         Me.Color_Change(Color.FromArgb(TrackBarRGB_A.Value, TrackBarRGB_R.Value, TrackBarRGB_G.Value, TrackBarRGB_B.Value))
 
     End Sub
