@@ -1255,8 +1255,8 @@ Public Class CurrentColorForm
 
         h = CDbl(hval)
         ' The / operator divides in floating point, so 128/255 gives about 0.502, not 0.
-        s = CDbl(sval / 255)
-        v = CDbl(vval / 255)
+        s = sval / 255
+        v = vval / 255
         r = 0
         g = 0
         b = 0
