@@ -798,7 +798,7 @@ Public Class CurrentColorForm
                     MainForm.CmdPaintTool = 0
                     iconview.MyPanel1.Invalidate()
                     iconview.MyPanel1.Update()
-                    MainForm.CmdPaintTool = 1
+                    MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
                 End If
                 iconview = Nothing
             End If
