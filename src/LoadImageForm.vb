@@ -586,23 +586,23 @@ Partial Public Class LoadImageForm
         Dim clrArray() As System.Drawing.Color
         Dim clrIndex() As Byte
         Dim mask() As Byte
-        Dim wx As Integer
+        Dim progressDone As Integer
         Dim bmpColor As Bitmap
         Dim bmpBlur As Bitmap
         Dim pf As ProgressForm
         Dim maskAnd() As Byte
-        Dim s As Integer
+        Dim progressMax As Integer
         Dim intSortNo As Integer
         Dim h As Integer
         Dim c As Integer
         Dim fWidth As Integer
         Dim fHeight As Integer
-        Dim bColor As System.Drawing.Size
+        Dim fmtSize As System.Drawing.Size
         Dim cPalette() As stcPalette
         Dim cPaletteIndex As Microsoft.VisualBasic.Collection
         Dim colFmtDup As Microsoft.VisualBasic.Collection
         Dim imgPalette As System.Drawing.Imaging.ColorPalette
-        Dim fmtBmp As SortedList
+        Dim sortedFmts As SortedList
         Dim strErrMsg As String
         Dim cnt As Integer
 
@@ -610,8 +610,8 @@ Partial Public Class LoadImageForm
         mask = Nothing
         maskAnd = Nothing
         colFmtDup = New Microsoft.VisualBasic.Collection
-        fmtBmp = New SortedList
-        s = 0
+        sortedFmts = New SortedList
+        progressMax = 0
         pf = Nothing
         Try
             ' intClickCount is only ever incremented, so only the first OK click does any work.
@@ -634,39 +634,39 @@ Partial Public Class LoadImageForm
                             fmt.Height = CType(tmp(1), Integer)
                             ' The depth comes from the child's position c, not from its Name ("1",
                             ' "4", "8", "24", "32"). Reordering the children in the designer
-                            ' therefore changes which depth each check box produces. speed only
+                            ' therefore changes which depth each check box produces. cost only
                             ' weights the progress total; 24- and 32-bit use 0, so they add
-                            ' nothing to s.
+                            ' nothing to progressMax.
                             Select Case c
                                 Case 0
                                     fmt.BitCount = 1
                                     intSortNo = 9991
-                                    fmt.speed = 320
+                                    fmt.cost = 320
                                 Case 1
                                     fmt.BitCount = 4
                                     intSortNo = 9984
-                                    fmt.speed = 240
+                                    fmt.cost = 240
                                 Case 2
                                     fmt.BitCount = 8
                                     intSortNo = 9981
-                                    fmt.speed = 160
+                                    fmt.cost = 160
                                 Case 3
                                     fmt.BitCount = 24
                                     intSortNo = 9924
-                                    fmt.speed = 0
+                                    fmt.cost = 0
                                 Case Else
                                     fmt.BitCount = 32
                                     intSortNo = 9832
-                                    fmt.speed = 0
+                                    fmt.cost = 0
                             End Select
                             If frmIconForm.Icons Is Nothing Then frmIconForm.Icons = New Collection
                             Dim strKey, strSort As String
                             strKey = CType(fmt.Width, String) & "×" & CType(fmt.Height, String) & _
                                         strIconFormatText(c)
-                            ' s is the progress maximum. For example, 32×32 at BitCount 8 adds
+                            ' progressMax is the progress maximum. For example, 32×32 at BitCount 8 adds
                             ' 32*32*160 = 163840. It is added before the duplicate check, so
                             ' formats skipped below still count toward it.
-                            s = s + fmt.Width * fmt.Height * fmt.speed
+                            progressMax = progressMax + fmt.Width * fmt.Height * fmt.cost
                             ' The key has to match the keys frmIconForm.Icons uses for existing
                             ' icons. A match is listed to the user and not converted.
                             If frmIconForm.Icons.Contains(strKey) Then
@@ -679,7 +679,7 @@ Partial Public Class LoadImageForm
                                 strSort = String.Format("{0:d3}", fmt.Width) & _
                                             String.Format("{0:d3}", fmt.Height) & _
                                             String.Format("{0:d4}", intSortNo)
-                                fmtBmp.Add(strSort, fmt)
+                                sortedFmts.Add(strSort, fmt)
                             End If
                         End If
                     Next
@@ -695,24 +695,24 @@ Partial Public Class LoadImageForm
                                     MessageBoxIcon.Exclamation)
                     colFmtDup.Clear()
                 End If
-                If fmtBmp.Count = 0 Then
+                If sortedFmts.Count = 0 Then
                     MessageBox.Show("追加可能なアイコンがありませんでした。", _
                                     "アイコンの追加", _
                                     MessageBoxButtons.OK, _
                                     MessageBoxIcon.Exclamation)
-                    fmtBmp.Clear()
+                    sortedFmts.Clear()
                     ' This overrides the OK result that btnOK's own DialogResult property assigns
                     ' before Click is raised, so the caller sees Abort when nothing could be
                     ' added.
                     DialogResult = System.Windows.Forms.DialogResult.Abort
                     Exit Try
                 End If
-                wx = 0
+                progressDone = 0
                 pf = New ProgressForm()
                 ' The progress window is owned by MainForm because this form is hidden; an owned
                 ' window stays above its owner.
                 MainForm.AddOwnedForm(pf)
-                pf.SetMax(s)
+                pf.SetMax(progressMax)
                 pf.SetValue(0)
                 pf.Show()
                 pf.ForcePaint()
@@ -721,11 +721,11 @@ Partial Public Class LoadImageForm
                 ' (3 digits) + sort number (4 digits), so the largest size runs first. Within one
                 ' size the higher sort numbers run first: 9991 (BitCount 1), 9984, 9981, 9924,
                 ' then 9832 (BitCount 32).
-                For h = fmtBmp.Count - 1 To 0 Step -1
+                For h = sortedFmts.Count - 1 To 0 Step -1
 
-                    fmt = fmtBmp.GetByIndex(h)
+                    fmt = sortedFmts.GetByIndex(h)
 
-                    bColor = New System.Drawing.Size(New System.Drawing.Point(fmt.Width, fmt.Height))
+                    fmtSize = New System.Drawing.Size(New System.Drawing.Point(fmt.Width, fmt.Height))
                     imgPalette = Nothing
                     ' In range mode intIconWidth/Height are the frame's inner size in image
                     ' pixels, read again from the combo box for each format.
@@ -773,7 +773,7 @@ Partial Public Class LoadImageForm
                             ' The crop of intIconWidth pixels is drawn scaled to the format size,
                             ' so one framed region serves every chosen size. For example, a
                             ' 32-pixel frame becomes 16×16 at half scale.
-                            bmpColor = New Bitmap(bColor.Width, bColor.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                            bmpColor = New Bitmap(fmtSize.Width, fmtSize.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
 
 
                             Dim g As Graphics
@@ -789,10 +789,10 @@ Partial Public Class LoadImageForm
                             g.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality
 
-                            g.DrawImage(bmpLoadImage, (New Rectangle(0, 0, bColor.Width, bColor.Height)), ImgRect, GraphicsUnit.Pixel)
+                            g.DrawImage(bmpLoadImage, (New Rectangle(0, 0, fmtSize.Width, fmtSize.Height)), ImgRect, GraphicsUnit.Pixel)
 
-                            fWidth = bColor.Width
-                            fHeight = bColor.Height
+                            fWidth = fmtSize.Width
+                            fHeight = fmtSize.Height
                             g.Dispose()
                         Else
                             Dim iX, iY, iW, iH As Integer
@@ -840,16 +840,16 @@ Partial Public Class LoadImageForm
                             ' scaled by format size / frame size. Example: frame 32, format 16,
                             ' offset 6 and image width 20 give x from 3 to 13. Everything outside
                             ' it stays transparent in the new bitmap.
-                            Dim pt1 As New Point(CType(iX * (bColor.Width / Me.intIconWidth), Integer), _
-                                                 CType(iY * (bColor.Height / Me.intIconHeight), Integer))
-                            Dim pt2 As New Point(CType((iX + iW) * (bColor.Width / Me.intIconWidth), Integer), _
-                                                 CType(iY * (bColor.Height / Me.intIconHeight), Integer))
-                            Dim pt3 As New Point(CType(iX * (bColor.Width / Me.intIconWidth), Integer), _
-                                            CType((iY + iH) * (bColor.Height / Me.intIconHeight), Integer))
+                            Dim pt1 As New Point(CType(iX * (fmtSize.Width / Me.intIconWidth), Integer), _
+                                                 CType(iY * (fmtSize.Height / Me.intIconHeight), Integer))
+                            Dim pt2 As New Point(CType((iX + iW) * (fmtSize.Width / Me.intIconWidth), Integer), _
+                                                 CType(iY * (fmtSize.Height / Me.intIconHeight), Integer))
+                            Dim pt3 As New Point(CType(iX * (fmtSize.Width / Me.intIconWidth), Integer), _
+                                            CType((iY + iH) * (fmtSize.Height / Me.intIconHeight), Integer))
                             Dim pt() As Point = {pt1, pt2, pt3}
                             Dim attr As New Imaging.ImageAttributes
 
-                            bmpColor = New Bitmap(bColor.Width, bColor.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                            bmpColor = New Bitmap(fmtSize.Width, fmtSize.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                             Dim g As Graphics
                             g = Graphics.FromImage(bmpColor)
 
@@ -868,20 +868,20 @@ Partial Public Class LoadImageForm
                             ' picture's size instead of ImgRect's.
                             g.DrawImage(bmpLoadImage, New Rectangle(pt1.X, pt1.Y, pt2.X - pt1.X, pt3.Y - pt1.Y), ImgRect, Drawing.GraphicsUnit.Pixel)
 
-                            fWidth = bColor.Width
-                            fHeight = bColor.Height
+                            fWidth = fmtSize.Width
+                            fHeight = fmtSize.Height
                             g.Dispose()
 
                         End If
                         imgPalette = bmpLoadImage.Palette
 
                     Else
-                        ' bmpLoadImageを*bColorに拡大・縮小してbmpColorー>mask
-                        intIconWidth = bColor.Width
+                        ' bmpLoadImageを*fmtSizeに拡大・縮小してbmpColorー>mask
+                        intIconWidth = fmtSize.Width
                         ' Whole-image mode: the icon size is the format size and the whole picture
                         ' is the source. fWidth/fHeight carry the picture's size into the aspect
                         ' calculation below.
-                        intIconHeight = bColor.Height
+                        intIconHeight = fmtSize.Height
                         bmpColor = CType(bmpLoadImage.Clone, Bitmap)
                         fWidth = bmpLoadImage.Size.Width
                         fHeight = bmpLoadImage.Size.Height
@@ -898,12 +898,12 @@ Partial Public Class LoadImageForm
                     If fWidth >= fHeight Then
                         '横長の画像
 
-                        intIconValidWidth = bColor.Width
+                        intIconValidWidth = fmtSize.Width
                         ' Wide image: the long side fills the canvas and the short side is scaled
                         ' by the same factor. Example: 200×100 into 32×32 gives 32×16, Dratio =
                         ' NDratio = 6.25, and bmpBlurSize 32×16. Double-to-Integer conversion
                         ' rounds, so 32*(100/300) = 10.67 becomes 11.
-                        Me.intIconValidHeight = CType(bColor.Height * (fHeight / fWidth), Integer)
+                        Me.intIconValidHeight = CType(fmtSize.Height * (fHeight / fWidth), Integer)
                         'Height / Width ... Tan
                         Dratio = fWidth / intIconValidWidth
                         NDratio = fHeight / intIconValidHeight
@@ -925,9 +925,9 @@ Partial Public Class LoadImageForm
                     Else
                         '縦長の画像
 
-                        intIconValidWidth = CType(bColor.Width * (fWidth / fHeight), Integer)
+                        intIconValidWidth = CType(fmtSize.Width * (fWidth / fHeight), Integer)
                         ' Mirror of the wide case: 100×200 into 32×32 gives 16×32.
-                        Me.intIconValidHeight = bColor.Height
+                        Me.intIconValidHeight = fmtSize.Height
                         'Height / Width ... Tan
                         Dratio = fWidth / intIconValidWidth
                         NDratio = fHeight / intIconValidHeight
@@ -944,18 +944,18 @@ Partial Public Class LoadImageForm
                         hp = fHeight - (fHeight Mod NDratio)
 
                     End If
-                    ' Each format's share, width*height*speed, is spent in eighths. It goes 1/8
+                    ' Each format's share, width*height*cost, is spent in eighths. It goes 1/8
                     ' here, then 3/8 and 2/8 around indexing (or 5/8 on the full-colour path), and
                     ' 2/8 at the end of the loop. Example: 16×16 at BitCount 1 gives 16*16*320/8 =
                     ' 10240 per eighth.
-                    wx = wx + fmt.Width * fmt.Height * fmt.speed * 1 / 8
-                    ' Once 80% of s is reached, the bar is pinned at full. If only 24/32-bit
-                    ' formats are chosen, s is 0 and wx / s is NaN under VB's floating "/". The
+                    progressDone = progressDone + fmt.Width * fmt.Height * fmt.cost * 1 / 8
+                    ' Once 80% of progressMax is reached, the bar is pinned at full. If only 24/32-bit
+                    ' formats are chosen, progressMax is 0 and progressDone / progressMax is NaN under VB's floating "/". The
                     ' test is then false and the bar stays at 0.
-                    If wx / s >= 0.8 Then
-                        pf.SetValue(s)
+                    If progressDone / progressMax >= 0.8 Then
+                        pf.SetValue(progressMax)
                     Else
-                        pf.SetValue(wx)
+                        pf.SetValue(progressDone)
                     End If
                     pf.ForcePaint()
                     Application.DoEvents()
@@ -992,21 +992,21 @@ Partial Public Class LoadImageForm
                     If (IsNothing(cPalette) = False) Then
                         ' One index byte and one mask byte per canvas pixel, in bottom-up row
                         ' order.
-                        ReDim clrIndex(bColor.Width * bColor.Height - 1)
-                        ReDim mask(bColor.Width * bColor.Height - 1)
+                        ReDim clrIndex(fmtSize.Width * fmtSize.Height - 1)
+                        ReDim mask(fmtSize.Width * fmtSize.Height - 1)
 
                         cPaletteIndex = New Collection
 
-                        wx = wx + fmt.Width * fmt.Height * fmt.speed * 3 / 8
-                        If wx / s >= 0.8 Then
-                            pf.SetValue(s)
+                        progressDone = progressDone + fmt.Width * fmt.Height * fmt.cost * 3 / 8
+                        If progressDone / progressMax >= 0.8 Then
+                            pf.SetValue(progressMax)
                         Else
-                            pf.SetValue(wx)
+                            pf.SetValue(progressDone)
                         End If
                         pf.ForcePaint()
                         Application.DoEvents()
 
-                        Dim bmpColorClone As Bitmap = New Bitmap(bColor.Width, bColor.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                        Dim bmpColorClone As Bitmap = New Bitmap(fmtSize.Width, fmtSize.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                         Dim gC As Graphics
                         gC = Graphics.FromImage(bmpColorClone)
                         gC.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy
@@ -1016,7 +1016,7 @@ Partial Public Class LoadImageForm
                         ' Centres the scaled image on a fresh transparent canvas of the format
                         ' size. Uncovered margins keep alpha 0 and become masked pixels. Example:
                         ' 32×16 on 32×32 is drawn at (0, 8).
-                        gC.DrawImage(bmpBlur, (bColor.Width - bmpBlur.Width) \ 2, (bColor.Height - bmpBlur.Height) \ 2)
+                        gC.DrawImage(bmpBlur, (fmtSize.Width - bmpBlur.Width) \ 2, (fmtSize.Height - bmpBlur.Height) \ 2)
 
                         gC.Dispose()
                         Select Case fmt.BitCount
@@ -1041,15 +1041,15 @@ Partial Public Class LoadImageForm
 
                         End Select
                         bmpColorClone.Dispose()
-                        wx = wx + fmt.Width * fmt.Height * fmt.speed * 2 / 8
-                        If wx / s >= 0.8 Then
-                            pf.SetValue(s)
+                        progressDone = progressDone + fmt.Width * fmt.Height * fmt.cost * 2 / 8
+                        If progressDone / progressMax >= 0.8 Then
+                            pf.SetValue(progressMax)
                         Else
-                            pf.SetValue(wx)
+                            pf.SetValue(progressDone)
                         End If
                         pf.ForcePaint()
                         Application.DoEvents()
-                        Call frmIconForm.createIconForm32(New Drawing.Point(bColor.Width, bColor.Height), _
+                        Call frmIconForm.createIconForm32(New Drawing.Point(fmtSize.Width, fmtSize.Height), _
                                                           New Drawing.Point(intIconValidWidth, intIconValidHeight), _
                                                           clrIndex, _
                                                           mask, cPalette, fmt.BitCount)
@@ -1059,32 +1059,32 @@ Partial Public Class LoadImageForm
                     Else
                         ' These arrays have one element more than the pixel count; getIconColor
                         ' fills indices 0 to w*h-1.
-                        ReDim clrArray(bColor.Width * bColor.Height)
-                        ReDim mask(bColor.Width * bColor.Height)
-                        Dim bmpColorClone As Bitmap = New Bitmap(bColor.Width, bColor.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                        ReDim clrArray(fmtSize.Width * fmtSize.Height)
+                        ReDim mask(fmtSize.Width * fmtSize.Height)
+                        Dim bmpColorClone As Bitmap = New Bitmap(fmtSize.Width, fmtSize.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                         Dim gC As Graphics
                         gC = Graphics.FromImage(bmpColorClone)
                         gC.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy
                         gC.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.NearestNeighbor
                         gC.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.None
 
-                        gC.DrawImage(bmpBlur, (bColor.Width - bmpBlur.Width) \ 2, (bColor.Height - bmpBlur.Height) \ 2)
+                        gC.DrawImage(bmpBlur, (fmtSize.Width - bmpBlur.Width) \ 2, (fmtSize.Height - bmpBlur.Height) \ 2)
                         gC.Dispose()
-                        Call getIconColor(bmpColorClone, clrArray, mask, bColor.Width, bColor.Height)
+                        Call getIconColor(bmpColorClone, clrArray, mask, fmtSize.Width, fmtSize.Height)
 
                         bmpColorClone.Dispose()
 
-                        wx = wx + fmt.Width * fmt.Height * fmt.speed * 5 / 8
-                        If wx / s >= 0.8 Then
-                            pf.SetValue(s)
+                        progressDone = progressDone + fmt.Width * fmt.Height * fmt.cost * 5 / 8
+                        If progressDone / progressMax >= 0.8 Then
+                            pf.SetValue(progressMax)
                         Else
-                            pf.SetValue(wx)
+                            pf.SetValue(progressDone)
                         End If
                         pf.ForcePaint()
                         Application.DoEvents()
 
                         If Not clrArray Is Nothing AndAlso Not mask Is Nothing Then
-                            Call frmIconForm.createIconForm32(New Drawing.Point(bColor.Width, bColor.Height), _
+                            Call frmIconForm.createIconForm32(New Drawing.Point(fmtSize.Width, fmtSize.Height), _
                                                               New Drawing.Point(intIconValidWidth, intIconValidHeight), _
                                                               clrArray, _
                                                               mask, cPalette, fmt.BitCount)
@@ -1100,11 +1100,11 @@ Partial Public Class LoadImageForm
                     ReDim cPalette(0)
                     cPalette = Nothing
 
-                    wx = wx + fmt.Width * fmt.Height * fmt.speed * 2 / 8
-                    If wx / s >= 0.8 Then
-                        pf.SetValue(s)
+                    progressDone = progressDone + fmt.Width * fmt.Height * fmt.cost * 2 / 8
+                    If progressDone / progressMax >= 0.8 Then
+                        pf.SetValue(progressMax)
                     Else
-                        pf.SetValue(wx)
+                        pf.SetValue(progressDone)
                     End If
                     pf.ForcePaint()
                     Application.DoEvents()
@@ -1112,7 +1112,7 @@ Partial Public Class LoadImageForm
                 Next
 
                 '最終処理
-                pf.SetValue(s)
+                pf.SetValue(progressMax)
                 pf.ForcePaint()
                 ' Leaves the full bar on screen for half a second before the window closes.
                 Threading.Thread.Sleep(500)
@@ -2255,14 +2255,14 @@ Partial Public Class LoadImageForm
         End If
     End Sub
     ''' <summary>
-    ''' One chosen output format. Being a Structure, fmt is copied when added to fmtBmp, so reusing
-    ''' it for the next node leaves stored entries unchanged. speed serves only as a progress
+    ''' One chosen output format. Being a Structure, fmt is copied when added to sortedFmts, so reusing
+    ''' it for the next node leaves stored entries unchanged. cost serves only as a progress
     ''' weight.
     ''' </summary>
     Private Structure stcFormat
         Dim Width As Integer
         Dim Height As Integer
         Dim BitCount As Integer
-        Dim speed As Integer
+        Dim cost As Integer
     End Structure
 End Class
