@@ -1311,7 +1311,7 @@ Partial Public Class LoadImageForm
         Dim green As Byte
         Dim blue As Byte
         Dim alpha As Byte
-        Dim stride As Integer
+        Dim bytesPerPixel As Integer
         Dim j As Integer
         Dim k As Integer
         Dim w As Integer
@@ -1322,14 +1322,14 @@ Partial Public Class LoadImageForm
 
         bmpArrayLen = bmpdata.Height * bmpdata.Stride
 
-        stride = Fix(bmpdata.Stride \ bmpdata.Width)
+        bytesPerPixel = Fix(bmpdata.Stride \ bmpdata.Width)
         idxW = 0
-        For j = 0 To bmpArrayLen - 1 Step stride
+        For j = 0 To bmpArrayLen - 1 Step bytesPerPixel
 
-            ' (bmpArrayLen - j) \ stride - 1 equals (bmpArrayLen - 1 - j) \ stride here, since
+            ' (bmpArrayLen - j) \ bytesPerPixel - 1 equals (bmpArrayLen - 1 - j) \ bytesPerPixel here, since
             ' both are multiples of 4. w is the start of that row, and idxW mirrors the column
             ' back.
-            k = (bmpArrayLen - j) \ stride - 1
+            k = (bmpArrayLen - j) \ bytesPerPixel - 1
             w = k - (k Mod bmpdata.Width)
             idxW = w + (bmpdata.Width - 1 - (k Mod bmpdata.Width))
             alpha = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 3)
@@ -1552,9 +1552,9 @@ Partial Public Class LoadImageForm
                                      ByRef mask() As Byte, _
                                      ByVal palettecolor As Integer)
         Dim colorcnt As Integer
-        Dim minIdxColor As Integer
+        Dim minDist As Integer
         Dim j As Integer
-        Dim stride As Integer
+        Dim bytesPerPixel As Integer
         Dim red As Byte
         Dim blue As Byte
         Dim green As Byte
@@ -1578,12 +1578,12 @@ Partial Public Class LoadImageForm
         bmpArrayLen = bmpdata.Height * bmpdata.Stride
         ' Bytes per pixel. A 32bpp row is exactly Width*4 bytes, so Stride / Width is 4 and j
         ' advances one pixel per step.
-        stride = CType(Fix(bmpdata.Stride / bmpdata.Width), Integer)
+        bytesPerPixel = CType(Fix(bmpdata.Stride / bmpdata.Width), Integer)
         vDist = 0
         idxC = 0
-        For j = 0 To bmpArrayLen - 1 Step stride
+        For j = 0 To bmpArrayLen - 1 Step bytesPerPixel
             'ColorIndexの場合、bmpImageにAndを透明色の0にするのみ。
-            idx = (bmpArrayLen - 1 - j) \ stride
+            idx = (bmpArrayLen - 1 - j) \ bytesPerPixel
             ' Reading the buffer from its end reverses both rows and columns, and mirroring the
             ' column back leaves only the rows flipped (bottom-up order). Example for 2×2: the
             ' top-left pixel (j = 0) gives idx 3 and idxC 2, the start of the last row.
@@ -1599,7 +1599,7 @@ Partial Public Class LoadImageForm
 
                 ' This starts above any possible distance (at most 3*255² = 195075). Ties keep the
                 ' lower index, since only a strictly smaller distance replaces it.
-                minIdxColor = 2100000000
+                minDist = 2100000000
                 intRed = red
                 intGreen = green
                 intBlue = blue
@@ -1615,9 +1615,9 @@ Partial Public Class LoadImageForm
                         vTmpDist = (intRed - Plt(colorcnt).Red) * (intRed - Plt(colorcnt).Red) + _
                                         (intGreen - Plt(colorcnt).Green) * (intGreen - Plt(colorcnt).Green) + _
                                         (intBlue - Plt(colorcnt).Blue) * (intBlue - Plt(colorcnt).Blue)
-                        If minIdxColor > vTmpDist Then
+                        If minDist > vTmpDist Then
                             idx = colorcnt
-                            minIdxColor = vTmpDist
+                            minDist = vTmpDist
                         End If
 
                     Next
@@ -1652,7 +1652,7 @@ Partial Public Class LoadImageForm
         Dim green As Byte
         Dim blue As Byte
         Dim alpha As Byte
-        Dim stride As Integer
+        Dim bytesPerPixel As Integer
         Dim j As Integer
         Dim k As Integer
         Dim w As Integer
@@ -1676,11 +1676,11 @@ Partial Public Class LoadImageForm
 
         bmpArrayLen = bmpdata.Height * bmpdata.Stride
 
-        stride = Fix(bmpdata.Stride \ bmpdata.Width)
+        bytesPerPixel = Fix(bmpdata.Stride \ bmpdata.Width)
         idxW = 0
-        For j = 0 To bmpArrayLen - 1 Step stride
+        For j = 0 To bmpArrayLen - 1 Step bytesPerPixel
 
-            k = (bmpArrayLen - 1 - j) \ stride - 1
+            k = (bmpArrayLen - 1 - j) \ bytesPerPixel - 1
             w = k - (k Mod bmpdata.Width)
             idxW = w + (bmpdata.Width - 1 - (k Mod bmpdata.Width))
             alpha = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 3)
