@@ -556,7 +556,6 @@ Partial Public Class LoadImageForm
     ''' 200×100 in 523×463 lands at (162, 182).
     ''' </summary>
     Private Sub SetImageSizeAll()
-        Dim locTmp As Point
 
         pbLoadImageAll.SizeMode = PictureBoxSizeMode.AutoSize
         If pbLoadImageAll.Image.Width > Panel2.Width OrElse pbLoadImageAll.Image.Height > Panel2.Height Then
@@ -568,8 +567,7 @@ Partial Public Class LoadImageForm
         Else
             pbLoadImageAll.SizeMode = PictureBoxSizeMode.Normal
 
-            locTmp = New Point((Panel2.Width - pbLoadImageAll.Image.Width) / 2, (Panel2.Height - pbLoadImageAll.Image.Height) / 2)
-            pbLoadImageAll.Location = locTmp
+            pbLoadImageAll.Location = New Point((Panel2.Width - pbLoadImageAll.Image.Width) / 2, (Panel2.Height - pbLoadImageAll.Image.Height) / 2)
             pbLoadImageAll.Width = pbLoadImageAll.Image.Width
             pbLoadImageAll.Height = pbLoadImageAll.Image.Height
         End If
@@ -755,8 +753,7 @@ Partial Public Class LoadImageForm
                         End Select
                         ' For a multi-frame image such as an animated GIF, this makes frame 0 the
                         ' one DrawImage reads.
-                        Dim fd As New System.Drawing.Imaging.FrameDimension(bmpLoadImage.FrameDimensionsList(0))
-                        Me.bmpLoadImage.SelectActiveFrame(fd, 0)
+                        Me.bmpLoadImage.SelectActiveFrame(New System.Drawing.Imaging.FrameDimension(bmpLoadImage.FrameDimensionsList(0)), 0)
                         ' The frame's inner square (frame size minus two line widths) lies within
                         ' the image on both axes, so a straight crop is taken. The frame sits in
                         ' pbLoadImage, which paints the image shifted by the scroll values. Scroll
@@ -1955,8 +1952,6 @@ Partial Public Class LoadImageForm
     Private Sub mpFrame1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles mpFrame1.MouseMove
 
         Dim tpt As Point
-        Dim tpmkL As Point
-        Dim tpmkS As Point
         If mpFrame1.Draging = True AndAlso _
                     Not Me.bmpLoadImage Is Nothing Then
 
@@ -2006,12 +2001,10 @@ Partial Public Class LoadImageForm
 
             ' mpFrame (in Panel2) and mpFrame1 (in pbLoadImage) are kept on the same spot:
             ' mpFrame's position is pbLoadImage's position plus mpFrame1's.
-            tpmkS = New Point(pbLoadImage.Left + tpt.X, _
+            mpFrame.Location = New Point(pbLoadImage.Left + tpt.X, _
                               pbLoadImage.Top + tpt.Y)
-            mpFrame.Location = tpmkS
 
-            tpmkL = New Point(tpt.X, tpt.Y)
-            mpFrame1.Location = tpmkL
+            mpFrame1.Location = New Point(tpt.X, tpt.Y)
 
             Panel2.Invalidate(New Rectangle(pbLoadImage.Left + tpt.X, _
                                 pbLoadImage.Top + tpt.Y, _
@@ -2039,8 +2032,6 @@ Partial Public Class LoadImageForm
 
     Private Sub mpFrame_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles mpFrame.MouseMove
         Dim tpt As Point
-        Dim tp1 As Point
-        Dim tpmk1 As Point
         ' Same clamping as mpFrame1_MouseMove but in Panel2 coordinates, shifted by
         ' pbLoadImage.Left/Top. mpFrame1 then gets the matching position relative to pbLoadImage.
         If mpFrame.Draging = True AndAlso _
@@ -2083,11 +2074,9 @@ Partial Public Class LoadImageForm
                 End If
             End If
 
-            tpmk1 = New Point(tpt.X - pbLoadImage.Left, tpt.Y - pbLoadImage.Top)
-            mpFrame1.Location = tpmk1
+            mpFrame1.Location = New Point(tpt.X - pbLoadImage.Left, tpt.Y - pbLoadImage.Top)
 
-            tp1 = New Point(tpt.X, tpt.Y)
-            mpFrame.Location = tp1
+            mpFrame.Location = New Point(tpt.X, tpt.Y)
 
             mpFrame.Refresh()
 
