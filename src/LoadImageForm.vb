@@ -1219,19 +1219,17 @@ Partial Public Class LoadImageForm
 
                             If aAve <> 0 Then
                                 clrArray((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = _
-                                                            CType(Color.FromArgb(CType(aAve, Byte), _
+                                                            Color.FromArgb(CType(aAve, Byte), _
                                                                                     CType(rAve, Byte), _
                                                                                     CType(gAve, Byte), _
-                                                                                    CType(bAve, Byte)), _
-                                                                    System.Drawing.Color)
+                                                                                    CType(bAve, Byte))
                                 mask((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = 0
                             Else
                                 clrArray((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = _
-                                                            CType(Color.FromArgb(CType(aAve, Byte), _
+                                                            Color.FromArgb(CType(aAve, Byte), _
                                                                                 CType(rAve, Byte), _
                                                                                 CType(gAve, Byte), _
-                                                                                CType(bAve, Byte)), _
-                                                                System.Drawing.Color)
+                                                                                CType(bAve, Byte))
                                 mask((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = 1
                             End If
 
@@ -1247,8 +1245,7 @@ Partial Public Class LoadImageForm
                             End If
                         Else
                             clrArray((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = _
-                                            CType(Color.FromArgb(0, 0, 0, 0), _
-                                                    System.Drawing.Color)
+                                            Color.FromArgb(0, 0, 0, 0)
                             mask((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = 1
                         End If
 
@@ -1267,8 +1264,7 @@ Partial Public Class LoadImageForm
                 Else
                     For j = 0 To Me.intIconWidth - 1
                         clrArray((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = _
-                                            CType(Color.FromArgb(0, 0, 0, 0), _
-                                                    System.Drawing.Color)
+                                            Color.FromArgb(0, 0, 0, 0)
                         mask((Me.intIconHeight - (i + 1)) * Me.intIconWidth + j) = 1
                     Next
 
@@ -1443,11 +1439,10 @@ Partial Public Class LoadImageForm
 
                             If aAve > 0 Then
                                 clrArray((IconSize.Height - (i + 1)) * IconSize.Width + j) = _
-                                                            CType(Color.FromArgb(CType(aAve, Byte), _
+                                                            Color.FromArgb(CType(aAve, Byte), _
                                                                                     CType(rAve, Byte), _
                                                                                     CType(gAve, Byte), _
-                                                                                    CType(bAve, Byte)), _
-                                                                    System.Drawing.Color)
+                                                                                    CType(bAve, Byte))
                                 mask((IconSize.Height - (i + 1)) * IconSize.Width + j) = 0
                             Else
                                 clrArray((IconSize.Height - (i + 1)) * IconSize.Width + j) = _
@@ -1585,7 +1580,7 @@ Partial Public Class LoadImageForm
             ' column back leaves only the rows flipped (bottom-up order). Example for 2×2: the
             ' top-left pixel (j = 0) gives idx 3 and idxC 2, the start of the last row.
             idxW = idx \ bmpdata.Width
-            idxC = CType(idxW * bmpdata.Width + (bmpdata.Width - 1 - idx Mod bmpdata.Width), Integer)
+            idxC = idxW * bmpdata.Width + (bmpdata.Width - 1 - idx Mod bmpdata.Width)
 
             ' Format32bppArgb lies in memory as B, G, R, A, hence offsets 0, 1, 2 and 3.
             alpha = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 3)
@@ -1602,9 +1597,9 @@ Partial Public Class LoadImageForm
                 intBlue = blue
                 ' One key per RGB triple, e.g. "255,000,128". Alpha is not part of the key, so
                 ' colours differing only in alpha share an index.
-                ColorIndx = CStr(String.Format("{0:d3}", intRed)) & "," & _
-                            CStr(String.Format("{0:d3}", intGreen)) & "," & _
-                            CStr(String.Format("{0:d3}", intBlue))
+                ColorIndx = String.Format("{0:d3}", intRed) & "," & _
+                            String.Format("{0:d3}", intGreen) & "," & _
+                            String.Format("{0:d3}", intBlue)
 
                 If IndxColor.Contains(ColorIndx) = False Then
                     idx = 0
@@ -1686,9 +1681,9 @@ Partial Public Class LoadImageForm
                 blue = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 0)
                 green = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 1)
                 red = System.Runtime.InteropServices.Marshal.ReadByte(bmpdata.Scan0, j + 2)
-                ColorIndx_str = CStr(String.Format("{0:d3}", red)) & "," & _
-                            CStr(String.Format("{0:d3}", green)) & "," & _
-                            CStr(String.Format("{0:d3}", blue))
+                ColorIndx_str = String.Format("{0:d3}", red) & "," & _
+                            String.Format("{0:d3}", green) & "," & _
+                            String.Format("{0:d3}", blue)
                 If ColorIndx.Contains(ColorIndx_str) = True Then
                     clrArray(idxW) = CType(CInt(ColorIndx.Item(ColorIndx_str)), Byte)
                     mask(idxW) = 0
