@@ -72,7 +72,7 @@ Friend Class ColorPaletteArray
     Friend Function getPalette() As stcPalette()
         Return backcolorarray_
     End Function
-    Friend Sub setPalette(ByVal value() As stcPalette, ByVal sno As Integer)
+    Friend Sub setPalette(ByVal value() As stcPalette, ByVal selectNo As Integer)
         If IsNothing(value) = False Then
             HavePalette = True
             backcolorarray_ = Nothing
@@ -81,7 +81,7 @@ Friend Class ColorPaletteArray
             ' and -1 means none.
             palettecount_ = UBound(value)
             ' Passing False skips erasing the outline of the previously selected swatch.
-            SelectPalette(sno, False)
+            SelectPalette(selectNo, False)
         End If
     End Sub
 
@@ -176,20 +176,20 @@ Friend Class ColorPaletteArray
 
     Friend ReadOnly Property SelectPaletteColor
         Get
-            Dim reserved As Integer
+            Dim alpha As Integer
             ' The reserved field is used as alpha only when SupportsAlpha is set; otherwise
             ' colours are drawn opaque.
             If SupportsAlpha Then
-                reserved = backcolorarray_(selectpaletteno_).reserved
+                alpha = backcolorarray_(selectpaletteno_).reserved
             Else
-                reserved = 255
+                alpha = 255
             End If
-            Return Color.FromArgb(reserved, backcolorarray_(selectpaletteno_).Red, backcolorarray_(selectpaletteno_).Green, backcolorarray_(selectpaletteno_).Blue)
+            Return Color.FromArgb(alpha, backcolorarray_(selectpaletteno_).Red, backcolorarray_(selectpaletteno_).Green, backcolorarray_(selectpaletteno_).Blue)
         End Get
     End Property
-    Friend Sub setSelectPaletteColor(ByVal value As Integer, ByVal value2 As stcPalette)
-        BackColorArray(value) = value2
-        SelectPalette(value, False)
+    Friend Sub setSelectPaletteColor(ByVal paletteNo As Integer, ByVal paletteColor As stcPalette)
+        BackColorArray(paletteNo) = paletteColor
+        SelectPalette(paletteNo, False)
     End Sub
 
     Public Sub New()
@@ -205,10 +205,10 @@ Friend Class ColorPaletteArray
     End Sub
 
     Public Sub init(ByVal pltColors_() As stcPalette)
-        Dim pnlno As Integer
+        Dim swatchNo As Integer
 
         ' Positions are always built for 256 swatches, so a palette must not go past index 255.
-        Dim pltno As Integer = 255
+        Dim lastSwatchNo As Integer = 255
         Me.BackColor = SystemColors.Control
 
         SelectPaletteNo = 0
@@ -225,16 +225,16 @@ Friend Class ColorPaletteArray
             HavePalette = True
         End If
 
-        ReDim locationarray_(pltno)
-        ReDim sizearray_(pltno)
+        ReDim locationarray_(lastSwatchNo)
+        ReDim sizearray_(lastSwatchNo)
 
-        For pnlno = 0 To pltno
+        For swatchNo = 0 To lastSwatchNo
             ' Swatch 17 lands at X = 1*13+8 = 21 and Y = 1*13+8 = 21.
-            locationarray_(pnlno).X = (pnlno Mod 16) * 13 + 8
+            locationarray_(swatchNo).X = (swatchNo Mod 16) * 13 + 8
             ' For non-negative indexes, Int of the division equals integer division by 16.
-            locationarray_(pnlno).Y = Int(pnlno / 16) * 13 + 8
+            locationarray_(swatchNo).Y = Int(swatchNo / 16) * 13 + 8
             ' Only Width and Height are read from SizeArray. Positions come from LocationArray.
-            sizearray_(pnlno).Size = New Size(10, 10)
+            sizearray_(swatchNo).Size = New Size(10, 10)
         Next
 
 
@@ -263,7 +263,7 @@ Friend Class ColorPaletteArray
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim i As Integer
         Dim stdrect As Rectangle
-        Dim reserved As Integer
+        Dim alpha As Integer
 
         MyBase.OnPaint(e)
 
@@ -288,11 +288,11 @@ Friend Class ColorPaletteArray
                 e.Graphics.DrawRectangle(pn, stdrect)
 
                 If SupportsAlpha Then
-                    reserved = BackColorArray(PrevPaletteNo).reserved
+                    alpha = BackColorArray(PrevPaletteNo).reserved
                 Else
-                    reserved = 255
+                    alpha = 255
                 End If
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(reserved, BackColorArray(PrevPaletteNo).Red, BackColorArray(PrevPaletteNo).Green, BackColorArray(PrevPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
+                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(alpha, BackColorArray(PrevPaletteNo).Red, BackColorArray(PrevPaletteNo).Green, BackColorArray(PrevPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
                 e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 0, 0, 0)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(PrevPaletteNo).Width, SizeArray(PrevPaletteNo).Height)
             ElseIf SelectChange AndAlso boOneSwatch Then
                 stdrect = New Rectangle( _
@@ -305,12 +305,12 @@ Friend Class ColorPaletteArray
                 e.Graphics.DrawRectangle(pn, stdrect)
 
                 If SupportsAlpha Then
-                    reserved = BackColorArray(SelectPaletteNo).reserved
+                    alpha = BackColorArray(SelectPaletteNo).reserved
                 Else
-                    reserved = 255
+                    alpha = 255
 
                 End If
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(reserved, BackColorArray(SelectPaletteNo).Red, BackColorArray(SelectPaletteNo).Green, BackColorArray(SelectPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(SelectPaletteNo).Width, SizeArray(SelectPaletteNo).Height)
+                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(alpha, BackColorArray(SelectPaletteNo).Red, BackColorArray(SelectPaletteNo).Green, BackColorArray(SelectPaletteNo).Blue)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(SelectPaletteNo).Width, SizeArray(SelectPaletteNo).Height)
                 e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 0, 0, 0)), e.ClipRectangle.X + 2, e.ClipRectangle.Y + 2, SizeArray(SelectPaletteNo).Width, SizeArray(SelectPaletteNo).Height)
             Else
                 ' Full redraw: clear, outline the selected swatch, then draw every swatch up to
@@ -330,11 +330,11 @@ Friend Class ColorPaletteArray
 
                 For i = 0 To PaletteCount
                     If SupportsAlpha Then
-                        reserved = getPalette()(i).reserved
+                        alpha = getPalette()(i).reserved
                     Else
-                        reserved = 255
+                        alpha = 255
                     End If
-                    Using br As New SolidBrush(Color.FromArgb(reserved, getPalette()(i).Red, getPalette()(i).Green, getPalette()(i).Blue)), pnb As New Pen(Color.FromArgb(255, 0, 0, 0))
+                    Using br As New SolidBrush(Color.FromArgb(alpha, getPalette()(i).Red, getPalette()(i).Green, getPalette()(i).Blue)), pnb As New Pen(Color.FromArgb(255, 0, 0, 0))
                         e.Graphics.FillRectangle(br, LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
                         e.Graphics.DrawRectangle(pnb, LocationArray(i).X, LocationArray(i).Y, SizeArray(i).Width, SizeArray(i).Height)
                     End Using

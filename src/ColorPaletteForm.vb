@@ -133,30 +133,30 @@ Public Class ColorPaletteForm
     End Sub
     Friend Function getPaletteColor(ByVal paletteno As Byte) As Color
         Dim ret As Color
-        Dim reserveded As Integer = 255
+        Dim alpha As Integer = 255
         ' Mirrors setPaletteColor: the reserved byte is read as alpha only when alpha is
         ' supported.
         If MyPalette1.SupportsAlpha = True Then
-            reserveded = MyPalette1.getPaletteColorArray(paletteno).reserved
+            alpha = MyPalette1.getPaletteColorArray(paletteno).reserved
         End If
-        ret = FromArgb(reserveded, MyPalette1.getPaletteColorArray(paletteno).Red, MyPalette1.getPaletteColorArray(paletteno).Green, MyPalette1.getPaletteColorArray(paletteno).Blue)
+        ret = FromArgb(alpha, MyPalette1.getPaletteColorArray(paletteno).Red, MyPalette1.getPaletteColorArray(paletteno).Green, MyPalette1.getPaletteColorArray(paletteno).Blue)
         Return ret
     End Function
     Friend Sub setPaletteColor(ByVal paletteno As Byte, ByVal clr As Color)
-        Dim pltcar As New stcPalette()
-        Dim reservedval As Byte = 255
+        Dim entry As New stcPalette()
+        Dim alpha As Byte = 255
         ' Alpha is stored in the reserved byte only when the palette supports it; otherwise the
         ' entry is written as opaque 255.
         If MyPalette1.SupportsAlpha = True Then
-            reservedval = clr.A
+            alpha = clr.A
         End If
-        With pltcar
-            .reserved = reservedval ' A value (Alpha)
+        With entry
+            .reserved = alpha ' A value (Alpha)
             .Red = clr.R
             .Green = clr.G
             .Blue = clr.B
         End With
-        MyPalette1.setPaletteColorArray(paletteno, pltcar)
+        MyPalette1.setPaletteColorArray(paletteno, entry)
         ' The flag is true only for this forced repaint.
         MyPalette1.SelectChange = True
         MyPalette1.forcePaint()
