@@ -30,7 +30,7 @@ Public Class ColorPaletteForm
     Friend Sub selectColorPalette(ByVal bytPaletteNo As Byte)
         If boPalette = True Then
             ' Ignored while a true-colour icon shows the colour picture.
-            MyPalette1.SelectPalette(Int(CShort(bytPaletteNo)), True)
+            MyPalette1.SelectPalette(bytPaletteNo, True)
         End If
     End Sub
     Friend Sub ChangePalette(ByRef frmIconForm As IconForm, Optional ByVal boIconRefresh As Boolean = True)
@@ -58,8 +58,7 @@ Public Class ColorPaletteForm
                 ' reserved byte never acts as transparency.
                 If MyPalette1.SupportsAlpha = False Then
                     Dim tmpretcolor As Color = MyPalette1.SelectPaletteColor
-                    Dim a As Color = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
-                    ret = a
+                    ret = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
                 Else
                     ret = MyPalette1.SelectPaletteColor
                 End If
@@ -167,8 +166,7 @@ Public Class ColorPaletteForm
         Dim ret As Color
         If MyPalette1.SupportsAlpha = False Then
             Dim tmpretcolor As Color = MyPalette1.SelectPaletteColor
-            Dim a As Color = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
-            ret = a
+            ret = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
         Else
             ret = MyPalette1.SelectPaletteColor
         End If

@@ -25,8 +25,7 @@ Public Class MyListPictureBox
 
         Dim brushData As New SolidBrush(BackColor)
 
-        Dim ret1 As New Rectangle(0, 0, Me.Width, Me.Height)
-        GR.FillRectangle(brushData, ret1)
+        GR.FillRectangle(brushData, New Rectangle(0, 0, Me.Width, Me.Height))
         Dim ret2 As Rectangle
         If Not Image Is Nothing Then
             If Me.Width >= Image.Width AndAlso Me.Height >= Image.Height Then

@@ -27,8 +27,7 @@ Public Class MyPanel
     Friend Sub CallMouseUp(ByVal tmpx As Integer, ByVal tmpy As Integer)
         ' This raises a synthetic left-button release at the given point, with one click and no
         ' wheel movement.
-        Dim me2 As New MouseEventArgs(MouseButtons.Left, 1, tmpx, tmpy, 0)
-        OnMouseUp(me2)
+        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, tmpx, tmpy, 0))
     End Sub
 #End Region
 #Region " 描画のCall "

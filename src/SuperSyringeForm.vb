@@ -74,7 +74,7 @@ Partial Class SuperSyringeForm
                             ' Without alpha support the alpha is forced to 255: (128, 10, 20, 30)
                             ' becomes (255, 10, 20, 30).
                             With CType(sender, MyPicturebox)
-                                Me.frmCurrentColorForm.Color_Change(Color.FromArgb(255, CInt(.BackColor.R), CInt(.BackColor.G), CInt(.BackColor.B)), True, True)
+                                Me.frmCurrentColorForm.Color_Change(Color.FromArgb(255, .BackColor.R, .BackColor.G, .BackColor.B), True, True)
                             End With
                         End If
                         .RedoUndo()
