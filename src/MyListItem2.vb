@@ -2,8 +2,8 @@ Imports System.Drawing.Drawing2D
 Public Class MyListItem2
 
     Inherits System.Windows.Forms.UserControl
-    Dim MyPictureboxes() As MyListPicture
-    Dim MaxNo As Integer = 0
+    Dim Pictures() As MyListPicture
+    Dim PictureCount As Integer = 0
     Private flowdirection_ As FlowDirection
     Private flppadding_ As Padding
     Dim selectoption_ As enmSelectOption = enmSelectOption.One
@@ -37,15 +37,15 @@ Public Class MyListItem2
         End Set
     End Property
     Friend Sub AddPicture(ByVal bmpPic As Bitmap)
-        ' MaxNo is the item count, and the array grows by one slot per call.
-        MaxNo = MaxNo + 1
-        ReDim Preserve MyPictureboxes(MaxNo - 1)
+        ' PictureCount is the item count, and the array grows by one slot per call.
+        PictureCount = PictureCount + 1
+        ReDim Preserve Pictures(PictureCount - 1)
         ' Each picture's index always equals its array slot, because clicks report this index back
         ' and SelectItem uses it to address the array.
-        MyPictureboxes(MaxNo - 1) = New MyListPicture(Me, MaxNo - 1)
-        MyPictureboxes(MaxNo - 1).SetImage(bmpPic)
-        MyPictureboxes(MaxNo - 1).index = MaxNo - 1
-        Me.FlowLayoutPanel1.Controls.Add(MyPictureboxes(MaxNo - 1))
+        Pictures(PictureCount - 1) = New MyListPicture(Me, PictureCount - 1)
+        Pictures(PictureCount - 1).SetImage(bmpPic)
+        Pictures(PictureCount - 1).index = PictureCount - 1
+        Me.FlowLayoutPanel1.Controls.Add(Pictures(PictureCount - 1))
     End Sub
     Friend Property SelectOption() As enmSelectOption
         Get
@@ -59,8 +59,8 @@ Public Class MyListItem2
         Get
             If SelectOption = enmSelectOption.One Then
                 Dim I As Integer
-                For I = 0 To UBound(Me.MyPictureboxes)
-                    If Me.MyPictureboxes(I).Selected Then
+                For I = 0 To UBound(Me.Pictures)
+                    If Me.Pictures(I).Selected Then
                         Return I
                     End If
                 Next
@@ -74,14 +74,14 @@ Public Class MyListItem2
     Friend Sub SelectItem(ByVal index As Integer, Optional ByVal boSelect As Boolean = True)
         If Me.selectoption_ = enmSelectOption.One Then
             Dim I As Integer = 0
-            For I = 0 To UBound(Me.MyPictureboxes)
-                Me.MyPictureboxes(I).Selected = False
+            For I = 0 To UBound(Me.Pictures)
+                Me.Pictures(I).Selected = False
             Next
             ' Clearing every picture first keeps at most one selected in single mode, whatever
             ' boSelect says.
-            Me.MyPictureboxes(index).Selected = True
+            Me.Pictures(index).Selected = True
         Else
-            Me.MyPictureboxes(index).Selected = boSelect
+            Me.Pictures(index).Selected = boSelect
         End If
     End Sub
     Friend Sub MyListItemClick(ByVal indx As Integer, ByVal selected As Boolean)
