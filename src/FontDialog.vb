@@ -59,14 +59,14 @@ Public Class FontDialog
         cmbFontName.ItemHeight = 20
         AddHandler cmbFontName.DrawItem, AddressOf ComboBox1_DrawItem
         '表示できる全フォントについて、
-        Dim ifc As New System.Drawing.Text.InstalledFontCollection
-        ' Only families with a Regular style are listed, because the font at 371 and a preview
+        Dim installedFonts As New System.Drawing.Text.InstalledFontCollection
+        ' Only families with a Regular style are listed, because the default font and a preview
         ' with no box ticked both ask for Regular.
-        For Each ffy As FontFamily In ifc.Families
+        For Each family As FontFamily In installedFonts.Families
             '標準スタイルがあれば、
-            If ffy.IsStyleAvailable(FontStyle.Regular) Then
+            If family.IsStyleAvailable(FontStyle.Regular) Then
                 'コンボボックスに登録する
-                Me.cmbFontName.Items.Add(ffy.Name)
+                Me.cmbFontName.Items.Add(family.Name)
             End If
         Next
         If cmbFontName.Items.Contains("ＭＳ ゴシック") Then
@@ -124,8 +124,8 @@ Public Class FontDialog
         ' 描画されるアイテムを含むコンボボックス
         Dim combo As ComboBox = CType(sender, ComboBox)
         ' 新しいフォントの生成
-        Dim fnt0 As System.Drawing.Font
-        Dim fnt1 As System.Drawing.Font
+        Dim nameFont As System.Drawing.Font
+        Dim sampleFont As System.Drawing.Font
         '選択中のアイテムの文字列を取得する
         Dim itemText As String
         ' Index is -1 when the edit area draws with no item, so the combo's own text is used
@@ -136,53 +136,53 @@ Public Class FontDialog
             itemText = combo.Text
         End If
         ' 新しいフォント
-        fnt0 = New Font("ＭＳ Ｐゴシック", combo.Font.Size)
-        fnt1 = New Font(itemText, combo.Font.Size)
+        nameFont = New Font("ＭＳ Ｐゴシック", combo.Font.Size)
+        sampleFont = New Font(itemText, combo.Font.Size)
         ' 新しいブラシを作成
         Dim myBrush As Object = New System.Drawing.SolidBrush(Color.Black)
         'ＭＳ Ｐゴシック表示の幅を覚えておく
-        Dim width0 As Single = e.Graphics.MeasureString(itemText, fnt0).Width
+        Dim nameWidth As Single = e.Graphics.MeasureString(itemText, nameFont).Width
         ' テキストを描画するY位置を計算
-        Dim Height0 As Single = (e.Bounds.Height - e.Graphics.MeasureString(itemText, fnt0).Height) / 2
+        Dim nameOffsetY As Single = (e.Bounds.Height - e.Graphics.MeasureString(itemText, nameFont).Height) / 2
         ' Each part is centred on its own. With a 20 px row and 12 px text the offset is (20 - 12)
         ' / 2 = 4.
-        Dim Height1 As Single = (e.Bounds.Height - e.Graphics.MeasureString("(Aaあぁアァ亜宇)", fnt1).Height) / 2
+        Dim sampleOffsetY As Single = (e.Bounds.Height - e.Graphics.MeasureString("(Aaあぁアァ亜宇)", sampleFont).Height) / 2
         ' テキストを描画
-        e.Graphics.DrawString(itemText, fnt0, myBrush, e.Bounds.X, e.Bounds.Y + Height0)
+        e.Graphics.DrawString(itemText, nameFont, myBrush, e.Bounds.X, e.Bounds.Y + nameOffsetY)
         ' The sample starts where the name measured in the fixed face ends, so the two do not
         ' overlap.
-        e.Graphics.DrawString("(Aaあぁアァ亜宇)", fnt1, myBrush, e.Bounds.X + width0, e.Bounds.Y + Height1)
+        e.Graphics.DrawString("(Aaあぁアァ亜宇)", sampleFont, myBrush, e.Bounds.X + nameWidth, e.Bounds.Y + sampleOffsetY)
         ' リソースを削放
-        fnt0.Dispose()
-        fnt1.Dispose()
+        nameFont.Dispose()
+        sampleFont.Dispose()
         myBrush.Dispose()
         ' フォーカスの枠を描画する
         e.DrawFocusRectangle()
     End Sub
     ' フォント選択可能なスタイルチェンジ
     Private Sub FontNameChange()
-        Dim ff_ As New System.Drawing.FontFamily(cmbFontName.Text)
-        If ff_.IsStyleAvailable(FontStyle.Bold) Then
+        Dim family As New System.Drawing.FontFamily(cmbFontName.Text)
+        If family.IsStyleAvailable(FontStyle.Bold) Then
             chkBold.Enabled = True
         Else
             chkBold.Enabled = False
         End If
-        If ff_.IsStyleAvailable(FontStyle.Italic) Then
+        If family.IsStyleAvailable(FontStyle.Italic) Then
             chkItalic.Enabled = True
         Else
             chkItalic.Enabled = False
         End If
-        If ff_.IsStyleAvailable(FontStyle.Strikeout) Then
+        If family.IsStyleAvailable(FontStyle.Strikeout) Then
             chkStrikeout.Enabled = True
         Else
             chkStrikeout.Enabled = False
         End If
-        If ff_.IsStyleAvailable(FontStyle.Underline) Then
+        If family.IsStyleAvailable(FontStyle.Underline) Then
             chkUnderLine.Enabled = True
         Else
             chkUnderLine.Enabled = False
         End If
-        ff_.Dispose()
+        family.Dispose()
     End Sub
     ' フォントスタイルを変えた時にプレビューを更新
     Private Sub ElementChange()
