@@ -57,8 +57,8 @@ Public Class ColorPaletteForm
                 ' Without alpha support, the palette's colour is forced opaque (alpha 255) so the
                 ' reserved byte never acts as transparency.
                 If MyPalette1.SupportsAlpha = False Then
-                    Dim tmpretcolor As Color = MyPalette1.SelectPaletteColor
-                    ret = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
+                    Dim paletteColor As Color = MyPalette1.SelectPaletteColor
+                    ret = FromArgb(255, paletteColor.R, paletteColor.G, paletteColor.B)
                 Else
                     ret = MyPalette1.SelectPaletteColor
                 End If
@@ -165,8 +165,8 @@ Public Class ColorPaletteForm
 
         Dim ret As Color
         If MyPalette1.SupportsAlpha = False Then
-            Dim tmpretcolor As Color = MyPalette1.SelectPaletteColor
-            ret = FromArgb(255, tmpretcolor.R, tmpretcolor.G, tmpretcolor.B)
+            Dim paletteColor As Color = MyPalette1.SelectPaletteColor
+            ret = FromArgb(255, paletteColor.R, paletteColor.G, paletteColor.B)
         Else
             ret = MyPalette1.SelectPaletteColor
         End If

@@ -23,7 +23,7 @@ Public Class FilenameSetup
 
     Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         Try
-            Dim FileName As String
+            Dim selectedPath As String
             Dim extension As String
 
             'ファイルフィルタの設定
@@ -34,10 +34,10 @@ Public Class FilenameSetup
             Changed = False
 
             If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
-                FileName = OpenFileDialog1.FileName
+                selectedPath = OpenFileDialog1.FileName
                 ' Takes the last three characters, e.g. "C:\x.plt" has length 8, so Mid(…, 6, 3)
                 ' gives "plt".
-                extension = Mid(FileName, Len(FileName) - 2, 3)
+                extension = Mid(selectedPath, Len(selectedPath) - 2, 3)
                 ' UCase makes the check case-insensitive. Exit Try still runs Finally.
                 If UCase(extension) <> "PLT" Then
                     MessageBox.Show("*.pltファイルを指定して下さい。", "インフォメーション", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -46,9 +46,9 @@ Public Class FilenameSetup
 
                 Dim fi As IO.FileInfo
                 '存在をチェック
-                fi = My.Computer.FileSystem.GetFileInfo(FileName)
+                fi = My.Computer.FileSystem.GetFileInfo(selectedPath)
                 If fi IsNot Nothing Then
-                    TextBox1.Text = FileName
+                    TextBox1.Text = selectedPath
                     Changed = True
                 End If
 

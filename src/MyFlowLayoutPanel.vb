@@ -6,7 +6,7 @@ Public Class MyFlowLayoutPanel
     Inherits UserControl
 
     Friend WithEvents FlowLayoutPanel1 As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True}
-    Private selectedindex_ As String
+    Private selectedkey_ As String
 
     Public Event ItemClick(ByVal keyname As String)
 
@@ -17,10 +17,10 @@ Public Class MyFlowLayoutPanel
     ''' <summary>The key of the selected item.</summary>
     Public Property SelectedIndex As String
         Get
-            Return selectedindex_
+            Return selectedkey_
         End Get
         Set(ByVal value As String)
-            selectedindex_ = value
+            selectedkey_ = value
             For Each c As Control In FlowLayoutPanel1.Controls
                 If TypeOf c Is MyListItem Then DirectCast(c, MyListItem).Selected = (c.Name = value)
             Next

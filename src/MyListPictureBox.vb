@@ -26,17 +26,17 @@ Public Class MyListPictureBox
         Dim brushData As New SolidBrush(BackColor)
 
         GR.FillRectangle(brushData, New Rectangle(0, 0, Me.Width, Me.Height))
-        Dim ret2 As Rectangle
+        Dim imageRect As Rectangle
         If Not Image Is Nothing Then
             If Me.Width >= Image.Width AndAlso Me.Height >= Image.Height Then
-                ret2 = New Rectangle(CInt((Me.Width - Image.Width) / 2), _
+                imageRect = New Rectangle(CInt((Me.Width - Image.Width) / 2), _
                                      CInt((Me.Height - Image.Height) / 2), _
                                      Image.Width, _
                                      Image.Height)
-                e.Graphics.DrawImage(Image, ret2)
+                e.Graphics.DrawImage(Image, imageRect)
             Else
-                ret2 = New Rectangle(0, 0, Me.Width, Me.Height)
-                e.Graphics.DrawImage(Image, ret2, 0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel)
+                imageRect = New Rectangle(0, 0, Me.Width, Me.Height)
+                e.Graphics.DrawImage(Image, imageRect, 0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel)
 
             End If
         End If

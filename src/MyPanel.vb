@@ -24,16 +24,16 @@ Public Class MyPanel
     End Sub
 #End Region
 #Region " マウスアップのCall "
-    Friend Sub CallMouseUp(ByVal tmpx As Integer, ByVal tmpy As Integer)
+    Friend Sub CallMouseUp(ByVal x As Integer, ByVal y As Integer)
         ' This raises a synthetic left-button release at the given point, with one click and no
         ' wheel movement.
-        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, tmpx, tmpy, 0))
+        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
 #End Region
 #Region " 描画のCall "
-    Friend Sub CallPaint(ByVal wkrect As Rectangle)
+    Friend Sub CallPaint(ByVal clipRect As Rectangle)
         ' This paints immediately through OnPaint instead of waiting for a paint message.
-        Dim pe As New PaintEventArgs(CreateGraphics, wkrect)
+        Dim pe As New PaintEventArgs(CreateGraphics, clipRect)
 
         OnPaint(pe)
         pe.Graphics.Dispose()

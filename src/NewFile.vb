@@ -19,12 +19,12 @@ Friend Class NewFile
     ''' Load writes to clsFileFormat, so the form must be built through this overload; the
     ''' parameterless one leaves it Nothing.
     ''' </summary>
-    Public Sub New(ByVal param As clsFileFormat)
+    Public Sub New(ByVal fileFormat As clsFileFormat)
         InitializeComponent()
 
         clsFileFormat = New clsFileFormat()
 
-        clsFileFormat = param
+        clsFileFormat = fileFormat
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
     End Sub

@@ -5,19 +5,19 @@ Public Class PreviewForm
     ''' Clears the previous image and, unless the saved bounds hold -1000, restores the saved
     ''' position and size.
     ''' </summary>
-    Friend Sub Init(ByVal wkrect As Rectangle)
+    Friend Sub Init(ByVal savedBounds As Rectangle)
         MyPictureboxP1.Anchor = AnchorStyles.None
         Panel1.AutoScroll = False
         If MyPictureboxP1.Image IsNot Nothing Then
             MyPictureboxP1.Image.Dispose()
             MyPictureboxP1.Image = Nothing
         End If
-        If wkrect.Left <> -1000 AndAlso wkrect.Width <> -1000 Then
+        If savedBounds.Left <> -1000 AndAlso savedBounds.Width <> -1000 Then
             ' Without Manual, Windows chooses the start position and ignores the location set
             ' here.
             StartPosition = FormStartPosition.Manual
-            Me.Location = New Point(wkrect.Left, wkrect.Top)
-            Me.Size = New Point(wkrect.Width, wkrect.Height)
+            Me.Location = New Point(savedBounds.Left, savedBounds.Top)
+            Me.Size = New Point(savedBounds.Width, savedBounds.Height)
         End If
     End Sub
 
