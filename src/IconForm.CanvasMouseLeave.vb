@@ -10,7 +10,7 @@ Partial Class IconForm
         PreviousDrawPoint.Y = -1
 
 
-        ' 1 resets the main window's painting tool to its default.
+        ' Resets the main window's painting tool to its default.
         MainForm.CmdPaintTool = Module1.BaseEnum.PaintTool.PaintTool
 
         lblCoordinates.Text = "         "

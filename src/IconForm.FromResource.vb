@@ -741,9 +741,8 @@ Partial Friend Class IconForm
     ''' <summary>
     ''' True when resourceSize holds a 40-byte header, the palette, and the colour and mask rows,
     ''' with both strides rounded up to 4 bytes. Long arithmetic keeps large sizes from overflowing.
-    ''' For example, width 32, height 64 at 4 bits: 16 rows of stride ((128 + 31) \ 32) * 4 = 16,
-    ''' wait, 32 rows, colour stride 16, mask stride 4, palette 64, so 40 + 64 + 512 + 128 = 744
-    ''' bytes.
+    ''' For example, width 32, height 64 at 4 bits: 32 rows, colour stride ((128 + 31) \ 32) * 4 = 16,
+    ''' mask stride 4, palette 64, so 40 + 64 + 512 + 128 = 744 bytes.
     ''' </summary>
     Private Shared Function DibDataFits(ByVal width As Integer, ByVal height As Integer, ByVal bitCount As Integer, ByVal resourceSize As Integer) As Boolean
         ' Zero or negative sizes never fit.
