@@ -109,10 +109,10 @@ Partial Friend Class IconForm
 
                 ' The bit depth of a PNG image comes from the directory entry (iri.unknown4), not
                 ' from the PNG data.
-                .IHReserved3 = iri.unknown4
+                .IHBitCount = iri.unknown4
                 ' This picks the label suffix in Module1.strIconFormatText: 1, 4, 8 and 24 bits
                 ' map to 0 through 3, and anything else maps to 4.
-                Select Case .IHReserved3
+                Select Case .IHBitCount
 
                     Case 1
                         intColorIndex = 0
@@ -138,7 +138,7 @@ Partial Friend Class IconForm
                     End If
                 End If
 
-                Select Case .IHReserved3
+                Select Case .IHBitCount
 
                     Case 1, 4, 8
 
@@ -165,7 +165,7 @@ Partial Friend Class IconForm
                         bmpPng.UnlockBits(bmData)
                         ' Only more than 256 distinct colours moves the image to 24-bit, whatever
                         ' the bit depth the directory entry gave.
-                        If colourKey.Count > 256 Then .IHReserved3 = 24
+                        If colourKey.Count > 256 Then .IHBitCount = 24
                 End Select
 
                 ' A directory byte of 0 stands for 256. If either side is 256, both are written as
@@ -183,7 +183,7 @@ Partial Friend Class IconForm
                 .BIWidth = bmpPng.Width
                 .BIHeight = bmpPng.Height * 2
                 .BIPlanes = 1
-                .BIBitCnts = .IHReserved3
+                .BIBitCnts = .IHBitCount
 
                 ' For example, 32×32 gives 1024 pixels, one colour entry and one mask entry each.
                 intIconSizeY = CInt(.BIHeight / 2)
@@ -191,11 +191,11 @@ Partial Friend Class IconForm
                 intIconImageSize = intIconSizeY * intIconSizeX
 
 
-                Select Case .IHReserved3
+                Select Case .IHBitCount
                     Case 1, 4, 8
 
                         .setIconColorSize((intIconImageSize), False)
-                        .setPaletteSize(2 ^ .IHReserved3 - 1)
+                        .setPaletteSize(2 ^ .IHBitCount - 1)
 
                         .setMaskDataSize(intIconImageSize)
 
@@ -236,7 +236,7 @@ Partial Friend Class IconForm
                         Next
                     ' 24 stays 24, and every other depth here is stored as 32-bit.
                     Case Else
-                        If .IHReserved3 = 24 Then
+                        If .IHBitCount = 24 Then
                             .BIBitCnts = 24
                         Else
                             .BIBitCnts = 32
@@ -259,7 +259,7 @@ Partial Friend Class IconForm
                 m.Close()
                 bmpPng.Dispose()
                 ' Only 32-bit images are flagged as carrying alpha.
-                If .IHReserved3 = 32 Then
+                If .IHBitCount = 32 Then
                     .SupportsAlpha = True
                 Else
                     .SupportsAlpha = False
@@ -284,7 +284,7 @@ Partial Friend Class IconForm
                 End If
                 .IHColorCnt = 0     'Number of colors in image (0 if >=8bpp)
                 .IHReserved1 = 0    'Reserved (must be 0) 
-                .IHReserved2 = 1    'Color Planes (must be 1) 
+                .IHPlanes = 1    'Color Planes (must be 1) 
                 .IHIcoDIBSize = iri.size    'How many bytes in this resource? 
                 ' 22 is the 6-byte icon file header plus one 16-byte directory entry, the place
                 ' where a single image's data begins.
@@ -331,7 +331,7 @@ Partial Friend Class IconForm
                     Case 32
 
                         .PngCompressed = False
-                        .IHReserved3 = .BIBitCnts
+                        .IHBitCount = .BIBitCnts
                         ' 32-bit rows need no padding. For 32×32: 40 + 4096 + 128 = 4264.
                         .IHIcoDIBSize = 40 + .BIHeight / 2 * .BIWidth * 4 + intMaskSize
                         .BIBitCnts = .BIBitCnts
@@ -340,7 +340,7 @@ Partial Friend Class IconForm
 
                     Case 24
                         .PngCompressed = False
-                        .IHReserved3 = 24
+                        .IHBitCount = 24
                         intByteImage = 0
                         ' For example, 10 pixels give 30 bytes, padded to 32.
                         intByteImage = .BIWidth * 3
@@ -352,7 +352,7 @@ Partial Friend Class IconForm
 
                     Case 8
                         .PngCompressed = False
-                        .IHReserved3 = 8
+                        .IHBitCount = 8
                         intByteImage = 0
                         intByteImage = .BIWidth
                         If intByteImage Mod 4 <> 0 Then intByteImage = intByteImage + (4 - (intByteImage Mod 4))
@@ -363,7 +363,7 @@ Partial Friend Class IconForm
 
                     Case 4
                         .PngCompressed = False
-                        .IHReserved3 = 4
+                        .IHBitCount = 4
                         intByteImage = 0
                         intByteImage = .BIWidth \ 2
                         If .BIWidth Mod 2 <> 0 Then intByteImage = intByteImage + 1
@@ -377,7 +377,7 @@ Partial Friend Class IconForm
                     ' DibDataFits and the reads below.
                     Case Else
                         .PngCompressed = False
-                        .IHReserved3 = 1
+                        .IHBitCount = 1
                         intByteImage = 0
                         intByteImage = .BIWidth \ 8
                         If .BIWidth Mod 8 <> 0 Then intByteImage = intByteImage + 1
@@ -461,7 +461,7 @@ Partial Friend Class IconForm
                             intOffset = intOffset + 1
                         Next i
                 End Select
-                If .IHReserved3 = 32 Then
+                If .IHBitCount = 32 Then
                     .SupportsAlpha = True
                 Else
                     .SupportsAlpha = False

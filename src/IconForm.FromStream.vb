@@ -39,12 +39,12 @@ Partial Friend Class IconForm
 				Dim col As New Collection
 				Dim bmpRect As New Rectangle(0, 0, bmpPic.Width, bmpPic.Height)
 				If IconEntry.BitCount = 1 OrElse IconEntry.BitCount = 4 OrElse IconEntry.BitCount = 8 OrElse IconEntry.BitCount = 24 OrElse IconEntry.BitCount = 32 Then
-					.IHReserved3 = IconEntry.BitCount
+					.IHBitCount = IconEntry.BitCount
 				Else
-					.IHReserved3 = 8
+					.IHBitCount = 8
 				End If
 				Dim formatTextIndex As Integer
-				Select Case .IHReserved3
+				Select Case .IHBitCount
 					Case 1
 						formatTextIndex = 0
 						
@@ -66,7 +66,7 @@ Partial Friend Class IconForm
 						GoTo Done
 					End If
 				End If
-				Select Case .IHReserved3
+				Select Case .IHBitCount
 					Case 1, 4, 8
 						Dim bmpdt As System.Drawing.Imaging.BitmapData = bmpPic.LockBits(bmpRect, ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
 						Dim bmparray As Integer = (bmpdt.Height * bmpdt.Stride)
@@ -94,23 +94,23 @@ Partial Friend Class IconForm
 							End If
 						Next
 						bmpPic.UnlockBits(bmpdt)
-						If col.Count > 256 Then .IHReserved3 = 32
+						If col.Count > 256 Then .IHBitCount = 32
 				End Select
 				.BISize = 40
 				.BIWidth = bmpPic.Width
 				.BIHeight = bmpPic.Height * 2
 				.BIPlanes = 1
-				.BIBitCnts = .IHReserved3
+				.BIBitCnts = .IHBitCount
 				Dim iconHeight As Integer
 				iconHeight = .BIHeight / 2
 				Dim iconWidth As Integer
 				iconWidth = .BIWidth
 				imgbytrd = iconHeight * iconWidth
-				Select Case .IHReserved3
+				Select Case .IHBitCount
 					Case 1, 4, 8
 						Dim pixcolor As Color
 						.setIconColorSize(imgbytrd, False)
-						.setPaletteSize((2 ^ .IHReserved3) - 1)
+						.setPaletteSize((2 ^ .IHBitCount) - 1)
 						'カラーパレットを作成。
 						.setMaskDataSize(imgbytrd)
 						Dim i As Integer
@@ -148,7 +148,7 @@ Partial Friend Class IconForm
 						Next
 					Case Else
 						Dim pixcolor As Color
-						If .IHReserved3 = 24 Then
+						If .IHBitCount = 24 Then
 							.BIBitCnts = 24
 						Else
 							.BIBitCnts = 32
@@ -172,7 +172,7 @@ Partial Friend Class IconForm
 				End Select
 				mems_pic.Close()
 				bmpPic.Dispose()
-				If .IHReserved3 = 32 Then
+				If .IHBitCount = 32 Then
 					.SupportsAlpha = True
 				Else
 					.SupportsAlpha = False
@@ -188,7 +188,7 @@ Partial Friend Class IconForm
 				End If
 				.IHColorCnt = 0
 				.IHReserved1 = 0
-				.IHReserved2 = 1
+				.IHPlanes = 1
 				.IHIcoDIBSize = IconEntry.BytesInRes
 				.IHIcoDIBOffset = 22
 				.BISize = hReader.ReadInt32
@@ -224,13 +224,13 @@ Partial Friend Class IconForm
 				Select Case .BIBitCnts
 					Case 32
 						.PngCompressed = False
-						.IHReserved3 = .BIBitCnts
+						.IHBitCount = .BIBitCnts
 						.IHIcoDIBSize = 40 + ((.BIHeight / 2) * .BIWidth * 4) + intTemp
 						.BIBitCnts = .BIBitCnts
 						.BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + intTemp
 					Case 24
 						.PngCompressed = False
-						.IHReserved3 = 24
+						.IHBitCount = 24
 						rowBytes = 0
 						rowBytes = .BIWidth * 3
 						If rowBytes Mod 4 <> 0 Then
@@ -242,7 +242,7 @@ Partial Friend Class IconForm
 						
 					Case 8
 						.PngCompressed = False
-						.IHReserved3 = 8
+						.IHBitCount = 8
 						rowBytes = 0
 						rowBytes = .BIWidth
 						If rowBytes Mod 4 <> 0 Then
@@ -254,7 +254,7 @@ Partial Friend Class IconForm
 						
 					Case 4
 						.PngCompressed = False
-						.IHReserved3 = 4
+						.IHBitCount = 4
 						rowBytes = 0
 						rowBytes = .BIWidth \ 2
 						
@@ -268,7 +268,7 @@ Partial Friend Class IconForm
 						.BISizeImage = ((.BIHeight / 2) * rowBytes) + intTemp
 					Case Else
 						.PngCompressed = False
-						.IHReserved3 = 1
+						.IHBitCount = 1
 						rowBytes = 0
 						rowBytes = .BIWidth \ 8
 						
@@ -344,7 +344,7 @@ Partial Friend Class IconForm
 							intOffset += 1
 						Next
 				End Select
-				If .IHReserved3 = 32 Then
+				If .IHBitCount = 32 Then
 					.SupportsAlpha = True
 				Else
 					.SupportsAlpha = False

@@ -43,7 +43,7 @@ Partial Friend Class IconForm
                     .BIHeight = size.Y * 2
                     .IHColorCnt = 0
                     .IHReserved1 = 0
-                    .IHReserved2 = 1
+                    .IHPlanes = 1
                     'マスク１行あたり必ず4の倍数
                     i = .BIWidth \ 8
                     ' Each mask row is 1 bit per pixel, rounded up to whole bytes and then to a
@@ -60,7 +60,7 @@ Partial Friend Class IconForm
                     Select Case BitCount
                         Case 32
                             .PngCompressed = False
-                            .IHReserved3 = BitCount
+                            .IHBitCount = BitCount
                             ' 40 is the bitmap info header size. 32-bit rows need no padding, so
                             ' 32×32 gives 40 + 4096 + 128 = 4264.
                             .IHIcoDIBSize = 40 + (.BIHeight / 2 * .BIWidth * 4) + maskSize
@@ -68,7 +68,7 @@ Partial Friend Class IconForm
                             .BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + maskSize
                         Case 24
                             .PngCompressed = False
-                            .IHReserved3 = 24
+                            .IHBitCount = 24
                             i = 0
                             ' Rows of 3 bytes per pixel are padded to 4 bytes. For example, width
                             ' 10 gives 30, padded to 32.
@@ -81,7 +81,7 @@ Partial Friend Class IconForm
                             .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case 8
                             .PngCompressed = False
-                            .IHReserved3 = 8
+                            .IHBitCount = 8
                             i = 0
                             i = CInt(.BIWidth)
                             If (i Mod 4) <> 0 Then
@@ -94,7 +94,7 @@ Partial Friend Class IconForm
                             .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case 4
                             .PngCompressed = False
-                            .IHReserved3 = 4
+                            .IHBitCount = 4
                             i = 0
                             i = CInt(.BIWidth \ 2)
                             If (i Mod 2) <> 0 Then
@@ -109,7 +109,7 @@ Partial Friend Class IconForm
                             .BISizeImage = ((.BIHeight / 2) * i) + maskSize
                         Case Else
                             .PngCompressed = False
-                            .IHReserved3 = 1
+                            .IHBitCount = 1
                             i = 0
                             i = .BIWidth \ 8
                             If i = 0 Then
@@ -163,7 +163,7 @@ Partial Friend Class IconForm
                         CStr(.BIWidth) & "×" & CStr(.BIHeight / 2) & _
                         strIconFormatText(t)
 
-                    If .IHReserved3 = 32 Then
+                    If .IHBitCount = 32 Then
                         .SupportsAlpha = True
                     Else
                         .SupportsAlpha = False

@@ -395,8 +395,8 @@ Partial Public Class MainForm
 
             '----透過色のサポート
             '32bitの場合は必ず透過
-            If icon.Icons.Item(icon.strCurrentIcon).IHReserved3 = 32 Then
-                ' An IHReserved3 of 32 marks a 32-bit image, which is always treated as carrying
+            If icon.Icons.Item(icon.strCurrentIcon).IHBitCount = 32 Then
+                ' An IHBitCount of 32 marks a 32-bit image, which is always treated as carrying
                 ' alpha.
                 icon.SupportsAlpha = True
             Else

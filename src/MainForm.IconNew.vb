@@ -124,7 +124,7 @@ Partial Public Class MainForm
 
                             .IHColorCnt = 0
                             .IHReserved1 = 0 '固定
-                            .IHReserved2 = 1 '固定
+                            .IHPlanes = 1 '固定
 
                             intMaskDataSize = 0
                             Select Case NewFileForm.intFileSize
@@ -137,19 +137,19 @@ Partial Public Class MainForm
                                     intMaskDataSize = 64
                                     Select Case NewFileForm.intColor
                                         Case 1678 '32Bit
-                                            .IHReserved3 = 32
+                                            .IHBitCount = 32
                                             .IHIcoDIBSize = 1064 + intMaskDataSize  '40(48固定)+16x16x4byte+マスクデータ64byte
                                         Case 1677 '24Bit
-                                            .IHReserved3 = 24
+                                            .IHBitCount = 24
                                             .IHIcoDIBSize = 808 + intMaskDataSize '40(48固定)+16x16xbyte(*3バイトだが4バイト境界)+(15x4バイト)+マスクデータ64byte
                                         Case 256 '8Bit
-                                            .IHReserved3 = 8
+                                            .IHBitCount = 8
                                             .IHIcoDIBSize = 1320 + intMaskDataSize  '40(48固定)+16x16+80(9x16パレット)+マスクデータ64byte
                                         Case 16 '4Bit
-                                            .IHReserved3 = 4
+                                            .IHBitCount = 4
                                             .IHIcoDIBSize = 232 + intMaskDataSize  '40(48固定)+16x16x0.5バイト+72(9x4パレット) マスクデータ64byte
                                         Case 2 '1Bit
-                                            .IHReserved3 = 1
+                                            .IHBitCount = 1
                                             .IHIcoDIBSize = 112 + intMaskDataSize  '40(48固定)+16x16x0.1250バイト+32(8パレット) マスクデータ64byte
                                     End Select
                                 Case 32 '32x32の場合
@@ -160,19 +160,19 @@ Partial Public Class MainForm
                                     intMaskDataSize = 128 '透過色ありなし場合、32x32は128バイトのマスクデータサイズ
                                     Select Case NewFileForm.intColor
                                         Case 1678 '32Bit
-                                            .IHReserved3 = 32
+                                            .IHBitCount = 32
                                             .IHIcoDIBSize = 4136 + intMaskDataSize  '40(48固定)+32x32x4byte+マスクデータ128byte
                                         Case 1677 '24Bit
-                                            .IHReserved3 = 24
+                                            .IHBitCount = 24
                                             .IHIcoDIBSize = 3112 + intMaskDataSize  '40(48固定)+32x32xbyte(*3バイトだが4バイト境界)+(31x4バイト)+マスクデータ128byte
                                         Case 256 '8Bit
-                                            .IHReserved3 = 8
+                                            .IHBitCount = 8
                                             .IHIcoDIBSize = 2088 + intMaskDataSize  '40(48固定)+32x32+80(9x16パレット)+マスクデータ128byte
                                         Case 16 '4Bit
-                                            .IHReserved3 = 4
+                                            .IHBitCount = 4
                                             .IHIcoDIBSize = 616 + intMaskDataSize  '40(48固定)+32x32x0.5バイト+72(9x4パレット) マスクデータ128byte
                                         Case 2 '1Bit
-                                            .IHReserved3 = 1
+                                            .IHBitCount = 1
                                             .IHIcoDIBSize = 176 + intMaskDataSize  '40(48固定)+32x32x0.1250バイト+32(8パレット) マスクデータ128byte
                                     End Select
                                 Case Else
@@ -192,13 +192,13 @@ Partial Public Class MainForm
                                     intMaskDataSize = (.BIHeight / 2) * intRowBytes
                                     Select Case NewFileForm.intColor
                                         Case 1678 '32Bit
-                                            .IHReserved3 = 32
+                                            .IHBitCount = 32
                                             ' No palette for 32-bit; 48×48 gives 40 + 9216 + 384.
                                             .IHIcoDIBSize = 40 + ((.BIHeight / 2) * .BIWidth * 4) + intMaskDataSize
                                             .BIBitCnts = 32
                                             .BISizeImage = ((.BIHeight / 2) * .BIWidth * 4) + intMaskDataSize
                                         Case 1677 '24Bit
-                                            .IHReserved3 = 24
+                                            .IHBitCount = 24
                                             intRowBytes = 0
                                             ' Each 24-bit row is padded to 4 bytes: width 10 gives
                                             ' 30, then 32.
@@ -211,7 +211,7 @@ Partial Public Class MainForm
                                             .BIBitCnts = 24
                                             .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 256 '8Bit
-                                            .IHReserved3 = 8
+                                            .IHBitCount = 8
                                             intRowBytes = 0
                                             intRowBytes = .BIWidth
                                             '4の倍数にする
@@ -224,7 +224,7 @@ Partial Public Class MainForm
                                             .BIBitCnts = 8
                                             .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 16 '4Bit
-                                            .IHReserved3 = 4
+                                            .IHBitCount = 4
                                             intRowBytes = 0
                                             ' Two pixels per byte; width 48 gives 24 bytes per
                                             ' row, already a multiple of 4.
@@ -243,7 +243,7 @@ Partial Public Class MainForm
                                             .BIBitCnts = 4
                                             .BISizeImage = ((.BIHeight / 2) * intRowBytes) + intMaskDataSize
                                         Case 2 '1Bit
-                                            .IHReserved3 = 1
+                                            .IHBitCount = 1
                                             intRowBytes = 0
                                             ' Eight pixels per byte, a partial byte counting as
                                             ' one, then padded to 4: width 48 gives 6, then 8.
@@ -448,7 +448,7 @@ Partial Public Class MainForm
                             .IconFormatText = .BIWidth & "×" & (.BIHeight / 2) & strIconFormatText(j)
 
                             'Support Alpha Channel
-                            If .IHReserved3 = 32 Then
+                            If .IHBitCount = 32 Then
                                 .SupportsAlpha = True
                             Else
                                 .SupportsAlpha = False
@@ -503,7 +503,7 @@ Partial Public Class MainForm
                             frmColorPaletteForm.Update()
 
                             'Support Alpha Channel
-                            If .Icons(MyIco.IconFormatText).IHReserved3 = 32 Then
+                            If .Icons(MyIco.IconFormatText).IHBitCount = 32 Then
                                 .SupportsAlpha = True
                             Else
                                 .SupportsAlpha = False
@@ -528,7 +528,7 @@ Partial Public Class MainForm
                             End If
 
                             'Support Alpha Channel
-                            If .Icons(.strCurrentIcon).IHReserved3 = 32 Then
+                            If .Icons(.strCurrentIcon).IHBitCount = 32 Then
                                 .SupportsAlpha = True
                             Else
                                 .SupportsAlpha = False

@@ -85,7 +85,7 @@ Partial Public Class MainForm
                             For i = 0 To IconCount - 1
                                 MyIcohead(i) = New MyIcon
                                 With MyIcohead(i)
-                                    ' Each directory entry is 16 bytes. IHReserved3 sits in the
+                                    ' Each directory entry is 16 bytes. IHBitCount sits in the
                                     ' entry's bit-count word, and the code below treats it as the
                                     ' image's bit depth. A width or height byte of 0 is how the
                                     ' format writes 256.
@@ -93,8 +93,8 @@ Partial Public Class MainForm
                                     .IHHeight = br.ReadByte()
                                     .IHColorCnt = br.ReadByte()
                                     .IHReserved1 = br.ReadByte()
-                                    .IHReserved2 = br.ReadInt16()
-                                    .IHReserved3 = br.ReadInt16()
+                                    .IHPlanes = br.ReadInt16()
+                                    .IHBitCount = br.ReadInt16()
                                     .IHIcoDIBSize = br.ReadInt32()
                                     .IHIcoDIBOffset = br.ReadInt32()
                                 End With
@@ -137,7 +137,7 @@ Partial Public Class MainForm
 
 
                                             'PNGで256色以下なら256色アイコンと同じものにする
-                                            If IconDIB.IHReserved3 = 1 OrElse IconDIB.IHReserved3 = 4 OrElse IconDIB.IHReserved3 = 8 Then
+                                            If IconDIB.IHBitCount = 1 OrElse IconDIB.IHBitCount = 4 OrElse IconDIB.IHBitCount = 8 Then
                                                 Dim binfo As Imaging.BitmapData = bmpDib.LockBits( _
                                                     rect, _
                                                     Imaging.ImageLockMode.ReadOnly, Imaging.PixelFormat.Format32bppArgb)
@@ -176,7 +176,7 @@ Partial Public Class MainForm
                                                 ' indexed palette, so the image is handled as
                                                 ' 24-bit.
                                                 If keycolor.Count > 256 Then
-                                                    IconDIB.IHReserved3 = 24
+                                                    IconDIB.IHBitCount = 24
                                                 End If
                                             End If
 
@@ -189,7 +189,7 @@ Partial Public Class MainForm
                                             ' pixel height. For example, 32×32 gives BIHeight 64.
                                             IconDIB.BIHeight = bmpDib.Height * 2
                                             IconDIB.BIPlanes = 1
-                                            IconDIB.BIBitCnts = IconDIB.IHReserved3
+                                            IconDIB.BIBitCnts = IconDIB.IHBitCount
 
                                             Dim hei As Integer = IconDIB.BIHeight / 2
                                             Dim wid As Integer = IconDIB.BIWidth
@@ -198,13 +198,13 @@ Partial Public Class MainForm
                                             ' For indexed PNGs the palette size passed is 2^bits -
                                             ' 1 (255 for 8 bits). This is the same convention the
                                             ' bitmap color-table loads use below.
-                                            If IconDIB.IHReserved3 = 1 OrElse IconDIB.IHReserved3 = 4 OrElse IconDIB.IHReserved3 = 8 Then
+                                            If IconDIB.IHBitCount = 1 OrElse IconDIB.IHBitCount = 4 OrElse IconDIB.IHBitCount = 8 Then
                                                 '----------------------------------------------------
                                                 'Indexed Color
                                                 '----------------------------------------------------
                                                 IconDIB.setIconColorSize(i, False)
                                                 'カラーパレット作成
-                                                IconDIB.setPaletteSize((2 ^ IconDIB.IHReserved3) - 1)
+                                                IconDIB.setPaletteSize((2 ^ IconDIB.IHBitCount) - 1)
                                                 IconDIB.setMaskDataSize(i)
                                                 Dim c As Color
                                                 ' keycolor is a 1-based Collection, so entry i goes
@@ -248,7 +248,7 @@ Partial Public Class MainForm
                                                         End If
                                                     Next
                                                 Next
-                                            ElseIf IconDIB.IHReserved3 = 24 Then
+                                            ElseIf IconDIB.IHBitCount = 24 Then
                                                 '----------------------------------------------------
                                                 'TRUECOLOR
                                                 '----------------------------------------------------
@@ -334,8 +334,8 @@ Partial Public Class MainForm
                                         IconDIB.BIBitCnts = br.ReadInt16()
                                         ' A nonzero bit count in the directory entry takes
                                         ' priority over the bitmap header's bit count.
-                                        If IconDIB.IHReserved3 <> 0 Then
-                                            IconDIB.BIBitCnts = IconDIB.IHReserved3
+                                        If IconDIB.IHBitCount <> 0 Then
+                                            IconDIB.BIBitCnts = IconDIB.IHBitCount
                                         End If
 
                                         IconDIB.BICompression = br.ReadInt32()
@@ -352,7 +352,7 @@ Partial Public Class MainForm
                                             ' the TrueColor branch.
                                             PaletteColors = 2 ^ IconDIB.BIBitCnts
                                         Else
-                                            PaletteColors = 2 ^ IconDIB.IHReserved3
+                                            PaletteColors = 2 ^ IconDIB.IHBitCount
                                         End If
 
                                         If .FHResourceCount <> 1 Then
@@ -705,7 +705,7 @@ Partial Public Class MainForm
 
                                     ' SupportsAlpha comes only from the directory entry's
                                     ' bit-count word, not from the bitmap header.
-                                    If IconDIB.IHReserved3 = 32 Then
+                                    If IconDIB.IHBitCount = 32 Then
                                         IconDIB.SupportsAlpha = True
                                     Else
                                         IconDIB.SupportsAlpha = False
@@ -760,7 +760,7 @@ Partial Public Class MainForm
                                 '------------------
                                 'アイコン形式の設定
                                 '------------------
-                                If .Icons(.strCurrentIcon).IHReserved3 = 32 Then
+                                If .Icons(.strCurrentIcon).IHBitCount = 32 Then
                                     .SupportsAlpha = True
                                 Else
                                     .SupportsAlpha = False

@@ -127,8 +127,8 @@ Partial Public Class MainForm
                                 bw.Write(.IHHeight)
                                 bw.Write(.IHColorCnt)
                                 bw.Write(.IHReserved1)
-                                bw.Write(.IHReserved2)
-                                bw.Write(.IHReserved3)
+                                bw.Write(.IHPlanes)
+                                bw.Write(.IHBitCount)
                                 ' The PNG is encoded here only to learn its length for the entry.
                                 ' The stream is kept in pngStreams for the data pass.
                                 pngLength = ms.Length
@@ -144,8 +144,8 @@ Partial Public Class MainForm
                                 bw.Write(.IHHeight)
                                 bw.Write(.IHColorCnt)
                                 bw.Write(.IHReserved1)
-                                bw.Write(.IHReserved2)
-                                bw.Write(.IHReserved3)
+                                bw.Write(.IHPlanes)
+                                bw.Write(.IHBitCount)
 
                                 'サイズアップ
                                 bImgAryX = 0

@@ -72,7 +72,7 @@ Partial Public Class MainForm
                     frmIconForm.init(frmColorPaletteForm, frmCurrentColorForm, frmSuperSyringeForm, NewIconSum)
                     '現在色初期設定
                     If Me.MdiChildren.GetLength(0) <= 1 Then frmCurrentColorForm.init(frmColorPaletteForm)
-                    If frmIconForm.Icons(frmIconForm.strCurrentIcon).IHReserved3 = 32 Then
+                    If frmIconForm.Icons(frmIconForm.strCurrentIcon).IHBitCount = 32 Then
                         frmIconForm.SupportsAlpha = True
                     Else
                         frmIconForm.SupportsAlpha = False

@@ -21,8 +21,8 @@ Partial Public Module Module1
         Dim height As Byte        '0 = 256
         Dim colorCnt As Byte
         Dim reserved1 As Byte
-        Dim reserved2 As Short    'colour planes
-        Dim reserved3 As Short    'bit count
+        Dim planes As Short
+        Dim bitCount As Short
         Dim icoDIBSize As Integer
         Dim icoDIBOffset As Integer
     End Structure

@@ -77,21 +77,21 @@ Friend Class MyIcon
         End Set
     End Property
 
-    Public Property IHReserved2
+    Public Property IHPlanes
         Get
-            Return IconHeader_.InfoHeader.reserved2
+            Return IconHeader_.InfoHeader.planes
         End Get
         Set(ByVal value)
-            IconHeader_.InfoHeader.reserved2 = value
+            IconHeader_.InfoHeader.planes = value
         End Set
     End Property
 
-    Public Property IHReserved3
+    Public Property IHBitCount
         Get
-            Return IconHeader_.InfoHeader.reserved3
+            Return IconHeader_.InfoHeader.bitCount
         End Get
         Set(ByVal value)
-            IconHeader_.InfoHeader.reserved3 = value
+            IconHeader_.InfoHeader.bitCount = value
         End Set
     End Property
 
@@ -314,7 +314,7 @@ Friend Class MyIcon
 
     ''' <summary>
     ''' Writes the palette as text. The first line is the entry count. Then each entry is written as
-    ''' "R,G,B;", or as "R,G,B,A;" when IHReserved3 is 32. There are 16 entries per line, so 20
+    ''' "R,G,B;", or as "R,G,B,A;" when IHBitCount is 32. There are 16 entries per line, so 20
     ''' colours give one line of 16 and one of 4. Errors are shown in a message box and are not
     ''' passed to the caller.
     ''' </summary>
@@ -336,14 +336,14 @@ Friend Class MyIcon
 
                 ' The ":A" suffix on the count marks that each entry carries a fourth, alpha
                 ' value. This must stay in step with the per-entry format below.
-                If Me.IHReserved3 <> 32 Then
+                If Me.IHBitCount <> 32 Then
                     sw.WriteLine(intCnt.ToString())
                 Else
                     sw.WriteLine(intCnt.ToString() & ":A")
                 End If
 
                 For i As Integer = 0 To intCnt - 1
-                    If Me.IHReserved3 <> 32 Then
+                    If Me.IHBitCount <> 32 Then
                         sw.Write(pltColors_(i).Red.ToString() & "," & _
                                  pltColors_(i).Green.ToString() & "," & _
                                  pltColors_(i).Blue.ToString() & ";")
