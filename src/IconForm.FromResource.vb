@@ -107,9 +107,9 @@ Partial Friend Class IconForm
                 rectImage = New Rectangle(0, 0, bmpPng.Width, bmpPng.Height)
 
 
-                ' The bit depth of a PNG image comes from the directory entry (iri.unknown4), not
+                ' The bit depth of a PNG image comes from the directory entry (iri.bitCountLow), not
                 ' from the PNG data.
-                .IHBitCount = iri.unknown4
+                .IHBitCount = iri.bitCountLow
                 ' This picks the label suffix in Module1.strIconFormatText: 1, 4, 8 and 24 bits
                 ' map to 0 through 3, and anything else maps to 4.
                 Select Case .IHBitCount

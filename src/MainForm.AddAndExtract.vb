@@ -253,10 +253,10 @@ Partial Public Class MainForm
             Dim starticon As Integer
             ' The group header is 6 bytes. The first four are kept as raw bytes, and the entry
             ' count is the Int16 at offset 4.
-            head.unknown1 = Marshal.ReadByte(hGroupData)
-            head.unknown2 = Marshal.ReadByte(hGroupData, 1)
-            head.unknown3 = Marshal.ReadByte(hGroupData, 2)
-            head.unknown4 = Marshal.ReadByte(hGroupData, 3)
+            head.reservedLow = Marshal.ReadByte(hGroupData)
+            head.reservedHigh = Marshal.ReadByte(hGroupData, 1)
+            head.typeLow = Marshal.ReadByte(hGroupData, 2)
+            head.typeHigh = Marshal.ReadByte(hGroupData, 3)
             head.num = Marshal.ReadInt16(hGroupData, 4)
             '----アイコン情報の数だけインデックスを作成する、--先頭は0つまないのでマイナス一つ
             ReDim inf(head.num - 1)
@@ -292,11 +292,11 @@ Partial Public Class MainForm
                 'カラーリソース
                 inf(cntbuf).col = Marshal.ReadByte(hGroupData, cnt + 2)
                 '予約
-                inf(cntbuf).unknown1 = Marshal.ReadByte(hGroupData, cnt + 3)
-                inf(cntbuf).unknown2 = Marshal.ReadByte(hGroupData, cnt + 4)
-                inf(cntbuf).unknown3 = Marshal.ReadByte(hGroupData, cnt + 5)
-                inf(cntbuf).unknown4 = Marshal.ReadByte(hGroupData, cnt + 6)
-                inf(cntbuf).unknown5 = Marshal.ReadByte(hGroupData, cnt + 7)
+                inf(cntbuf).reserved = Marshal.ReadByte(hGroupData, cnt + 3)
+                inf(cntbuf).planesLow = Marshal.ReadByte(hGroupData, cnt + 4)
+                inf(cntbuf).planesHigh = Marshal.ReadByte(hGroupData, cnt + 5)
+                inf(cntbuf).bitCountLow = Marshal.ReadByte(hGroupData, cnt + 6)
+                inf(cntbuf).bitCountHigh = Marshal.ReadByte(hGroupData, cnt + 7)
                 'サイズ
                 inf(cntbuf).size = Marshal.ReadInt32(hGroupData, cnt + 8)
                 'ID

@@ -57,10 +57,10 @@ Partial Public Module Module1
 
     ''' <summary>Header of an RT_GROUP_ICON resource.</summary>
     Public Structure ICONRESHEAD
-        Dim unknown1 As Byte
-        Dim unknown2 As Byte
-        Dim unknown3 As Byte
-        Dim unknown4 As Byte
+        Dim reservedLow As Byte
+        Dim reservedHigh As Byte
+        Dim typeLow As Byte
+        Dim typeHigh As Byte
         Dim num As Short
     End Structure
 
@@ -69,11 +69,11 @@ Partial Public Module Module1
         Dim cx As Byte
         Dim cy As Byte
         Dim col As Byte
-        Dim unknown1 As Byte
-        Dim unknown2 As Byte      'planes
-        Dim unknown3 As Byte
-        Dim unknown4 As Byte      'bit count
-        Dim unknown5 As Byte
+        Dim reserved As Byte
+        Dim planesLow As Byte
+        Dim planesHigh As Byte
+        Dim bitCountLow As Byte
+        Dim bitCountHigh As Byte
         Dim size As Integer
         Dim id As Short
     End Structure

@@ -41,7 +41,7 @@ Public Class ExtractIconTests
                    Dim add = Sub(w As Integer, h As Integer, bits As Integer, data As Byte())
                                  Dim p = Runtime.InteropServices.Marshal.AllocHGlobal(data.Length)
                                  Runtime.InteropServices.Marshal.Copy(data, 0, p, data.Length)
-                                 f.CreateIconfromPtr(f, p, 0, New ICONRESINF With {.cx = w, .cy = h, .unknown4 = bits, .size = data.Length})
+                                 f.CreateIconfromPtr(f, p, 0, New ICONRESINF With {.cx = w, .cy = h, .bitCountLow = bits, .size = data.Length})
                                  Runtime.InteropServices.Marshal.FreeHGlobal(p)
                              End Sub
                    Try
