@@ -282,7 +282,7 @@ Partial Friend Class IconForm
             ' Reselecting the icon that is already shown reloads nothing.
             If strLastIcon = cmbFormat.Text Then Exit Sub
             ' メインフォームのリストボックスの選択項目を変える
-            MainForm.MyFlowLayoutPanel1.SelectedIndex = cmbFormat.Text
+            MainForm.MyFlowLayoutPanel1.SelectedKey = cmbFormat.Text
             ' アイコン変更
             IconChange(cmbFormat.Text)
         End If

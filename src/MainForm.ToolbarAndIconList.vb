@@ -330,7 +330,7 @@ Partial Public Class MainForm
 			' Clicking the icon that is already shown does nothing, so IconChange only runs on a
 			' real switch.
 			If w_Form.strLastIcon <> keyname Then
-				Me.MyFlowLayoutPanel1.SelectedIndex = keyname
+				Me.MyFlowLayoutPanel1.SelectedKey = keyname
 				w_Form.IconChange(keyname)
 			End If
 		End If
@@ -376,7 +376,7 @@ Partial Public Class MainForm
 		' selection is applied to the final order.
 		Me.MyFlowLayoutPanel1.Sort()
 
-		Me.MyFlowLayoutPanel1.SelectedIndex = strCurrentIcon
+		Me.MyFlowLayoutPanel1.SelectedKey = strCurrentIcon
 
 		' Passing False skips the immediate repaint for callers that refresh the panel themselves.
 		If boRefresh Then

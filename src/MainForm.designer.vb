@@ -720,7 +720,7 @@ Partial Public Class MainForm
         Me.MyFlowLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.MyFlowLayoutPanel1.Location = New System.Drawing.Point(0, 510)
         Me.MyFlowLayoutPanel1.Name = "MyFlowLayoutPanel1"
-        Me.MyFlowLayoutPanel1.SelectedIndex = Nothing
+        Me.MyFlowLayoutPanel1.SelectedKey = Nothing
         Me.MyFlowLayoutPanel1.Size = New System.Drawing.Size(970, 130)
         Me.MyFlowLayoutPanel1.TabIndex = 30
         '

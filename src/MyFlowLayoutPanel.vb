@@ -15,7 +15,7 @@ Public Class MyFlowLayoutPanel
     End Sub
 
     ''' <summary>The key of the selected item.</summary>
-    Public Property SelectedIndex As String
+    Public Property SelectedKey As String
         Get
             Return selectedkey_
         End Get
