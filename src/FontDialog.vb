@@ -60,7 +60,7 @@ Public Class FontDialog
         AddHandler cmbFontName.DrawItem, AddressOf ComboBox1_DrawItem
         '表示できる全フォントについて、
         Dim installedFonts As New System.Drawing.Text.InstalledFontCollection
-        ' Only families with a Regular style are listed, because the default font and a preview
+        ' Only families with a Regular style are listed, because the font made on opening and a preview
         ' with no box ticked both ask for Regular.
         For Each family As FontFamily In installedFonts.Families
             '標準スタイルがあれば、
