@@ -176,7 +176,7 @@ Partial Public Class MainForm
         g.CompositingQuality = Drawing2D.CompositingQuality.HighSpeed
         g.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
         g.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
-        g.DrawImage(bmp, New Rectangle(0, 0, 256, 256), 0, 0, bmp.Width, bmp.Height, GraphicsUnit.Pixel)
+        g.DrawImage(bmp, New Rectangle(0, 0, 256, 256))
         '-----全カラーをセット
         For y As Integer = 0 To bmp_resize.Height - 1 Step 16
             For x As Integer = 0 To bmp_resize.Width - 1 Step 16
